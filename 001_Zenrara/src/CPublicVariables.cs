@@ -1,0 +1,5 @@
+namespace Zenrara {
+    public class CPublicVariables {
+        public static LD.CDbfile dbGraphics;       // Making this Public is a kludge.
+    }
+}

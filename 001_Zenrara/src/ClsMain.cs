@@ -1,0 +1,7 @@
+namespace Zenrara;
+/// <summary>
+/// Has no members.
+/// </summary>
+class ClsMain
+{
+}

@@ -1,0 +1,10 @@
+namespace Zenrara.NSSpecSearch
+{
+    internal class CFitMeasure
+    {
+        public string ShortName;
+        public string LongName;
+        public int HelpID;
+    }
+
+}

@@ -1,0 +1,495 @@
+using Zenrara.NSMultipleGroups;
+using Zenrara.NSOutputReader;
+using Zenrara.NSSpecSearch;
+using C1.Win.C1FlexGrid;
+using Infragistics.Win.UltraWinToolbars;
+using Microsoft.VisualBasic;
+using System;
+using System.Drawing;
+using System.Linq;
+using System.Windows.Forms;
+
+namespace Zenrara.NSSpecSearch
+{
+    public partial class frmSpecSearch
+    {
+
+        private void frmSpecSearch_VisibleChanged(object sender, EventArgs e)
+        {
+
+            try
+            {
+                X.GArr.ShowOrHideAll(true);
+                if (X.GArr.frmSpecSearch_IsVisible)
+                    X.GArr.pd.SetDirtyAmw(this.c1065a57fca2c6afea7191dfd91be95c6);
+
+                var specialSearchButton = X.GArr.GetStateButtonTool(X.Texts.SSpecialSearch);
+                // When the special search toolbar button is unchecked, the form hides itself and
+                // takes its height and width from the stored settings, with the current size as
+                // the default. Each step is guarded on its own so that one failure does not skip
+                // the rest.
+                if (!specialSearchButton.Checked)
+                {
+                    try
+                    {
+                        this.Hide();
+                    }
+                    catch
+                    {
+                    }
+                    try
+                    {
+                        this.Height = System.Convert.ToInt32(X.GArr.RegSettings.GetSettingD(X.Texts.SSpecSearch, X.Texts.HeightKey, this.Height));
+                    }
+                    catch
+                    {
+                    }
+                    try
+                    {
+                        this.Width = System.Convert.ToInt32(X.GArr.RegSettings.GetSettingD(X.Texts.SSpecSearch, X.Texts.WidthKey, this.Width));
+                    }
+                    catch
+                    {
+                    }
+                }
+            }
+            catch (Exception ex)
+            {
+                ClassLibrary1.GEHandlerModule.GEHandler(ex);
+            }
+            finally
+            {
+                // Runs even after an error, so the multiple-group controls are never left disabled
+                // when visibility changes.
+                CMultipleGroupUserInteractionEnabler.Enable(); // enable multiple group controls
+                X.GArr.lastClickedWindowText = null;
+            }
+
+        }
+
+        public void RestoreFocus()
+        {
+            try
+            {
+                this.SendToBack();
+            }
+            catch
+            {
+            }
+            try
+            {
+                this.Grid1.Focus();
+            }
+            catch
+            {
+            }
+        }
+
+        public void ChangeFonts()
+        {
+            DefInstance.cd1aca882f885558628ca970e55aac06f.Font = this.Grid1.Font;
+            DialogResult ans = DefInstance.cd1aca882f885558628ca970e55aac06f.ShowDialog();
+            Grid1.Font = DefInstance.cd1aca882f885558628ca970e55aac06f.Font;
+
+            // Column widths are refit because the new font changes text widths.
+            AdjustColumnWidths();
+            UpdateLabelFont();
+
+        }
+
+        private void UpdateLabelFont()
+        {
+
+            try
+            {
+                var unSer = new UnSer();
+                var z = new X.CColPosToSearchColNr();
+                var rowCount = Grid1.Rows.Count - 1;
+                var colCount = Grid1.Cols.Count - 1;
+                var ff1 = Picture1.Font;
+                var ff = ff1;
+                // Keeps the label font's style and character set but takes its name and size from
+                // the grid, so the labels match the font the user picked.
+                Picture1.Font = new Font(this.Grid1.Font.Name, this.Grid1.Font.SizeInPoints, ClassLibrary1.Su.GetFontStyle(ff.Bold, ff.Italic, ff.Strikeout, ff.Underline), GraphicsUnit.Point, ff.GdiCharSet);
+                LabelColumns();
+                z.Dispose();
+                unSer.Dispose();
+            }
+            catch (Exception ex)
+            {
+                ClassLibrary1.GEHandlerModule.GEHandler(ex);
+            }
+        }
+
+        private void Grid1_CellDoubleClick(object sender, EventArgs e)
+        {
+            try
+            {
+                HandleGridCellDoubleClick();
+            }
+            catch (Exception ex)
+            {
+                ClassLibrary1.GEHandlerModule.GEHandler(ex);
+            }
+
+        }
+
+        private void Grid1_KeyPress(object sender, KeyPressEventArgs e)
+        {
+
+        }
+
+        private void HandleGridCellDoubleClick()
+        {
+
+            DiagramModelRepresentationOptions();
+            // The diagram cannot be switched to another model while a search is running.
+            if (DoingSearch)
+            {
+                string x = X.Texts.STabUnableToBringToFront;
+                var ans = ClassLibrary1.rr.xrMsgBox(x, Constants.vbSystemModal);
+            }
+            else if (Grid1.Row > 0 && Grid1.Row < Grid1.Rows.Count)
+                ShowTrimmedModel1(TrickyModelIndex(Grid1.Row));
+        }
+
+        public void ShowTrimmedModel1(int ModelCode)
+        {
+
+            bool valuesVisible = false, coverVisible = false, pathsVisible = false;
+            CheckBox cb;
+            // In one-time mode the values, covariances and paths check boxes are cleared before
+            // the model is shown. Checked ones are restored afterwards, so the diagram is drawn
+            // with the new model before they take effect.
+            if (X.GArr.GetStateButtonTool(X.Texts.SOneTimeOnly).Checked)
+            {
+                cb = X.GArr.pd.GetCheckBox(X.Texts.FormSpecSearch, X.Texts.CheckBoxNameValues);
+                if (cb.CheckState == CheckState.Checked)
+                {
+                    cb.CheckState = CheckState.Unchecked;
+                    valuesVisible = true;
+                }
+
+                cb = X.GArr.pd.GetCheckBox(X.Texts.FormSpecSearch, X.Texts.CheckBoxNameCovariances);
+                if (cb.CheckState == CheckState.Checked)
+                {
+                    cb.CheckState = CheckState.Unchecked;
+                    coverVisible = true;
+                }
+
+                cb = X.GArr.pd.GetCheckBox(X.Texts.FormSpecSearch, X.Texts.CheckBoxNamePaths);
+                if (cb.CheckState == CheckState.Checked)
+                {
+                    cb.CheckState = CheckState.Unchecked;
+                    pathsVisible = true;
+                }
+            }
+
+
+            ShowTrimmedModel0(ModelCode);
+
+            if (valuesVisible)
+            {
+                // Values and paths are re-checked with responses suppressed. Covariances are
+                // re-checked without suppression, so that box's response runs.
+                using (var suppress = new ResponseSuppressor())
+                {
+                    X.GArr.pd.GetCheckBox(X.Texts.FormSpecSearch, X.Texts.CheckBoxNameValues).CheckState = CheckState.Checked;
+                }
+            }
+
+            if (coverVisible)
+            {
+                cb = X.GArr.pd.GetCheckBox(X.Texts.FormSpecSearch, X.Texts.CheckBoxNameCovariances);
+                cb.CheckState = CheckState.Checked;
+            }
+            if (pathsVisible)
+            {
+                using (var suppress = new ResponseSuppressor())
+                {
+                    cb = X.GArr.pd.GetCheckBox(X.Texts.FormSpecSearch, X.Texts.CheckBoxNamePaths);
+                    cb.CheckState = CheckState.Checked;
+                }
+            }
+
+        }
+
+        private void SelectModel(int ModelCode)
+        {
+            int nr = 0;
+
+            string key;
+            // Model code 0 is listed under the base model's name rather than "0".
+            if (ModelCode == 0)
+                key = X.GArr.BaseModelName;
+            else
+                key = ModelCode.ToString();
+
+            // Row 0 is included in the search. If no row matches, the current row is left
+            // unchanged.
+            for (nr = 0; nr < Grid1.Rows.Count; nr++)
+            {
+                if (System.Convert.ToString(Grid1[nr, (int)SearchGridColumn.colModel] != null ? Grid1[nr, (int)SearchGridColumn.colModel] : null) == key)
+                {
+                    Grid1.Row = nr;
+                    break;
+                }
+            }
+        }
+
+        public void ShowTrimmedModel0(int ModelCode)
+        {
+            bool[] mask = default;
+            SelectModel(ModelCode);
+            // Model code 0 is the base model, and it and negative codes have no mask entry, so
+            // only a message is shown.
+            if (ModelCode < 1)
+            {
+                string x = ClassLibrary1.rr.xrMacro(X.Texts.SUnknowSModelName, X.GArr.GetModelName(ModelCode));
+                var ans = Interaction.MsgBox(x, Constants.vbSystemModal);
+            }
+            else
+            {
+                X.GArr.MskCode3(X.GArr.MyModelName, ref mask, X.GArr.MyModel[ModelCode].MaskInfo);
+                int ii = 0;
+                DisplayInputDisableOutput();
+
+                ii = 0;
+                var myEnumerator = X.GArr.pd.PDElements.GetEnumerator();
+                while (myEnumerator.MoveNext())
+                {
+                    var myObj = (PDElement)myEnumerator.Current;
+                    // Only fixed paths and covariances are counted, in diagram element order.
+                    // Their running count ii starts at 1 and indexes the mask, so this order must
+                    // match the one MskCode3 used to build it.
+                    if (myObj.IsPath() | myObj.IsCovariance())
+                    {
+                        if (string.Equals(myObj.PropertyGet(X.Texts.FixedValue, ""), X.Texts.TrueString, StringComparison.OrdinalIgnoreCase))
+                        {
+                            ii += 1;
+                            // A set mask bit shows the element with a free value. Otherwise it is
+                            // fixed at 0 and hidden from the diagram.
+                            if (mask[ii])
+                            {
+                                myObj.Value1 = "";
+                                myObj.InvisiblePicture = false;
+                                myObj.InvisibleParameters = false;
+                            }
+                            else
+                            {
+                                myObj.Value1 = 0.ToString();
+                                myObj.InvisiblePicture = true;
+                                myObj.InvisibleParameters = true;
+                            }
+                        }
+                    }
+                }
+
+                // In one-time mode the chosen model is estimated and its output shown at once,
+                // selecting it by name first when there are several groups. Otherwise the old
+                // output is invalidated and the diagram is only redrawn.
+                if (X.GArr.GetStateButtonTool(X.Texts.SOneTimeOnly).Checked)
+                {
+                    if (X.GArr.MyGroupCount > 1) X.GArr.pd.ModelSelect(X.GArr.MyModel[ModelCode].ModelName);
+                    X.GArr.pd.AnalyzeCalculateEstimates();
+                    X.GArr.pd.DisplayOutputPD();
+                }
+                else
+                {
+                    X.GArr.pd.InvalidateOutput();
+                    X.GArr.pd.DiagramRedrawDiagram();
+                }
+            }
+        }
+
+        // find the best aic's in a column and highlight them
+        private void HighlightBestInColumnAIC(int colNr, bool doShowOrDoHighlight, bool IgnoreRescaled)
+        {
+            int iRow = 0;
+            int nRows = Grid1.Rows.Count - 1;
+            double tmpBestAIC = default, iAIC = default;
+
+            SortByColumn(colNr);
+
+            for (iRow = 1; iRow <= nRows; iRow++)
+            {
+                if (string.Equals(Information.TypeName(Grid1[iRow, colNr]), X.Texts.DoubleString, StringComparison.OrdinalIgnoreCase))
+                {
+                    tmpBestAIC = System.Convert.ToDouble(Grid1[iRow, colNr]);
+                    // Stores the column minimum; RescaleRawAIC later subtracts it from every
+                    // filled cell, so it must be set before rescaling.
+                    c89b8db0dc7dec0f65517a4c1945b0057[colNr] = tmpBestAIC;
+                    break;
+                }
+            }
+            // The loop starts at the first numeric row; the grid is sorted ascending on this
+            // column, so the equal values that follow are ties for the best one. It stops at the
+            // first larger value.
+            for (iRow = iRow; iRow <= nRows; iRow++)
+            {
+                iAIC = System.Convert.ToDouble(Grid1[iRow, colNr]);
+                if (X.GArr.DoublesEqual(iAIC, tmpBestAIC))
+                {
+                    Grid1.SetCellStyle(iRow, colNr, Grid1.Styles[X.Texts.BestAIC]);
+                }
+                else
+                    break;
+            }
+        }
+
+        private void RescaleRawAIC(int colNr)
+        {
+            int row;
+            int rowCount = Grid1.Rows.Count - 1;
+            try
+            {
+                for (row = 1; row <= rowCount; row++)
+                {
+                    if (!string.IsNullOrEmpty(System.Convert.ToString(Grid1[row, colNr] != null ? Grid1[row, colNr] : null)))
+                    {
+                        // Raw criterion minus column minimum, e.g. values 102.4 and 105.0 with
+                        // minimum 102.4 become 0 and 2.6. The best model is always 0.
+                        Grid1[row, colNr] = System.Convert.ToDouble(Grid1[row, colNr]) - c89b8db0dc7dec0f65517a4c1945b0057[colNr];
+                    }
+                }
+            }
+            catch
+            {
+                fillZero(colNr);
+            }
+        }
+
+        private void dRescale(int colNr)
+        {
+            int row;
+            double newWeight;
+            double sumWeights = 0;
+            double actualWeight = 0;
+            try
+            {
+                RescaleRawAIC(colNr);
+                int rowCount = Grid1.Rows.Count - 1;
+                sumWeights = 0;
+                //calculate the sum of the weights
+                for (row = 1; row <= rowCount; row++)
+                {
+                    if (!string.IsNullOrEmpty(System.Convert.ToString(Grid1[row, colNr] != null ? Grid1[row, colNr] : null)))
+                    {
+                        // Only rows with an empty sorting cell take part; other rows have this
+                        // cell blanked so they affect neither the sum nor the highlighting.
+                        if (string.IsNullOrEmpty(System.Convert.ToString(Grid1[row, colSorting] != null ? Grid1[row, colSorting] : null))) // Sorting0
+                        {
+                            // Akaike-style weight exp(-Δ/2): Δ=0 gives 1, Δ=2.6 gives about 0.27.
+                            actualWeight = System.Math.Exp(-0.5 * System.Convert.ToDouble(Grid1[row, colNr]));
+                            newWeight = actualWeight;
+                            // With a group count of 2, weights are divided by the largest weight,
+                            // so the best model reads 1. Otherwise they are divided by the sum, so
+                            // the weights add up to 1.
+                            if (X.GArr.GetNewGroupCount() == 2)
+                            {
+                                if (newWeight > sumWeights)
+                                    sumWeights = newWeight;
+                            }
+                            else
+                                sumWeights = sumWeights + newWeight;
+                            Grid1[row, colNr] = newWeight;
+                        }
+                        else
+                            Grid1[row, colNr] = "";
+                    }
+                }
+                //give back the new weight
+                if (sumWeights > 0)
+                {
+                    row = 1;
+                    while (row <= rowCount)
+                    {
+                        if (!string.IsNullOrEmpty(System.Convert.ToString(Grid1[row, colNr] != null ? Grid1[row, colNr] : null)))
+                        {
+                            if (string.IsNullOrEmpty(System.Convert.ToString(Grid1[row, colSorting] != null ? Grid1[row, colSorting] : null))) // Sorting0
+                            {
+                                Grid1[row, colNr] = System.Convert.ToDouble(Grid1[row, colNr]) / sumWeights;
+                            }
+                        }
+                        row = row + 1;
+                    }
+                }
+            }
+            catch
+            {
+                // Any conversion failure, such as a non-numeric cell, resets the column's weighted
+                // cells to "0" rather than leaving it half-rescaled.
+                fillZero(colNr);
+            }
+        }
+
+        private void fillZero(int colNr)
+        {
+            int iRow;
+            int nRows = Grid1.Rows.Count - 1;
+            for (iRow = 1; iRow <= nRows; iRow++)
+            {
+                if (!string.IsNullOrEmpty(System.Convert.ToString(Grid1[iRow, colNr] != null ? Grid1[iRow, colNr] : null)))
+                {
+                    if (string.IsNullOrEmpty(System.Convert.ToString(Grid1[iRow, colSorting] != null ? Grid1[iRow, colSorting] : null)))
+                    {
+                        Grid1[iRow, colNr] = "0";
+                    }
+                }
+            }
+        }
+
+        public void RescaleAIC()
+        {
+
+            // Mode 1 only shifts the raw criteria, and modes 2 and 3 turn them into weights. Any
+            // other value leaves the columns untouched. Columns 7, 8 and 9 hold the criteria that
+            // are rescaled.
+            if (X.GArr.new_group_Multiple == 1)
+            {
+                RescaleRawAIC(7); //AIC
+                RescaleRawAIC(9); //BIC
+                RescaleRawAIC(8); //SBC
+            }
+            else if (X.GArr.new_group_Multiple == 3 ||
+                      X.GArr.new_group_Multiple == 2)
+            {
+                dRescale(7); //AIC
+                dRescale(8); //SBC
+                dRescale(9); //BIC
+            }
+        }
+
+        private void HighlightBestRowAICs()
+        {
+            // A grid with only the header row has no models to highlight.
+            if (Grid1.Rows.Count < 2) { }
+            else
+            {
+                var unSer = new UnSer();
+                HighlightBestRawAIC();
+                HighlightBestInColumnAIC(5, true, false);  // weighted AIC
+                HighlightBestInColumnAIC(3, true, false);  // AIC
+                HighlightBestInColumnAIC(4, false, false); // weighted BIC
+                HighlightBestInColumnAIC(11, false, false); // weighted SBC
+                HighlightBestInColumnAIC(6, true, false);  // BIC
+                HighlightBestInColumnAIC(10, true, false); // SBC
+                unSer.Dispose();
+            }
+        }
+
+        public void HighlightBestRawAIC()
+        {
+            var unSer = new UnSer();
+            short oldMultMethod = X.GArr.new_group_Multiple;
+            // The mode is forced to 0 while the raw columns are highlighted and restored
+            // afterwards, so other code reading it during highlighting sees 0.
+            X.GArr.new_group_Multiple = 0;
+            HighlightBestInColumnAIC(8, true, true); //BayesianSBC
+            HighlightBestInColumnAIC(7, true, true); // AIC
+            HighlightBestInColumnAIC(9, true, true); //BayesianBIC
+            X.GArr.new_group_Multiple = oldMultMethod;
+            unSer.Dispose();
+        }
+    }
+}

@@ -1,0 +1,16 @@
+using System.Runtime.ExceptionServices;
+using Microsoft.Win32;
+using Microsoft.VisualC;
+using Microsoft.VisualBasic;
+using Microsoft.CSharp;
+using System.Windows.Forms;
+
+namespace cliext {
+    /// <summary>
+    /// Tag type with no members; an instance only conveys its type.
+    /// </summary>
+    internal class BidirectionalIteratorTag {
+        public BidirectionalIteratorTag() {
+        }
+    }
+}

@@ -1,0 +1,19 @@
+using System.Runtime.ExceptionServices;
+using Microsoft.Win32;
+using Microsoft.VisualC;
+using Microsoft.VisualBasic;
+using Microsoft.CSharp;
+using System.Windows.Forms;
+
+namespace cliext {
+    /// <summary>
+    /// Carries no state; the copy constructor accepts a source but copies nothing.
+    /// </summary>
+    internal class _Int_iterator_tag {
+        public _Int_iterator_tag(_Int_iterator_tag right) {
+        }
+
+        public _Int_iterator_tag() {
+        }
+    }
+}
