@@ -27,7 +27,7 @@ namespace ClassLibrary1
 		/// Static initializers run in textual order, so this path must stay above Config. Otherwise
 		/// GetConfiguration would read a null path.
 		/// </summary>
-		private static string ConfigFilePath = ZenraraHelpers.GetConfigFilesFolder() + "ClassLibrary.ZenraraConfig2";
+		private static string ConfigFilePath = Su.GetConfigFilesFolder() + "ClassLibrary.ZenraraConfig2";
 
 		public static CConfig Config = GetConfiguration();
 
@@ -175,7 +175,7 @@ namespace ClassLibrary1
 			}
 			catch (Exception ex)
 			{
-				ZenraraHelpers.StdMsgBox("A configuration file cannot be written. See the log file for more information about this error.");
+				Su.StdMsgBox("A configuration file cannot be written. See the log file for more information about this error.");
 				Trace.WriteLine("A configuration file cannot be written.");
 				Trace.WriteLine("Configuration file name: " + ConfigFilePath);
 				Trace.WriteLine(ex.ToString());

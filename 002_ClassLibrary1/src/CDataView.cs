@@ -268,7 +268,7 @@ namespace ClassLibrary1
 		}
 
 		public  string MyFileName() {
-			return ZenraraHelpers.GetDataViewFileName(FileName, ZenraraHelpers.RemoveAnyTrailingDollars(TableName), ConnectionString);
+			return Su.GetDataViewFileName(FileName, Su.RemoveAnyTrailingDollars(TableName), ConnectionString);
 		}
 
 		public  string GetFrequencyVariableName() {
@@ -509,7 +509,7 @@ namespace ClassLibrary1
 			} catch (FileNotFoundException) {
 				return null;
 			} catch (UnauthorizedAccessException e) {
-				throw new System.Exception(Translator.XrMacro("12012_The file %1 could not be accessed. (Zenrara must have write access to this file.)", fileName), e);
+				throw new System.Exception(Rr.XrMacro("12012_The file %1 could not be accessed. (Zenrara must have write access to this file.)", fileName), e);
 			} catch (System.Exception g) {
 				GEHandlerModule.GEHandler(g);
 			}
@@ -524,7 +524,7 @@ namespace ClassLibrary1
 					try {
 						File.WriteAllText(tempFileName, newText1);
 					} catch (System.Exception e) {
-						ZenraraHelpers.ErrorMsgBox(Translator.XrMacro("11366_An error occurred while attempting to write to the file, '%1'.", tempFileName)+"\r\n\r\n"+e.Message);
+						Su.ErrorMsgBox(Rr.XrMacro("11366_An error occurred while attempting to write to the file, '%1'.", tempFileName)+"\r\n\r\n"+e.Message);
 						return DoDeserialize;
 					}
 					var RetCDataView = default(CDataView);
@@ -535,7 +535,7 @@ namespace ClassLibrary1
 					return DoDeserializeSub(fileName);
 				}
 			} catch (System.Exception n) {
-				ZenraraHelpers.ErrorMsgBox(Translator.XrMacro("414_An error occurred while attempting to read the file, %1.", fileName)+"\r\n\r\n"+n.Message);
+				Su.ErrorMsgBox(Rr.XrMacro("414_An error occurred while attempting to read the file, %1.", fileName)+"\r\n\r\n"+n.Message);
 				return DoDeserialize;
 			}
 		}
@@ -548,7 +548,7 @@ namespace ClassLibrary1
 			} catch (FileNotFoundException) {
 				return null;
 			} catch (UnauthorizedAccessException e) {
-				throw new System.Exception(Translator.XrMacro("12012_The file %1 could not be accessed. (Zenrara must have write access to this file.)", fileName), e);
+				throw new System.Exception(Rr.XrMacro("12012_The file %1 could not be accessed. (Zenrara must have write access to this file.)", fileName), e);
 			} catch (System.Exception g) {
 				GEHandlerModule.GEHandler(g);
 			}
@@ -558,7 +558,7 @@ namespace ClassLibrary1
 				DoDeserializeSub = ((CDataView)(withBlock.Deserialize(m_fileStream)));
 				DoDeserializeSub.rawDataDirectory = "";
 			} catch (System.Exception e) {
-				throw new System.Exception(Translator.XrMacro("12013_The file, %1, which contains information about how to recode the observed variables, could not be read. Perhaps it was created by an earlier version of Zenrara, or perhaps it is damaged.", fileName), e);
+				throw new System.Exception(Rr.XrMacro("12013_The file, %1, which contains information about how to recode the observed variables, could not be read. Perhaps it was created by an earlier version of Zenrara, or perhaps it is damaged.", fileName), e);
 			} finally {
 				m_fileStream.Close();
 			}

@@ -14,7 +14,7 @@ namespace ClassLibrary1
         /// </summary>
         public static string GetValue()
         {
-            ZenraraHelpers.ClearAppDataOneTime();
+            Su.ClearAppDataOneTime();
 
             candidate = CConfig.Config.PDViewerPath;
             LogWriter.WriteLog(@"candidate1 = " + candidate);

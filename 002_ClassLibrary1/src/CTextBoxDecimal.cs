@@ -277,19 +277,19 @@ namespace ClassLibrary1
                 // message that names only the limits that apply.
                 if (upperBound == Convert.ToDouble(Decimal.MaxValue) && lowerBound == Convert.ToDouble(Decimal.MinValue))
                 {
-                    theErrorProvider.SetError(ctrl, Translator.XrMacro2("12014_Please enter a decimal number.", lowerBound.ToString(), upperBound.ToString())); // please enter a decimal number
+                    theErrorProvider.SetError(ctrl, Rr.XrMacro2("12014_Please enter a decimal number.", lowerBound.ToString(), upperBound.ToString())); // please enter a decimal number
                 }
                 else if (upperBound == Convert.ToDouble(Decimal.MaxValue) && lowerBound != Convert.ToDouble(Decimal.MinValue))
                 {
-                    theErrorProvider.SetError(ctrl, Translator.XrMacro("11855_Please enter a value of %1 or more.", lowerBound.ToString())); // please enter a decimal number >= user's number
+                    theErrorProvider.SetError(ctrl, Rr.XrMacro("11855_Please enter a value of %1 or more.", lowerBound.ToString())); // please enter a decimal number >= user's number
                 }
                 else if (upperBound != Convert.ToDouble(Decimal.MaxValue) && lowerBound == Convert.ToDouble(Decimal.MinValue))
                 {
-                    theErrorProvider.SetError(ctrl, Translator.XrMacro("12015_Please enter a value of %1 or less.", upperBound.ToString())); // please enter a decimal that is <= user's number
+                    theErrorProvider.SetError(ctrl, Rr.XrMacro("12015_Please enter a value of %1 or less.", upperBound.ToString())); // please enter a decimal that is <= user's number
                 }
                 else
                 {
-                    theErrorProvider.SetError(ctrl, Translator.XrMacro2("11856_Please enter a decimal number between %1 and %2.", lowerBound.ToString(), upperBound.ToString())); // please enter a decimal number between the two bounds
+                    theErrorProvider.SetError(ctrl, Rr.XrMacro2("11856_Please enter a decimal number between %1 and %2.", lowerBound.ToString(), upperBound.ToString())); // please enter a decimal number between the two bounds
                 }
             }
             else

@@ -221,7 +221,7 @@ namespace ClassLibrary1
 										string helpSubFile = GetHelpSubFile(theToolStrip, prefix);
 										if (!string.IsNullOrEmpty(helpSubFile))
 										{
-											ZenraraHelpers.ShowHelpByFileName(helpSubFile);
+											Su.ShowHelpByFileName(helpSubFile);
 											BringContainingFormToFront(theToolStrip);
 											e.Handled = true;
 											break;
@@ -272,7 +272,7 @@ namespace ClassLibrary1
 						}
 					}
 				}
-				ZenraraHelpers.ShowHelpByFileName(GetHelpSubFile(GetContainingForm(parentControl), prefix));
+				Su.ShowHelpByFileName(GetHelpSubFile(GetContainingForm(parentControl), prefix));
 				BringContainingFormToFront(parentControl);
 				e.Handled = true;
 			}
@@ -280,7 +280,7 @@ namespace ClassLibrary1
 
 		private static void FindControlUnderMousePointer(Control parentControl, string prefix, KeyEventArgs e)
 		{
-			MyControlCollection controlsOnControl = ZenraraHelpers.GetControlsOnControl(parentControl);
+			MyControlCollection controlsOnControl = Su.GetControlsOnControl(parentControl);
 			checked
 			{
 				Point cursorPosition = Cursor.Position;
@@ -308,7 +308,7 @@ namespace ClassLibrary1
 								string helpSubFile = GetHelpSubFile(control, prefix);
 								if (!string.IsNullOrEmpty(helpSubFile))
 								{
-									ZenraraHelpers.ShowHelpByFileName(helpSubFile);
+									Su.ShowHelpByFileName(helpSubFile);
 									e.Handled = true;
 									break;
 								}
@@ -328,7 +328,7 @@ namespace ClassLibrary1
 				// click, not the F1 key.
 				if (Control.MouseButtons == MouseButtons.Left)
 				{
-					ZenraraHelpers.ShowHelpByFileName(GetHelpSubFile(control, helpPrefix));
+					Su.ShowHelpByFileName(GetHelpSubFile(control, helpPrefix));
 					hlpevent.Handled = true;
 				}
 				BringContainingFormToFront(control);
@@ -360,7 +360,7 @@ namespace ClassLibrary1
 
 		public static void AddHelpRequestedHandlers(Form theForm, HelpEventHandler HandleHelpRequested)
 		{
-			foreach (Control control in ZenraraHelpers.GetControlsOnControl(theForm))
+			foreach (Control control in Su.GetControlsOnControl(theForm))
 			{
 				bool flag = false;
 				if (control.Tag != null && Convert.ToString(control.Tag).StartsWith("see-"))
@@ -380,7 +380,7 @@ namespace ClassLibrary1
 
 		public static void ShowByControl(Control aControl, string prefix)
 		{
-			ZenraraHelpers.ShowHelpByFileName(GetHelpSubFile(aControl, prefix));
+			Su.ShowHelpByFileName(GetHelpSubFile(aControl, prefix));
 			BringContainingFormToFront(aControl);
 		}
 
@@ -441,7 +441,7 @@ namespace ClassLibrary1
 
 		public static void ShowContents(Control parentControl)
 		{
-			ZenraraHelpers.ShowHelpByFileName("index.html");
+			Su.ShowHelpByFileName("index.html");
 		}
 	}
 	[EditorBrowsable(EditorBrowsableState.Advanced)]
@@ -636,9 +636,8 @@ namespace ClassLibrary1
 
 		public static int IFaceToClassifyNonNumericStringW(string x, int K)
 		{
-			// The native routine receives a pointer to the first byte of a null-terminated UTF-16
-			// buffer. The appended "\0" supplies that terminator.
-			return ClassifyNonNumericStringW(ref Encoding.Unicode.GetBytes(x + "\0")[0], K);
+			// A number still being typed (a sign, a point, an exponent without digits) gives 26; other text 5.
+			return System.Text.RegularExpressions.Regex.IsMatch(x, @"^\s*[-+]?(\.?|\d+\.?\d*([eE][-+]?)?|\.\d+([eE][-+]?)?)\s*$") ? 26 : 5;
 		}
 	}
 
@@ -688,7 +687,7 @@ namespace ClassLibrary1
 				return;
 			}
 			BeenHere = true;
-			string text = ZenraraHelpers.GetAppDataPath() + "technical.txt";
+			string text = Su.GetAppDataPath() + "technical.txt";
 			if (File.Exists(text))
 			{
 				using (StreamReader streamReader = new StreamReader(text, System.Text.Encoding.Default, true))
@@ -864,8 +863,11 @@ namespace ClassLibrary1
 	[EditorBrowsable(EditorBrowsableState.Advanced)]
 	public static class ModBuildNumber
 	{
-		[DllImport("UnmanagedProject.dll", CharSet = CharSet.Unicode)]
-		public static extern int GetCurrentVersionU();
+		// The version as major*100 + minor*10 + revision, from the build number in the source.
+		public static int GetCurrentVersionU()
+		{
+			return GetBuildNumberInSource() / 1000;
+		}
 
 		public static int GetBuildNumberInSource()
 		{

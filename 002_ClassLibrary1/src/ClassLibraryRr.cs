@@ -10,7 +10,8 @@ using System.Xml;
 namespace ClassLibrary1
 {
 
-public class Translator
+[Microsoft.VisualBasic.CompilerServices.StandardModule]
+public static class Rr
 {
     private const int LOCALE_SLANGUAGE = 2;
     private const int LOCALE_SENGLANGUAGE = 4097;
@@ -71,6 +72,8 @@ private static void ReadTerminologyDatabase(string LanguageElementName)
 {
     string translation;
     termDictionary = new StringDictionary();
+    // Without a terminology file every text falls back to the English inline in the source.
+    if (!System.IO.File.Exists(GetPaths.GetTerminologyFile())) return;
     XmlTextReader reader = new XmlTextReader(GetPaths.GetTerminologyFile());
     reader.XmlResolver = null;
     reader.WhitespaceHandling = WhitespaceHandling.Significant;
@@ -185,7 +188,7 @@ public static void Init(string ApplicationName)
     ReadDatabaseAsNeeded();
 }
 
-public void Init_forinstance(string ApplicationName)
+public static void Init_forinstance(string ApplicationName)
 {
     Init(ApplicationName);
 }
@@ -202,7 +205,7 @@ public static int ToolTipOffset()
 }
 
 
-private string Shorten_cstring(string x)
+private static string Shorten_cstring(string x)
 {
     // k is the 1-based position of the first NUL, or 0 if there is none. The text is cut before
     // it, so "Eng\0\0" gives "Eng" and a leading NUL gives "".
@@ -254,38 +257,38 @@ private static void CreateLanguageCollection()
 }
 
 
-public int NLanguages()
+public static int NLanguages()
 {
     return Languages.Count;
 }
 
-public string LangNameInEnglish(int LanguageNumber)
+public static string LangNameInEnglish(int LanguageNumber)
 {
     return Convert.ToString(Languages[LanguageNumber]);
 }
 
-public string LanguageName(int LanguageID)
+public static string LanguageName(int LanguageID)
 {
     var retVal = new System.Text.StringBuilder(100);
     GetLocaleInfo(LanguageID, LOCALE_SNATIVELANGNAME, retVal, 100);
     return Shorten_cstring(retVal.ToString());
 }
 
-public string LanguageNameInEnglish(int LanguageID)
+public static string LanguageNameInEnglish(int LanguageID)
 {
     var retVal = new System.Text.StringBuilder(100);
     GetLocaleInfo(LanguageID, LOCALE_SENGLANGUAGE, retVal, 100);
     return Shorten_cstring(retVal.ToString());
 }
 
-public string LanguageNameLocalized(int LanguageID)
+public static string LanguageNameLocalized(int LanguageID)
 {
     var retVal = new System.Text.StringBuilder(100);
     GetLocaleInfo(LanguageID, LOCALE_SLANGUAGE, retVal, 100);
     return Shorten_cstring(retVal.ToString());
 }
 
-public string LanguageNameForListbox(int LanguageID)
+public static string LanguageNameForListbox(int LanguageID)
 {
     // The low 8 bits of an LCID give the primary language; 17 (0x11) is Japanese. The Japanese
     // native name is shown only when the current culture is Japanese, and "Japanese" otherwise.
@@ -349,19 +352,19 @@ private static string Xxrr(string S)
 
 
 
-public string MacroIntInt(string S, int k1, int k2)
+public static string MacroIntInt(string S, int k1, int k2)
 {
-    return ZenraraHelpers.Macro2(S, k1.ToString(), k2.ToString());
+    return Su.Macro2(S, k1.ToString(), k2.ToString());
 }
 
-public string MacroInt(string S, int k1)
+public static string MacroInt(string S, int k1)
 {
-    return ZenraraHelpers.Macro(S, k1.ToString());
+    return Su.Macro(S, k1.ToString());
 }
 
-public string MacroDouble(string S, double x1)
+public static string MacroDouble(string S, double x1)
 {
-    return ZenraraHelpers.Macro(S, x1.ToString(".000"));
+    return Su.Macro(S, x1.ToString(".000"));
 }
 
 
@@ -416,7 +419,7 @@ public static string ProportionalToFixed(string SystemFontName)
 // Localized controls and their text
 // Once performed, not safe to perform again,
 // because controls could have a font size that would shrink each time and lose its text.
-public void LocalizeControlsOnFormTight(Form F)
+public static void LocalizeControlsOnFormTight(Form F)
 {
     LocalizeControlsOnForm0(F, 8.0f);
 }
@@ -461,15 +464,15 @@ private static void LocalizeControlsOnForm0(Form F, float JapanFontSize)
     int FHeight = F.Height;
 
     if (needToResizeTextFontSize) {
-        F.Font = new Font(DefaultFontName, JapanFontSize, ZenraraHelpers.GetFontStyle(F.Font.Bold, F.Font.Italic, false, false), F.Font.Unit, SHIFTJIS_CHARSET);
+        F.Font = new Font(DefaultFontName, JapanFontSize, Su.GetFontStyle(F.Font.Bold, F.Font.Italic, false, false), F.Font.Unit, SHIFTJIS_CHARSET);
     }
     else {
-        F.Font = new Font(DefaultFontName, F.Font.Size, ZenraraHelpers.GetFontStyle(F.Font.Bold, F.Font.Italic, false, false), F.Font.Unit, ANSI_CHARSET);
+        F.Font = new Font(DefaultFontName, F.Font.Size, Su.GetFontStyle(F.Font.Bold, F.Font.Italic, false, false), F.Font.Unit, ANSI_CHARSET);
     }
 
     F.Height = FHeight;
 
-    MyControlCollection controlsOnForm = ZenraraHelpers.GetControlsOnControl(F);
+    MyControlCollection controlsOnForm = Su.GetControlsOnControl(F);
     foreach (Control C in controlsOnForm) {
 
             string ctrlTypename = Information.TypeName(C);
@@ -568,7 +571,7 @@ private static string RemoveSpecialCharactersFromTitle(string title)
 {
     // "(&X)" accelerator groups go first, then any other "&", then "...". "&Save (&S)..." becomes
     // "Save ".
-    return ZenraraHelpers.Replace_every_string(ZenraraHelpers.Replace_every_string(System.Text.RegularExpressions.Regex.Replace(title, "\\(&.\\)", ""), "&", ""), "...", "");
+    return Su.Replace_every_string(Su.Replace_every_string(System.Text.RegularExpressions.Regex.Replace(title, "\\(&.\\)", ""), "&", ""), "...", "");
 }
 
 
@@ -980,7 +983,12 @@ public static string Translate(string S)
     return Xxrr(S);
 }
 
-public string Xr_forinstance(string S)
+public static string Xr(string S)
+{
+    return Translate(S);
+}
+
+public static string Xr_forinstance(string S)
 {
     return Translate(S);
 }
@@ -990,12 +998,12 @@ public string Xr_forinstance(string S)
 
 public static DialogResult XrWinformsMessageBox(string Prompt, MessageBoxButtons theButtons)
 {
-    return ZenraraHelpers.WinformsMessageBox(Translate(Prompt), theButtons, MessageBoxIcon.None);
+    return Su.WinformsMessageBox(Translate(Prompt), theButtons, MessageBoxIcon.None);
 }
 
 public static DialogResult XrWinformsMessageBox(string Prompt)
 {
-    return ZenraraHelpers.WinformsStandardMessageBox(Translate(Prompt));
+    return Su.WinformsStandardMessageBox(Translate(Prompt));
 }
 
 
@@ -1015,40 +1023,70 @@ public static MsgBoxResult ShowTranslatedVbMsgBox(string Prompt)
     return ShowTranslatedVbMsgBox(Prompt, MsgBoxStyle.OkOnly);
 }
 
+public static MsgBoxResult XrMsgBox(string Prompt, MsgBoxStyle Buttons)
+{
+    return ShowTranslatedVbMsgBox(Prompt, Buttons);
+}
+
+public static MsgBoxResult XrMsgBox(string Prompt)
+{
+    return ShowTranslatedVbMsgBox(Prompt);
+}
+
+// Settings of the specification-search window.
+public static readonly CRegSettings RegSettings = new CRegSettings();
+
+// The colour that marks highlighted objects, kept as text ("R,G,B").
+public static string MagicColor = "255,0,0";
+
+public static Color MagicColor_STR_TO_COL(string S)
+{
+    string[] rgb = (S ?? "").Split(',');
+    int r, g, b;
+    if (rgb.Length == 3 && int.TryParse(rgb[0], out r) && int.TryParse(rgb[1], out g) && int.TryParse(rgb[2], out b))
+        return Color.FromArgb(r, g, b);
+    return Color.Red;
+}
+
+public static string COLOR_TO_B(Color C)
+{
+    return C.R + "," + C.G + "," + C.B;
+}
+
 public static string XrMacro(string Message, string arg)
 {
-    return ZenraraHelpers.Macro(Translate(Message), arg);
+    return Su.Macro(Translate(Message), arg);
 }
 
 public static string XrMacro(string Message, int arg)
 {
-    return ZenraraHelpers.Macro(Translate(Message), arg.ToString());
+    return Su.Macro(Translate(Message), arg.ToString());
 }
 
 public static string XrMacro2(string Message, string arg1, string arg2)
 {
-    return ZenraraHelpers.Macro2(Translate(Message), arg1, arg2);
+    return Su.Macro2(Translate(Message), arg1, arg2);
 }
 
 public static string XrMacro2(string Message, int arg1, int arg2)
 {
-    return ZenraraHelpers.Macro2(Translate(Message), arg1.ToString(), arg2.ToString());
+    return Su.Macro2(Translate(Message), arg1.ToString(), arg2.ToString());
 }
 
 public static string XrMacro3(string Message, string arg1, string arg2, string arg3)
 {
-    return ZenraraHelpers.Macro3(Translate(Message), arg1, arg2, arg3);
+    return Su.Macro3(Translate(Message), arg1, arg2, arg3);
 }
 
 public static string XrMacro4(string Message, string arg1, string arg2, string arg3, string arg4)
 {
-    return ZenraraHelpers.Macro4(Translate(Message), arg1, arg2, arg3, arg4);
+    return Su.Macro4(Translate(Message), arg1, arg2, arg3, arg4);
 }
 
 
-public void ReportError(string Msg, string EDescription)
+public static void ReportError(string Msg, string EDescription)
 {
-    ZenraraHelpers.WinformsErrorMessageBox(Msg + "\r\n\r\n" + EDescription);
+    Su.WinformsErrorMessageBox(Msg + "\r\n\r\n" + EDescription);
 }
 
 

@@ -13,7 +13,7 @@ namespace ClassLibrary1;
 /// never shown.
 /// </summary>
 [EditorBrowsable(EditorBrowsableState.Advanced)]
-public class Formclass_frmAbout : Form, Translator.IZenraraForm
+public class Formclass_frmAbout : Form, Rr.IZenraraForm
 {
 	private IContainer components;
 	public ToolTip ToolTip1;
@@ -173,7 +173,7 @@ public class Formclass_frmAbout : Form, Translator.IZenraraForm
 				ModBuildNumber.GetFullVersionForDisplay();
 
 			AboutLabel.Text +=
-				" (" + Translator.Translate("341_Build") + " " +
+				" (" + Rr.Translate("341_Build") + " " +
 				ModBuildNumber.GetBuildNumberInSource().ToString() + ")";
 
 			string copyright =
@@ -192,7 +192,7 @@ public class Formclass_frmAbout : Form, Translator.IZenraraForm
 			// The runtime version is read from the current process at display time.
 			AboutLabel.Text +=
 				"\r\n\r\n" +
-				Translator.XrMacro("11854_.NET CLR Version %1", Convert.ToString(Environment.Version.ToString()));
+				Rr.XrMacro("11854_.NET CLR Version %1", Convert.ToString(Environment.Version.ToString()));
 
 			AboutLabel.Text += "\r\n";
 			AboutLabel.Text += "\r\n" + "Zenrara Development Corporation";
@@ -202,7 +202,7 @@ public class Formclass_frmAbout : Form, Translator.IZenraraForm
 
 			// This runs after the text is assembled, so localization sees the final control
 			// contents.
-			Translator.LocalizeControls(this);
+			Rr.LocalizeControls(this);
 
 			// Load fires once per window handle, and Hide keeps that handle, so these handlers are
 			// added once per instance.

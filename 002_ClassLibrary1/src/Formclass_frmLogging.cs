@@ -110,7 +110,7 @@ namespace ClassLibrary1
             // this opens a small window that collect Logging.
 
             List1.BackColor = Color.Red;
-            ZenraraHelpers.Really_bring_to_top(this, true);
+            Su.Really_bring_to_top(this, true);
         }
 
         public bool Logging()
@@ -129,7 +129,7 @@ namespace ClassLibrary1
             {
                 // The file is checked once per form and the result reused, so creating the file
                 // later has no effect on an existing form.
-                Logging_PreviousResult = ZenraraHelpers.File_exists(@"C:\ZZDebuggingZenrara\3.14159");
+                Logging_PreviousResult = Su.File_exists(@"C:\ZZDebuggingZenrara\3.14159");
             }
             Logging_BeenHere = true;
             if (Logging_PreviousResult && !Visible)

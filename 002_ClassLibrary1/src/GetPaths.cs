@@ -27,7 +27,7 @@ using System.ComponentModel;
                 {
                     string name = Assembly.GetExecutingAssembly().Location;
                     Trace.WriteLine("Executing assembly: " + name);
-                    localPgmPath = ZenraraHelpers.Append_separator(Path.GetDirectoryName(name));
+                    localPgmPath = Su.Append_separator(Path.GetDirectoryName(name));
                 }
                 return localPgmPath;
             }
@@ -45,11 +45,11 @@ using System.ComponentModel;
             {
                 if (MRegional.CurrentCultureIsJapanese())
                 {
-                    return ZenraraHelpers.GetAppDataPath() + @"Examples\Japanese\";
+                    return Su.GetAppDataPath() + @"Examples\Japanese\";
                 }
                 else
                 {
-                    return ZenraraHelpers.GetAppDataPath() + @"Examples\English\";
+                    return Su.GetAppDataPath() + @"Examples\English\";
                 }
             }
 
@@ -57,11 +57,11 @@ using System.ComponentModel;
             {
                 if (MRegional.CurrentCultureIsJapanese())
                 {
-                    return ZenraraHelpers.GetAppDataPath() + @"Tutorial\Japanese\";
+                    return Su.GetAppDataPath() + @"Tutorial\Japanese\";
                 }
                 else
                 {
-                    return ZenraraHelpers.GetAppDataPath() + @"Tutorial\English\";
+                    return Su.GetAppDataPath() + @"Tutorial\English\";
                 }
             }
 
@@ -69,11 +69,11 @@ using System.ComponentModel;
             {
                 if (MRegional.CurrentCultureIsJapanese())
                 {
-                    return ZenraraHelpers.GetAppDataPath() + @"Templates\Japanese\";
+                    return Su.GetAppDataPath() + @"Templates\Japanese\";
                 }
                 else
                 {
-                    return ZenraraHelpers.GetAppDataPath() + @"Templates\English\";
+                    return Su.GetAppDataPath() + @"Templates\English\";
                 }
             }
 
@@ -85,7 +85,7 @@ using System.ComponentModel;
             {
                 try
                 {
-                    return ZenraraHelpers.GetAppDataPath() + @"Logs\";
+                    return Su.GetAppDataPath() + @"Logs\";
                 }
                 catch (Exception)
                 {
@@ -100,8 +100,8 @@ using System.ComponentModel;
             {
                 try
                 {
-                    string result = ZenraraHelpers.GetAppDataPath() + @"Plugins\";
-                    ZenraraHelpers.MakeDirectory(result);
+                    string result = Su.GetAppDataPath() + @"Plugins\";
+                    Su.MakeDirectory(result);
                     return result;
                 }
                 catch (Exception)
@@ -112,10 +112,10 @@ using System.ComponentModel;
 
             public static string StandardPluginsPath()
             {
-                ZenraraHelpers.OnDevelopmentMachine();
+                Su.OnDevelopmentMachine();
                 // This folder sits beside the program rather than under the app-data folder.
                 string result = GetClientPath() + @"StandardPlugins\";
-                ZenraraHelpers.MakeDirectory(result);
+                Su.MakeDirectory(result);
                 return result;
             }
 
@@ -132,7 +132,7 @@ using System.ComponentModel;
             public static string GetTerminologyFile()
             {
                 // On the development machine a fixed file outside the install folder is read.
-                if (ZenraraHelpers.OnDevelopmentMachine())
+                if (Su.OnDevelopmentMachine())
                 {
                     return @"C:\a\ZenraraDistrib\terminology\terminology.xml";
                 }
@@ -144,7 +144,7 @@ using System.ComponentModel;
 
             public static string GetTerminologyTextFile()
             {
-                if (ZenraraHelpers.OnDevelopmentMachine())
+                if (Su.OnDevelopmentMachine())
                 {
                     return @"C:\a\ZenraraDistrib\terminology\terminology.txt";
                 }
@@ -175,8 +175,8 @@ using System.ComponentModel;
             {
                 if (string.IsNullOrEmpty(ZenraraTemp_mZenraraTempPath))
                 {
-                    ZenraraTemp_mZenraraTempPath = ZenraraHelpers.Append_separator(Path.GetTempPath()) + @"ZenraraTemp\" + InstanceID;
-                    ZenraraHelpers.MakeDirectory(ZenraraTemp_mZenraraTempPath);
+                    ZenraraTemp_mZenraraTempPath = Su.Append_separator(Path.GetTempPath()) + @"ZenraraTemp\" + InstanceID;
+                    Su.MakeDirectory(ZenraraTemp_mZenraraTempPath);
                     ZenraraTemp_mZenraraTempPath += @"\";
                 }
                 return ZenraraTemp_mZenraraTempPath;
@@ -191,8 +191,8 @@ using System.ComponentModel;
             {
                 if (string.IsNullOrEmpty(ZenraraGlobalTemp_mZenraraTempPath))
                 {
-                    ZenraraGlobalTemp_mZenraraTempPath = ZenraraHelpers.Append_separator(Path.GetTempPath()) + @"ZenraraTemp";
-                    ZenraraHelpers.MakeDirectory(ZenraraGlobalTemp_mZenraraTempPath);
+                    ZenraraGlobalTemp_mZenraraTempPath = Su.Append_separator(Path.GetTempPath()) + @"ZenraraTemp";
+                    Su.MakeDirectory(ZenraraGlobalTemp_mZenraraTempPath);
                     ZenraraGlobalTemp_mZenraraTempPath += @"\";
                 }
                 return ZenraraGlobalTemp_mZenraraTempPath;

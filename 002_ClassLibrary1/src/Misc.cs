@@ -16,7 +16,7 @@ namespace ClassLibrary1
     #endregion Partial Public Class CMFormLoadedInfo
 
     #region Friend Class Formclass_frmCopyrights
-    internal class Formclass_frmCopyrights : System.Windows.Forms.Form, Translator.IZenraraForm
+    internal class Formclass_frmCopyrights : System.Windows.Forms.Form, Rr.IZenraraForm
     {
 
         #region Component Designer generated code
@@ -144,12 +144,12 @@ namespace ClassLibrary1
                 string Txt = "";
                 string s = null;
                 string CRLF = Environment.NewLine + Environment.NewLine;
-                s = Translator.Translate("340_Portions copyright %1 %2"); //  Do not change this literal
-                Txt += ZenraraHelpers.Macro2(s, "1999", "xxxxxxxxxxx.");
+                s = Rr.Translate("340_Portions copyright %1 %2"); //  Do not change this literal
+                Txt += Su.Macro2(s, "1999", "xxxxxxxxxxx.");
                 Txt += CRLF;
-                Txt += ZenraraHelpers.Macro2(s, "1999", "xxxxxxxxxxx");
+                Txt += Su.Macro2(s, "1999", "xxxxxxxxxxx");
                 Txt += CRLF;
-                Txt += ZenraraHelpers.Macro2(s, "1999", "xxxxxxxxxxx");
+                Txt += Su.Macro2(s, "1999", "xxxxxxxxxxx");
                 Text1.Text = Txt;
 
                 Text1.ReadOnly = true;
@@ -157,7 +157,7 @@ namespace ClassLibrary1
                 Text1.SelectionLength = 0;
                 HCenterControl(Text1);
                 HCenterControl(cmdClose);
-                Translator.LocalizeControls(this);
+                Rr.LocalizeControls(this);
                 HelpHelper.AddHelpRequestedHandlers(this, HandleHelpRequested);
             }
             catch (Exception e)
@@ -175,14 +175,14 @@ namespace ClassLibrary1
             C.Left = (C.Parent.ClientRectangle.Width - C.Width) / 2;
         }
 
-    #region Implementation of Translator.IZenraraForm
+    #region Implementation of Rr.IZenraraForm
 
     public ToolTip GetTooltipProvider()
     {
         return ToolTip1;
     }
 
-    #endregion Implementation of Translator.IZenraraForm
+    #endregion Implementation of Rr.IZenraraForm
     #endregion Functions
 
     #region help

@@ -12,7 +12,8 @@ using System.Windows.Forms;
 namespace ClassLibrary1;
 
 [EditorBrowsable(EditorBrowsableState.Advanced)]
-public class ZenraraHelpers
+[Microsoft.VisualBasic.CompilerServices.StandardModule]
+public static class Su
 {
     public const byte ANSI_CHARSET = 0;
     public const byte SYMBOL_CHARSET = 2;
@@ -265,10 +266,10 @@ public class ZenraraHelpers
         /// The untranslated message is expected to start with "NNNNN_"; its number becomes Id and
         /// the translation becomes the exception message.
         /// </summary>
-        public ExceptionOldVB(string source, string untranslatedMessage) : base(Translator.Translate(untranslatedMessage)) 
+        public ExceptionOldVB(string source, string untranslatedMessage) : base(Rr.Translate(untranslatedMessage)) 
         {
             //assume untranslated message and so begins with "NNNNN_"
-            Id = Translator.StringNumberFromSource(untranslatedMessage).ToString();
+            Id = Rr.StringNumberFromSource(untranslatedMessage).ToString();
             Src = source;
         }
 
@@ -525,7 +526,7 @@ public class ZenraraHelpers
             }
             else 
             {
-                WinformsErrorMessageBox(Translator.XrMacro("195_An error occurred while attempting to execute the program, %1.", PgmName));
+                WinformsErrorMessageBox(Rr.XrMacro("195_An error occurred while attempting to execute the program, %1.", PgmName));
             }
         }
     }
@@ -604,7 +605,7 @@ public class ZenraraHelpers
 
     public static string GroupNumberTextNonUnique(int GroupNumber) 
     {
-        return Translator.XrMacro("123_Group number %1", Convert.ToString(GroupNumber.ToString()).Trim(' '));
+        return Rr.XrMacro("123_Group number %1", Convert.ToString(GroupNumber.ToString()).Trim(' '));
     }
 
 
@@ -813,13 +814,13 @@ public class ZenraraHelpers
   /// <returns></returns>
   public static string Append_separator(string s) 
   {
-    if (s.EndsWith("\\")) 
+    if (s.EndsWith("\\") || s.EndsWith("/")) 
     {
       return s;
     }
     else 
     {
-      return s + "\\";
+      return s + System.IO.Path.DirectorySeparatorChar;
     }
   }
 
@@ -927,7 +928,7 @@ public class ZenraraHelpers
         {
             // The folder is keyed by major version, so each major version gets separate per-user
             // data. Any failure, including from MakeDirectory, returns "".
-            string result = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) + "\\ZenraraDevelopment\\Zenrara\\" + ModBuildNumber.GetMajorVersion().ToString() + "\\";
+            string result = Append_separator(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "ZenraraDevelopment", "Zenrara", ModBuildNumber.GetMajorVersion().ToString()));
             MakeDirectory(result);
             return result;
         }
@@ -1140,7 +1141,8 @@ public class ZenraraHelpers
         Trace.WriteLine("[" + x + "]");
         // Runs setx hidden and does not wait for it, so the variable may not be written yet when
         // this method returns.
-        Interaction.Shell(x, AppWinStyle.Hide);
+        // setx exists only on Windows; elsewhere the user variable is left alone.
+        if (Environment.OSVersion.Platform == PlatformID.Win32NT) Interaction.Shell(x, AppWinStyle.Hide);
     }
 
     private static bool AreUserEnvironmentVariablesChanged() 
@@ -1619,7 +1621,7 @@ public class ZenraraHelpers
 
     public static string GetMessageYouMayNeedToInstall() 
     {
-        return Translator.XrMacro("12141_You may need to install the Microsoft 2016 Office System Driver, which can be downloaded from %1.", "https://www.microsoft.com/en-us/download/details.aspx?id=54920");
+        return Rr.XrMacro("12141_You may need to install the Microsoft 2016 Office System Driver, which can be downloaded from %1.", "https://www.microsoft.com/en-us/download/details.aspx?id=54920");
     }
 
     public static void ShowMessageYouMayNeedToInstall(string PreMessage) 
@@ -1642,7 +1644,7 @@ public class ZenraraHelpers
             }
             catch (Exception ex) 
             {
-                ZenraraHelpers.WinformsErrorMessageBox(Translator.XrMacro("11292_An error occurred while trying to save the file %1.", FullFileName));
+                Su.WinformsErrorMessageBox(Rr.XrMacro("11292_An error occurred while trying to save the file %1.", FullFileName));
                 return;
             }
             finally 
@@ -1714,7 +1716,7 @@ public class ZenraraHelpers
             }
             catch (Exception ex) 
             {
-                WinformsErrorMessageBox(Translator.XrMacro("173_An error occurred while trying to read the file, '%1'.", FullFileName));
+                WinformsErrorMessageBox(Rr.XrMacro("173_An error occurred while trying to read the file, '%1'.", FullFileName));
                 return "";
             }
             finally 
@@ -1725,7 +1727,7 @@ public class ZenraraHelpers
         }
         catch (Exception ex) 
         {
-            WinformsErrorMessageBox(Translator.XrMacro("173_An error occurred while trying to read the file, '%1'.", FullFileName));
+            WinformsErrorMessageBox(Rr.XrMacro("173_An error occurred while trying to read the file, '%1'.", FullFileName));
             return "";
         }
     }
