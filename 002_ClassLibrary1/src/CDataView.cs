@@ -519,7 +519,7 @@ namespace ClassLibrary1
 					string dir = Path.GetDirectoryName(fileName);
 					string tempFileName = "Serialized-"+Guid.NewGuid().ToString()+".xml";
 					if (!string.IsNullOrEmpty(dir)) {
-						tempFileName = dir+"\\"+tempFileName;
+						tempFileName = Path.Combine(dir, tempFileName);
 					}
 					try {
 						File.WriteAllText(tempFileName, newText1);

@@ -956,5 +956,26 @@ namespace ClassLibrary1
 			target.Font = Source.Font;
 			target.ForeColor = Source.ForeColor;
 		}
+
+		/// <summary>Applies the font saved in the section, if any.</summary>
+		public static void GetFontSettingsFromRegistry(Control c, string section, CRegSettings reg)
+		{
+			string name = reg.GetSetting_Renamed(section, "FontName", "");
+			if (string.IsNullOrEmpty(name)) return;
+			c.Font = new Font(name, (float)reg.GetSettingD(section, "FontSize", c.Font.SizeInPoints),
+				Su.GetFontStyle(reg.GetSettingB(section, "FontBold", false), reg.GetSettingB(section, "FontItalic", false), false, false));
+		}
+
+		/// <summary>Lets the user pick a font for the control and saves it in the section.</summary>
+		public static void SetFont(Control c, System.Windows.Forms.FontDialog dialog, string section, CRegSettings reg)
+		{
+			dialog.Font = c.Font;
+			if (dialog.ShowDialog() != DialogResult.OK) return;
+			c.Font = dialog.Font;
+			reg.SaveSetting_Renamed(section, "FontName", c.Font.Name);
+			reg.SaveSettingD(section, "FontSize", c.Font.SizeInPoints);
+			reg.SaveSettingB(section, "FontBold", c.Font.Bold);
+			reg.SaveSettingB(section, "FontItalic", c.Font.Italic);
+		}
 	}
 }

@@ -29,10 +29,8 @@ Public Class Form1
         MsgBox(info & vbCrLf & vbCrLf & "Number of files to copy = " & filesToCopy.Count, MsgBoxStyle.SystemModal)
 
         For Each f As String In filesToCopy
-            ' Plain concatenation adds no separator, so both directories must end with a
-            ' backslash; "C:\App" and "zenrara.dll" would give "C:\Appamos.dll".
-            sourceFile = sourceDirectory & f
-            destinationFile = destinationDirectory & f
+            sourceFile = System.IO.Path.Combine(sourceDirectory, f)
+            destinationFile = System.IO.Path.Combine(destinationDirectory, f)
             CopyFailed = False
 
             If Not CopyFailed Then

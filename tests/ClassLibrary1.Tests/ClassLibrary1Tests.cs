@@ -1,0 +1,76 @@
+using System;
+using System.IO;
+using ClassLibrary1;
+using Xunit;
+
+public class ClassLibrary1Tests
+{
+    [Fact]
+    public void TranslationFallsBackToTheInlineTextAndFillsMacros()
+    {
+        Rr.Init("Tests");
+        Assert.Equal("Open the file", Rr.Xr("12345_Open the file"));
+        Assert.Equal("a.dat and b.dat", Rr.XrMacro2("11111_%1 and %2", "a.dat", "b.dat"));
+        Assert.Equal("3 of 7", Rr.XrMacro2("11112_%1 of %2", 3, 7));
+    }
+
+    [Fact]
+    public void TagFieldsGiveCaptionHelpAndFormIds()
+    {
+        var button = new System.Windows.Forms.Button { Tag = "/58/3462/tooltip" };
+        Assert.Equal(58, CContextHelper.GetOriginalTag(button));
+        Assert.Equal(3462, CContextHelper.GetWhatsThisContextID(button));
+        Assert.Equal(3462, CContextHelper.SplitIntegerFromObject(button.Tag, 2));
+        Assert.Equal(0, CContextHelper.SplitIntegerFromObject("/4200/", CContextHelper.IndexToUse.Index2));
+        Assert.Equal(64894, CContextHelper.SplitIntegerFromObject("64894", CContextHelper.IndexToUse.Index0));
+        Assert.Equal("tablerules.html", CContextHelper.BestHtmFileName("11221/outputwindow.html/tablerules.html/"));
+        ModUpgrade.SetWhatsThis(button, 3394);
+        Assert.Equal(3394, CContextHelper.GetWhatsThisContextID(button));
+        Assert.Equal(58, CContextHelper.GetOriginalTag(button));
+    }
+
+    [Fact]
+    public void RegistrySettingsRoundTripAndDefaultWhenAbsent()
+    {
+        var reg = new CRegSettings();
+        string section = "Tests" + Guid.NewGuid().ToString("N");
+        reg.SaveSettingD(section, "Width", 612.5);
+        reg.SaveSettingB(section, "Visible", true);
+        reg.SaveSetting_Renamed(section, "Name", "abc");
+        Assert.Equal(612.5, reg.GetSettingD(section, "Width", 0));
+        Assert.True(reg.GetSettingB(section, "Visible", false));
+        Assert.Equal("abc", reg.GetSetting_Renamed(section, "Name", ""));
+        Assert.Equal(42, reg.GetSettingI(section, "Missing", 42));
+    }
+
+    [Fact]
+    public void RecodeFileRoundTripsAlsoFromTheOldAssemblyName()
+    {
+        var view = new CDataView();
+        view.AddGenericVariable("age");
+        view.AddGenericVariable("income");
+        string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".ZenraraRecode");
+        Assert.Equal(0, view.DoSerialize(file));
+        Assert.True(view.IsEqual(CDataView.DoDeserialize(file)));
+
+        // Files written before the assembly was renamed name ClassLibrary1/ClassLibrary1.
+        File.WriteAllText(file, File.ReadAllText(file).Replace("ClassLibrary1/Zenrara.ClassLibrary1", "ClassLibrary1/ClassLibrary1"));
+        CDataView old = CDataView.DoDeserialize(file);
+        Assert.Equal(new[] { "age", "income" }, old.GetMeasuredVariableNames());
+    }
+
+    [Fact]
+    public void ErrorHandlerTextsAreTechnicalOrPlainAndNotRepeated()
+    {
+        Exception ex;
+        try { throw new Su.ExceptionOldVB("DataFile", "318_Could not read the working data file."); }
+        catch (Exception e) { ex = e; }
+        string technical = GEHandlerModule.TechnicalText(ex);
+        Assert.Contains("Could not read the working data file.", technical);
+        Assert.Contains("ExceptionOldVB", technical);
+        Assert.Contains("318", technical);
+        Assert.Contains("DataFile", technical);
+        Assert.Equal("Could not read the working data file.", GEHandlerModule.NonTechnicalText(ex));
+        Assert.Null(GEHandlerModule.TechnicalText(new Exception(Su.MarkAlreadyDisplayed("shown before"))));
+    }
+}
