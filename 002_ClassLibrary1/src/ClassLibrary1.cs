@@ -27,8 +27,8 @@ namespace ClassLibrary1
 		private string mExtension;
 
 		/// <summary>
-		/// Splits at the last backslash and then at the last dot of the remaining name. With no
-		/// backslash, Directory is "". With no dot, or a trailing dot, Extension is "". Example:
+		/// Splits at the last backslash or slash and then at the last dot of the remaining name. With no
+		/// separator, Directory is "". With no dot, or a trailing dot, Extension is "". Example:
 		/// "C:\a\b.txt" gives "C:\a", "b", "txt". A dot only in a folder name is not used, because
 		/// the dot search runs on the name alone.
 		/// </summary>
@@ -37,7 +37,7 @@ namespace ClassLibrary1
 			mFullPath = xFullpath;
 			checked
 			{
-				int num = xFullpath.LastIndexOf("\\") + 1;
+				int num = xFullpath.LastIndexOfAny(new[] { '\\', '/' }) + 1;
 				string text;
 				if (num == 0)
 				{
