@@ -397,7 +397,8 @@ private static int DisplayFormat
 
 private static bool IsEuropeanSystemFont(string TestFontName)
 {
-    string[] europeanFonts = { "Microsoft Sans Serif", "MS Sans Serif", "MS Shell Dlg" };
+    // "DejaVu Sans" is the default dialog font under Mono on Linux.
+    string[] europeanFonts = { "Microsoft Sans Serif", "MS Sans Serif", "MS Shell Dlg", "DejaVu Sans" };
     return europeanFonts.Any(font => string.Equals(TestFontName, font, StringComparison.OrdinalIgnoreCase));
 }
 
