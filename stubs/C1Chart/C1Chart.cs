@@ -13,7 +13,7 @@ using System.Windows.Forms;
 
 namespace C1.Win.C1Chart
 {
-    public class C1Chart : Control
+    public class C1Chart : Control, System.ComponentModel.ISupportInitialize
     {
         public C1Chart()
         {
@@ -25,6 +25,9 @@ namespace C1.Win.C1Chart
 
         /// <summary>The designers' layout string; kept as given.</summary>
         public string PropBag { get; set; }
+
+        public void BeginInit() { }
+        public void EndInit() => Invalidate();
 
         public ChartGroupsCollection ChartGroups { get; }
         public Area ChartArea { get; }

@@ -70,6 +70,8 @@ namespace C1.Win.C1FlexGrid
 
         public Row this[int index] => Row.Of(grid, grid.GridRows[index]);
 
+        internal Row Of(DataGridViewRow r) => Row.Of(grid, r);
+
         public Row Add()
         {
             Count = Count + 1;
@@ -95,14 +97,23 @@ namespace C1.Win.C1FlexGrid
     public class Row
     {
         private readonly C1FlexGrid grid;
-        private readonly DataGridViewRow row;
+        private DataGridViewRow row;
         private bool allowEditing = true;
+        private object[] values = new object[0];
+        private CellStyle[] cellStyles = new CellStyle[0];
         internal readonly CellStyle Own = new CellStyle("");
 
         private Row(C1FlexGrid grid, DataGridViewRow row)
         {
             this.grid = grid;
             this.row = row;
+        }
+
+        /// <summary>Puts this row's contents on the DataGridView row r.</summary>
+        internal void Bind(DataGridViewRow r)
+        {
+            row = r;
+            r.Tag = this;
         }
 
         internal static Row Of(C1FlexGrid grid, DataGridViewRow r)
@@ -113,6 +124,30 @@ namespace C1.Win.C1FlexGrid
         }
 
         public int Index => row.Index;
+
+        internal object Value(int col) => col < values.Length ? values[col] : null;
+        internal CellStyle CellStyle(int col) => col < cellStyles.Length ? cellStyles[col] : null;
+
+        internal void SetValue(int col, object value)
+        {
+            if (col >= grid.ColumnCount) throw new ArgumentOutOfRangeException(nameof(col));
+            if (col >= values.Length) Array.Resize(ref values, grid.ColumnCount);
+            values[col] = value;
+        }
+
+        internal void SetCellStyle(int col, CellStyle style)
+        {
+            if (col >= grid.ColumnCount) throw new ArgumentOutOfRangeException(nameof(col));
+            if (col >= cellStyles.Length) Array.Resize(ref cellStyles, grid.ColumnCount);
+            cellStyles[col] = style;
+        }
+
+        /// <summary>Drops the cells beyond the grid's columns, or all of them.</summary>
+        internal void ClearCells(int fromCol = 0)
+        {
+            if (fromCol < values.Length) Array.Resize(ref values, fromCol);
+            if (fromCol < cellStyles.Length) Array.Resize(ref cellStyles, fromCol);
+        }
 
         public bool Visible
         {
@@ -190,6 +225,8 @@ namespace C1.Win.C1FlexGrid
                     grid.Columns.Add(c);
                 }
                 if (value == 0) grid.Rows.Remember();
+                if (value < grid.ColumnCount)
+                    foreach (DataGridViewRow r in grid.GridRows) Row.Of(grid, r).ClearCells(value);
                 while (grid.ColumnCount > value) grid.Columns.RemoveAt(grid.ColumnCount - 1);
                 if (value > 0) grid.Rows.RestorePending();
                 ApplyFrozen();

@@ -225,6 +225,9 @@ namespace Infragistics.Win.UltraWinToolbars
             set { manager = value; manager?.AddDockArea(this); }
         }
 
+        /// <summary>The type's name alone, as the program's help lookup compares it.</summary>
+        public override string ToString() => GetType().FullName;
+
         internal static DockStyle DockOf(DockedPosition p) =>
             p == DockedPosition.Bottom ? DockStyle.Bottom : p == DockedPosition.Left ? DockStyle.Left : p == DockedPosition.Right ? DockStyle.Right : DockStyle.Top;
     }

@@ -69,8 +69,11 @@ namespace Infragistics.Win.UltraWinToolbars
                 item.Visible = p.Visible;
                 Image image = (p.AppearancesSmall.Appearance?.Image ?? p.AppearancesLarge.Appearance?.Image) as Image;
                 if (!(item is ToolStripControlHost)) item.Image = image;
+                // The art may be blank placeholders, so toolbar buttons show their caption beside the image.
                 if (!inMenu && (item is ToolStripButton || item is ToolStripDropDownButton))
-                    item.DisplayStyle = image != null ? ToolStripItemDisplayStyle.Image : ToolStripItemDisplayStyle.Text;
+                    item.DisplayStyle = image == null ? ToolStripItemDisplayStyle.Text
+                        : p.DisplayStyle == ToolDisplayStyle.ImageOnlyOnToolbars || string.IsNullOrEmpty(p.Caption) ? ToolStripItemDisplayStyle.Image
+                        : ToolStripItemDisplayStyle.ImageAndText;
                 var menuItem = item as ToolStripMenuItem;
                 if (menuItem != null && menuItem.DropDownItems.Count == 0)
                 {

@@ -11,7 +11,7 @@ using Infragistics.Win;
 
 namespace Infragistics.Win.UltraWinTree
 {
-    public class UltraTree : TreeView
+    public class UltraTree : TreeView, System.ComponentModel.ISupportInitialize
     {
         private readonly TreeNodesCollection nodes;
         private UIElementBorderStyle borderStyle;
@@ -23,6 +23,9 @@ namespace Infragistics.Win.UltraWinTree
             SelectedNodes = new SelectedNodesCollection(this);
             LabelEdit = true;
         }
+
+        public void BeginInit() => BeginUpdate();
+        public void EndInit() => EndUpdate();
 
         public new TreeNodesCollection Nodes => nodes;
         public SelectedNodesCollection SelectedNodes { get; }
