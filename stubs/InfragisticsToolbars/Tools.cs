@@ -148,13 +148,16 @@ namespace Infragistics.Win.UltraWinToolbars
     {
         public ControlContainerTool(string key) : base(key) { }
 
+        private Control control;
+
         public string ControlName { get; set; }
 
         internal override ToolStripItem CreateItem(bool inMenu)
         {
             Control container = Manager?.DockWithinContainer;
-            Control c = string.IsNullOrEmpty(ControlName) || container == null ? null : container.Controls.Find(ControlName, true).FirstOrDefault();
-            return c == null ? (ToolStripItem)new ToolStripLabel() : new ToolStripControlHost(c);
+            if (control == null && !string.IsNullOrEmpty(ControlName) && container != null)
+                control = container.Controls.Find(ControlName, true).FirstOrDefault();
+            return control == null ? (ToolStripItem)new ToolStripLabel() : new ToolStripControlHost(control);
         }
     }
 
