@@ -48,13 +48,13 @@ namespace C1.Win.C1FlexGrid
 
         public Color BackColor
         {
-            get { return Find(s => s.backColor) ?? Fallback?.BackColor ?? SystemColors.Window; }
+            get { return Find(s => s.backColor) ?? Fallback?.BackColor ?? Owner?.Grid.BackColor ?? SystemColors.Window; }
             set { backColor = value; Changed(); }
         }
 
         public Color ForeColor
         {
-            get { return Find(s => s.foreColor) ?? Fallback?.ForeColor ?? SystemColors.WindowText; }
+            get { return Find(s => s.foreColor) ?? Fallback?.ForeColor ?? Owner?.Grid.ForeColor ?? SystemColors.WindowText; }
             set { foreColor = value; Changed(); }
         }
 
@@ -87,7 +87,7 @@ namespace C1.Win.C1FlexGrid
         internal void Changed() => Owner?.StyleChanged(this);
 
         /// <summary>One style holding, for each setting, the first layer that sets it.</summary>
-        internal static CellStyle Compose(IList<CellStyle> layers, Font gridFont)
+        internal static CellStyle Compose(IList<CellStyle> layers, Control grid)
         {
             var r = new CellStyle("");
             foreach (CellStyle s in layers)
@@ -99,9 +99,9 @@ namespace C1.Win.C1FlexGrid
                 r.format = r.format ?? s.FindRef(x => x.format);
                 r.wordWrap = r.wordWrap ?? s.Find(x => x.wordWrap);
             }
-            r.backColor = r.backColor ?? SystemColors.Window;
-            r.foreColor = r.foreColor ?? SystemColors.WindowText;
-            r.font = r.font ?? gridFont;
+            r.backColor = r.backColor ?? grid.BackColor;
+            r.foreColor = r.foreColor ?? grid.ForeColor;
+            r.font = r.font ?? grid.Font;
             return r;
         }
 
@@ -235,7 +235,7 @@ namespace C1.Win.C1FlexGrid
             {
                 if (!IsValid) return null;
                 CellStyle own = Style;
-                if (own == null || own.Owner != null)
+                if (own == null || own.Name.Length > 0) // a named style is shared: make this range its own
                 {
                     own = new CellStyle("") { Owner = grid.Styles, Base = own };
                     Style = own;
