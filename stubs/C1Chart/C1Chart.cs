@@ -143,8 +143,9 @@ namespace C1.Win.C1Chart
     {
         private readonly ChartGroup[] groups;
 
-        internal ChartGroupsCollection(C1Chart chart) { groups = new[] { new ChartGroup(chart), new ChartGroup(chart) }; }
+        internal ChartGroupsCollection(C1Chart chart) { groups = new[] { new ChartGroup(chart) }; }
 
+        /// <summary>The chart groups; the program uses the first only.</summary>
         public ChartGroup this[int index] => groups[index];
     }
 

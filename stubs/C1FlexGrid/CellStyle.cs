@@ -244,12 +244,6 @@ namespace C1.Win.C1FlexGrid
             }
         }
 
-        public object Data
-        {
-            get { return IsValid ? grid[TopRow, LeftCol] : null; }
-            set { foreach (Point p in Cells()) grid[p.Y, p.X] = value; }
-        }
-
         /// <summary>The cells as text, columns split by ClipSeparators[0] and rows by ClipSeparators[1].</summary>
         public string Clip
         {

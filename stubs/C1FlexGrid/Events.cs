@@ -24,8 +24,7 @@ namespace C1.Win.C1FlexGrid
 
     public class RangeEventArgs : EventArgs
     {
-        public RangeEventArgs(CellRange oldRange, CellRange newRange) { OldRange = oldRange; NewRange = newRange; }
-        public CellRange OldRange { get; }
+        public RangeEventArgs(CellRange newRange) { NewRange = newRange; }
         public CellRange NewRange { get; }
     }
 
@@ -33,9 +32,8 @@ namespace C1.Win.C1FlexGrid
 
     public class SortColEventArgs : EventArgs
     {
-        public SortColEventArgs(int col, SortFlags order) { Col = col; Order = order; }
+        public SortColEventArgs(int col) { Col = col; }
         public int Col { get; }
-        public SortFlags Order { get; }
         public bool Cancel { get; set; }
         /// <summary>Set by a handler that sorted the grid itself.</summary>
         public bool Handled { get; set; }

@@ -171,12 +171,6 @@ namespace C1.Win.C1FlexGrid
             set { row.Selected = value; }
         }
 
-        public int Height
-        {
-            get { return row.Height; }
-            set { row.Height = value < 0 ? grid.RowTemplate.Height : value; }
-        }
-
         public CellStyle Style
         {
             get { return styleOf; }

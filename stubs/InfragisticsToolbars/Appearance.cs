@@ -6,19 +6,14 @@ using System.Drawing;
 
 namespace Infragistics.Win
 {
-    /// <summary>How a tool or node looks: its image (an Image or an image-list index) and colours.</summary>
-    public class AppearanceBase
-    {
-        public object Image { get; set; }
-        public Color BackColor { get; set; } = Color.Empty;
-        public Color ForeColor { get; set; } = Color.Empty;
-    }
-
-    public class Appearance : AppearanceBase
+    /// <summary>How a tool looks (its image), or a named look of a control (its back colour).</summary>
+    public class Appearance
     {
         public Appearance() { }
         public Appearance(string key) { Key = key; }
         public string Key { get; }
+        public object Image { get; set; }
+        public Color BackColor { get; set; } = Color.Empty;
     }
 
     /// <summary>Named appearances of a control.</summary>

@@ -31,7 +31,6 @@ namespace Infragistics.Win.UltraWinToolbars
         public ToolbarsCollection Toolbars { get; }
         public ToolbarSettings ToolbarSettings { get; } = new ToolbarSettings();
         public ToolbarEventManager EventManager { get; } = new ToolbarEventManager();
-        public AppearanceBase Appearance { get; set; } = new Appearance();
         public RuntimeCustomizationOptions RuntimeCustomizationOptions { get; set; }
         public ToolbarStyle Style { get; set; }
         public int DesignerFlags { get; set; }
@@ -121,7 +120,6 @@ namespace Infragistics.Win.UltraWinToolbars
                 strip.Enabled = enabled;
                 foreach (ToolBase t in bar.NonInheritedTools)
                 {
-                    if (t.InstanceProps.IsFirstInGroup && strip.Items.Count > 0) strip.Items.Add(new ToolStripSeparator());
                     strip.Items.Add(Place(t, bar.IsMainMenuBar));
                 }
                 UltraToolbarsDockArea area = dockAreas.FirstOrDefault(a => a.DockedPosition == bar.DockedPosition);
@@ -189,8 +187,6 @@ namespace Infragistics.Win.UltraWinToolbars
 
         internal ToolbarsCollection(UltraToolbarsManager manager) { this.manager = manager; }
 
-        public int Count => bars.Count;
-        public UltraToolbar this[int index] => bars[index];
         public UltraToolbar this[string key] => bars.First(b => string.Equals(b.Key, key, StringComparison.OrdinalIgnoreCase));
 
         public void AddRange(UltraToolbar[] range)
@@ -242,15 +238,8 @@ namespace Infragistics.Win.UltraWinToolbars
     /// <summary>Switches events of the manager off and on.</summary>
     public class ToolbarEventManager
     {
-        private readonly HashSet<ToolbarEventIds> disabled = new HashSet<ToolbarEventIds>();
-
-        public void SetEnabled(ToolbarEventIds id, bool enabled)
-        {
-            if (enabled) disabled.Remove(id);
-            else disabled.Add(id);
-        }
-
-        public bool IsEnabled(ToolbarEventIds id) => !disabled.Contains(id);
+        /// <summary>The only event the program switches is ToolValueChanged, which this stand-in never raises.</summary>
+        public void SetEnabled(ToolbarEventIds id, bool enabled) { }
     }
 
     public enum DockedPosition { Top, Bottom, Left, Right }

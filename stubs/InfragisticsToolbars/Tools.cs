@@ -104,9 +104,7 @@ namespace Infragistics.Win.UltraWinToolbars
     {
         private bool isChecked;
 
-        public StateButtonTool(string key, string optionSetKey) : base(key) { OptionSetKey = optionSetKey; }
-
-        public string OptionSetKey { get; }
+        public StateButtonTool(string key, string optionSetKey) : base(key) { }
 
         public bool Checked
         {
@@ -174,7 +172,6 @@ namespace Infragistics.Win.UltraWinToolbars
             ToolStripDropDownItem item = inMenu ? (ToolStripDropDownItem)new ToolStripMenuItem() : new ToolStripDropDownButton();
             foreach (ToolBase t in menu.Tools)
             {
-                if (t.InstanceProps.IsFirstInGroup && item.DropDownItems.Count > 0) item.DropDownItems.Add(new ToolStripSeparator());
                 item.DropDownItems.Add(UltraToolbarsManager.Place(t, true));
             }
             return item;
@@ -213,7 +210,6 @@ namespace Infragistics.Win.UltraWinToolbars
     public class InstanceProps
     {
         public int Width { get; set; }
-        public bool IsFirstInGroup { get; set; }
     }
 
     public class ToolAppearances
