@@ -62,7 +62,6 @@ namespace Infragistics.Win.UltraWinToolbars
             SharedProps p = ownProps;
             foreach (ToolStripItem item in Items)
             {
-                bool inMenu = item.Owner is ToolStripDropDown || item.Owner is MenuStrip;
                 if (!(item is ToolStripControlHost)) item.Text = p.Caption ?? "";
                 item.ToolTipText = (p.ToolTipText ?? p.Caption ?? "").Replace("&", "");
                 item.Enabled = p.Enabled;
@@ -70,7 +69,7 @@ namespace Infragistics.Win.UltraWinToolbars
                 Image image = (p.AppearancesSmall.Appearance?.Image ?? p.AppearancesLarge.Appearance?.Image) as Image;
                 if (!(item is ToolStripControlHost)) item.Image = image;
                 // The art may be blank placeholders, so toolbar buttons show their caption beside the image.
-                if (!inMenu && (item is ToolStripButton || item is ToolStripDropDownButton))
+                if (item is ToolStripButton || item is ToolStripDropDownButton)
                     item.DisplayStyle = image == null ? ToolStripItemDisplayStyle.Text
                         : p.DisplayStyle == ToolDisplayStyle.ImageOnlyOnToolbars || string.IsNullOrEmpty(p.Caption) ? ToolStripItemDisplayStyle.Image
                         : ToolStripItemDisplayStyle.ImageAndText;
