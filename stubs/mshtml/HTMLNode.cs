@@ -378,7 +378,7 @@ namespace mshtml
         }
 
         [IndexerName("ElementAt")]
-        public IHTMLElement this[int index] => item(index);
+        public IHTMLElement this[long index] => item((int)index);
 
         public IEnumerator GetEnumerator()
         {

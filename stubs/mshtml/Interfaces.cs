@@ -62,7 +62,7 @@ namespace mshtml
         IHTMLElement item(int index);
 
         [IndexerName("ElementAt")]
-        IHTMLElement this[int index] { get; }
+        IHTMLElement this[long index] { get; }
     }
 
     public interface IHTMLDOMChildrenCollection : IEnumerable
