@@ -17,7 +17,7 @@ namespace LD
         // are added to implement this. If writePseudoMoments is true, a moments file is written to the
         // pseudodata file name for the group.
         public static bool SubstituteForAmyFile(ref string DbDefaultConnect, CDbci d, ref CDatabaseFormat DbFormat, ref string DataFileName,
-            int GroupNumber, bool writePseudoMoments, string groupingVariable, object groupingValue)
+            int GroupNumber, bool writePseudoMoments = true, string groupingVariable = "", object groupingValue = null)
         {
             // Returns false if the recoding info is not to be saved.
             if (string.IsNullOrEmpty(DataFileName))
@@ -67,7 +67,7 @@ namespace LD
             double[] EstimatedCov_B0 = null;
             double[] EstimatedMeans_B0 = null;
 
-            CGibbsGroup.InitializeMoments_B0(ref EstimatedCov_B0, ref EstimatedMeans_B0, nVariables);
+            CGibbsGroup.InitializeMoments_B0(ref EstimatedMeans_B0, ref EstimatedCov_B0, nVariables);
 
             NewWriteMomentsFile(FileName, nVariables, variableNames, EstimatedCov_B0, EstimatedMeans_B0, sampleSize);
         }
@@ -156,6 +156,7 @@ namespace LD
             ag.GroupingVariableName = groupingVariableName;
             if (!string.IsNullOrEmpty(groupingVariableName))
             {
+                ag.GroupingValueIndex = 1;
                 if (Information.VarType(groupingValue) == VariantType.String)
                 {
                     // A string grouping value sets the type to its length; a numeric one uses type

@@ -6,20 +6,21 @@ using ClassLibrary1;
 
 namespace PImputerMC;
 
+/// <summary>Settings of the imputer's windows; a missing file gives these defaults.</summary>
 internal class CConfig
 {
-    public int ChartBackColor { get; set; }
-    public int ChartForeColor { get; set; }
-    public int ChartShadeColor { get; set; }
-    public int DecimalPlaces { get; set; }
-    public int MaxScatterplotPoints { get; set; }
-    public int TraceNPoints { get; set; }
-    public int DensityNPoints { get; set; }
-    public int BivariateNPoints { get; set; }
-    public bool UseKernel { get; set; }
-    public double KernelWidth { get; set; }
-    public Rectangle PosteriorRectangle { get; set; }
-    public Rectangle PickVariablesRectangle { get; set; }
+    public int ChartBackColor { get; set; } = Color.White.ToArgb();
+    public int ChartForeColor { get; set; } = Color.Black.ToArgb();
+    public int ChartShadeColor { get; set; } = Color.LightSteelBlue.ToArgb();
+    public int DecimalPlaces { get; set; } = 2;
+    public int MaxScatterplotPoints { get; set; } = 1000;
+    public int TraceNPoints { get; set; } = 500;
+    public int DensityNPoints { get; set; } = 100;
+    public int BivariateNPoints { get; set; } = 20;
+    public bool UseKernel { get; set; } = true;
+    public double KernelWidth { get; set; } = 1.0;
+    public Rectangle PosteriorRectangle { get; set; } = new Rectangle(120, 120, 560, 440);
+    public Rectangle PickVariablesRectangle { get; set; } = new Rectangle(60, 60, 580, 500);
     
     private static readonly string ConfigFilePath = Su.GetConfigFilesFolder() + "Imputer.ZenraraConfig2";
     
