@@ -108,8 +108,8 @@ namespace PZenraraSeedManager3
         }
 
         /// <summary>
-        /// Returns the timeGetTime count of milliseconds since Windows started. The unsigned count
-        /// read as int turns negative after about 24.8 days and later wraps.
+        /// Returns the count of milliseconds since the system started. The count turns negative
+        /// after about 24.8 days and later wraps.
         /// </summary>
         public static int FromClock()
         {
@@ -242,9 +242,10 @@ namespace PZenraraSeedManager3
             return NumberOfEntries_;
         }
 
-        [DllImport("winmm.dll", EntryPoint = "timeGetTime", SetLastError = true, CharSet = CharSet.Ansi, ExactSpelling = true,
-            CallingConvention = CallingConvention.StdCall)]
-        public static extern int TimeGetTime();
+        public static int TimeGetTime()
+        {
+            return Environment.TickCount;
+        }
 
         public static bool gFormIsVisible;
         public static Control ThisControl;
@@ -255,12 +256,6 @@ namespace PZenraraSeedManager3
 
     public class CZenraraSeedManager3
     {
-        [DllImport("winmm.dll", EntryPoint = "timeGetTime", SetLastError = true, CharSet = CharSet.Ansi, ExactSpelling = true,
-            CallingConvention = CallingConvention.StdCall)]
-        private static extern int TimeGetTime();
-
-
-
         public string PersistDirectory()
         {
             return Module1.gPersistDirectory;
