@@ -18,7 +18,7 @@ namespace CyveTia
         /// </summary>
         internal string ConfigFilePath { get; set; } = "";
 
-        internal static CConfigGeneral GetConfiguration(string ConfigFileName)
+        public static CConfigGeneral GetConfiguration(string ConfigFileName)
         {
             // Plain concatenation, so the folder string must already end with a separator.
             string ConfigFile = Su.GetConfigFilesFolder() + ConfigFileName;
@@ -45,7 +45,7 @@ namespace CyveTia
                 return x;
             }
         }
-        internal void WriteConfiguration()
+        public void WriteConfiguration()
         {
             var Opts = new JsonSerializerOptions { WriteIndented = true };
             string JsonString = JsonSerializer.Serialize(this, Opts);

@@ -2,13 +2,11 @@ Imports System.CodeDom.Compiler
 Imports ClassLibrary1
 
 Namespace CyveTia
-Partial Public Class frmScript
+Partial Public Class FrmScript
     Inherits Form
 
 
 #Region "Variables"
-
-    Private cScriptLines As NameLists
 
     ' Variable names
     Private mVariableNamesLatent As List(Of String)
@@ -46,7 +44,7 @@ Partial Public Class frmScript
                 SetUserFunctionEditorUseThisFilePath(dlg.FileName)
 
                 ' Reloads the form so the newly chosen script takes effect.
-                frmScript_Shown()
+                set_filename_estimand_Or_errorMessage_ToGui()
             End If
 
         Catch ex As Exception
@@ -183,31 +181,31 @@ Partial Public Class frmScript
             Case "("c
                 Select Case tNext2
                     Case ScriptEditorLatents
-                        addPicklistItems(ImageIndex, cScriptLines.variableNamesLatent)
+                        addPicklistItems(ImageIndex, _nameLists.variableNamesLatent)
 
                     Case ScriptEditorReserved1
-                        addPicklistItems(ImageIndex, cScriptLines.variableNamesNotUnique)
+                        addPicklistItems(ImageIndex, _nameLists.variableNamesNotUnique)
 
                     Case ScriptEditorReserved2
-                        addPicklistItems(ImageIndex, cScriptLines.variableNamesNotUnique)
+                        addPicklistItems(ImageIndex, _nameLists.variableNamesNotUnique)
 
                     Case ScriptEditorReserved3
-                        addPicklistItems(ImageIndex, cScriptLines.variableNamesNotUnique)
+                        addPicklistItems(ImageIndex, _nameLists.variableNamesNotUnique)
 
                     Case ScriptEditorReserved4
-                        addPicklistItems(ImageIndex, cScriptLines.variableNamesObserved)
+                        addPicklistItems(ImageIndex, _nameLists.variableNamesObserved)
 
                     Case ScriptEditorEndogenous
-                        addPicklistItems(ImageIndex, cScriptLines.variableNamesObserved)
+                        addPicklistItems(ImageIndex, _nameLists.variableNamesObserved)
 
                     Case ScriptEditorExogenous
-                        addPicklistItems(ImageIndex, cScriptLines.variableNamesObserved)
+                        addPicklistItems(ImageIndex, _nameLists.variableNamesObserved)
 
                     Case ScriptEditorPath, ScriptEditorEquation
-                        addPicklistItems(ImageIndex, cScriptLines.VariableNamesEndogenous)
+                        addPicklistItems(ImageIndex, _nameLists.VariableNamesEndogenous)
 
                     Case ScriptEditorFunction1, ScriptEditorFunction2, ScriptEditorFunction3, ScriptEditorData, ScriptEditorEstimate, ScriptEditorSelect
-                        addPicklistItems(ImageIndex, cScriptLines.VariableNamesEndogenous)
+                        addPicklistItems(ImageIndex, _nameLists.VariableNamesEndogenous)
 
                     Case Else
                         ' Other words give no pick list, and Show is not reached.
@@ -219,23 +217,23 @@ Partial Public Class frmScript
             Case ","c
                 Select Case tNext4
                     Case ScriptEditorLatents
-                        addPicklistItems(ImageIndex, cScriptLines.variableNamesObserved)
+                        addPicklistItems(ImageIndex, _nameLists.variableNamesObserved)
 
                     Case ScriptEditorReserved1
-                        addPicklistItems(ImageIndex, cScriptLines.variableNamesNotUnique)
+                        addPicklistItems(ImageIndex, _nameLists.variableNamesNotUnique)
 
                     Case ScriptEditorReserved2
-                        addPicklistItems(ImageIndex, cScriptLines.variableNamesNotUnique)
+                        addPicklistItems(ImageIndex, _nameLists.variableNamesNotUnique)
 
                     Case ScriptEditorReserved3
                         ' No names are offered after a comma for this keyword.
                         addPicklistItems(ImageIndex, Nothing)
 
                     Case ScriptEditorReserved4
-                        addPicklistItems(ImageIndex, cScriptLines.variableNamesObserved)
+                        addPicklistItems(ImageIndex, _nameLists.variableNamesObserved)
 
                     Case ScriptEditorEndogenous
-                        addPicklistItems(ImageIndex, cScriptLines.variableNamesObserved)
+                        addPicklistItems(ImageIndex, _nameLists.variableNamesObserved)
 
                     Case ScriptEditorExogenous
                         addPicklistItems(ImageIndex, Nothing)
@@ -244,7 +242,7 @@ Partial Public Class frmScript
                         addPicklistItems(ImageIndex, Nothing)
 
                     Case ScriptEditorFunction1, ScriptEditorFunction2, ScriptEditorFunction3, ScriptEditorData, ScriptEditorEstimate, ScriptEditorSelect
-                        addPicklistItems(ImageIndex, cScriptLines.variableNamesNotUnique)
+                        addPicklistItems(ImageIndex, _nameLists.variableNamesNotUnique)
 
                     Case Else
                         Return

@@ -1,5 +1,5 @@
 Namespace CyveTia
-Partial Public Class frmScript
+Partial Public Class FrmScript
     Inherits Form
 
     Public Class NameLists
@@ -41,7 +41,7 @@ Partial Public Class frmScript
         Inherits System.Diagnostics.ConsoleTraceListener
 
         Public Overrides Sub Write(Message As String)
-            Call ScriptTest.TheScriptEditor.theForm.AppendToOutput(Message)
+            If ScriptTest.TheScriptEditor IsNot Nothing Then Call ScriptTest.TheScriptEditor.theForm.AppendToOutput(Message)
         End Sub
 
         Public Overrides Sub WriteLine(Message As String)
@@ -75,8 +75,6 @@ Partial Public Class frmScript
         End Sub
     End Class
 
-    Private _LinesForLogging As List(Of UserAction)
-
     Private Sub ResetLoggingLanguage(SelectedLanguage As String)
         ' Must be worked out before the document text is rewritten below. Compares the chosen
         ' language with the text ahead of "Partial", ignoring case.
@@ -91,7 +89,7 @@ Partial Public Class frmScript
             Syntax1.Document.Text = SelectedLanguage & vbCrLf & vbCrLf & a.Substring(location)
         End If
         If languageChanged Then
-            SaveAllLinesForLogging()
+            ResetLinesForLogging()
         End If
 
     End Sub 'ResetLoggingLanguage
@@ -192,14 +190,14 @@ Partial Public Class frmScript
         TextBoxLogging.Clear()
         ' Rebuilt only from recorded actions. Lines written directly through LogAMessage or
         ' AddLineToLog do not survive a redisplay.
-        For jj As Integer = 0 To _LinesForLogging.Count - 1
-            TextBoxLogging.AppendText(ActionDisplayString(_LinesForLogging(jj)) & vbCrLf)
+        For jj As Integer = 0 To _listOfUserActionsForUndo.Count - 1
+            TextBoxLogging.AppendText(ActionDisplayString(_listOfUserActionsForUndo(jj)) & vbCrLf)
         Next
     End Sub
     Public Sub LogAnAction(strTokens As String(), finalClassOrNamespace As String, assignmentOperator As String, finalString As String)
         Dim u = GetUserAction(strTokens, finalClassOrNamespace, assignmentOperator, finalString)
         ' The action is stored before it is shown, so a later language change can redisplay it.
-        _LinesForLogging.Add(u)
+        _listOfUserActionsForUndo.Add(u)
         LogAMessage(ActionDisplayString(u))
 
     End Sub

@@ -1,5 +1,5 @@
 Namespace CyveTia
-Partial Class frmScript
+Partial Class FrmScript
     Inherits System.Windows.Forms.Form
 
     'NOTE: The following procedure is required by the Windows Form Designer

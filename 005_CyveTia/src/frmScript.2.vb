@@ -3,7 +3,7 @@ Imports CyveTia.Logic
 
 
 Namespace CyveTia
-Partial Public Class frmScript
+Partial Public Class FrmScript
     Inherits Form
 
 #Region " Set Assemblies "

@@ -19,7 +19,7 @@ Imports ActiproSoftware.SyntaxEditor.Addons.DotNet.Dom
 Imports ClassLibrary1
 
 Namespace CyveTia
-Partial Public Class frmScript
+Partial Public Class FrmScript
     Inherits Form
 
 
@@ -210,21 +210,21 @@ Partial Public Class frmScript
             waitScreen.Refresh()
             ' The cache path is set before any reference is added, so parsed reference data goes
             ' to the application data folder.
-            myCodeRepo.CachePath = su.GetAppDataPath() & rs.CompilerCachePathExtension
+            _csc.CachePath = su.GetAppDataPath() & rs.CompilerCachePathExtension
 
-            myCodeRepo.AddExternalReferenceForMSCorLib()
+            _csc.AddExternalReferenceForMSCorLib()
 
-            myCodeRepo.AddExternalReferenceForSystemAssembly(rs.SystemAssemblySystem)
-            myCodeRepo.AddExternalReferenceForSystemAssembly(rs.SystemAssemblySystemWindowsForms)
-            Dim success = myCodeRepo.AddExternalReferenceForSystemAssembly(rs.SystemAssemblyMicrosoftVisualBasic)
-            Dim success2 = myCodeRepo.AddExternalReferenceForSystemAssembly(rs.SystemAssemblySystemDrawing)
+            _csc.AddExternalReferenceForSystemAssembly(rs.SystemAssemblySystem)
+            _csc.AddExternalReferenceForSystemAssembly(rs.SystemAssemblySystemWindowsForms)
+            Dim success = _csc.AddExternalReferenceForSystemAssembly(rs.SystemAssemblyMicrosoftVisualBasic)
+            Dim success2 = _csc.AddExternalReferenceForSystemAssembly(rs.SystemAssemblySystemDrawing)
 
             ' If any of these assemblies fails to load, the error is shown and an exception is
             ' thrown, so the editor languages are never set up.
             For i As Integer = 0 To CustomCode.ZenraraAssemblies.Length - 1
                 Dim fileName = CustomCode.PrependExecutingAssemblyPath(CustomCode.ZenraraAssemblies(i))
                 Try
-                    Dim result = (myCodeRepo.AddExternalReference(fileName))
+                    Dim result = (_csc.AddExternalReference(fileName))
                 Catch ex As Exception
                     Dim response = MsgBox(AddingExternalReferenceToCodeRepositoryFailedCodeRegion & fileName & _
                         AddingExternalReferenceToCodeRepositoryFailedCodeRegion2 & ex.Message, MsgBoxStyle.SystemModal)
@@ -238,13 +238,13 @@ Partial Public Class frmScript
             SetCustomISyntaxLanguagesFunctions()
             waitScreen.Dispose()
 
-            CSLanguage = New CSharp.CSharpSyntaxLanguage
+            cSharpLanguage = New CSharp.CSharpSyntaxLanguage
             VBLanguage = New VB.VBSyntaxLanguage
 
             ' The repository is attached as LanguageData so that member completion resolves
             ' against the references added above. The editor starts in VB.
             Syntax1.Document.Language = VBLanguage
-            Syntax1.Document.LanguageData = myCodeRepo
+            Syntax1.Document.LanguageData = _csc
         End If
 
     End Sub
@@ -259,7 +259,7 @@ Partial Public Class frmScript
     End Sub
 
     Private Sub InitTraceListener()
-        Dim tl = New TraceListener
+        Dim tl = New ConsoleTraceListener
         tl.Name = rs.cs("tlsynedtab")
         Dim newIndex = Trace.Listeners.Add(tl)
         ' Output is flushed on every write, so trace text appears at once and is not lost in a
@@ -322,8 +322,8 @@ Partial Public Class frmScript
         useThisEstimandSourceAndFilePath = Tuple.Create("", "", "")
         If newScriptFilePath <> "" Then
 
-            If Not (Path.GetExtension(newScriptFilePath).ToLower = rs.cs(".estimand") & rs.cs(".vb").ToLower And currentEstimand Is Nothing) Then
-                Dim sourceAndFilePathForUseThisEstimand = RetrieveUseThisEstimandSourceAndFilePath(newScriptFilePath)
+            If Not (Path.GetExtension(newScriptFilePath).ToLower = rs.cs(".estimand") & rs.cs(".vb").ToLower And _nameLists Is Nothing) Then
+                Dim sourceAndFilePathForUseThisEstimand = InternalOpenFile(newScriptFilePath)
 
                 ' A non-empty result is error text; it is shown only when the document is new.
                 If sourceAndFilePathForUseThisEstimand <> "" Then
@@ -352,7 +352,7 @@ Partial Public Class frmScript
 
         Dim numErrors = CustomCode.TheCompilerResults(ConcatenatedScriptSource(), CustomCode.defaultLanguage).Errors.Count
 
-        RefreshAllEstimands()
+        set_filename_estimand_Or_errorMessage_ToGui()
 
         Syntax1.RefreshOutlining()
 
@@ -437,7 +437,7 @@ Partial Public Class frmScript
     End Sub
 
     Private Function CanAddSimpleEstimand() As Boolean
-        Return currentEstimand IsNot Nothing AndAlso currentEstimand.AllowSimple
+        Return _nameLists IsNot Nothing AndAlso _nameLists.AllowSimple
     End Function
 
 End Class

@@ -7,7 +7,7 @@ Imports ClassLibrary1.su
 Imports ClassLibrary1.GEHandlerModule
 
 Namespace CyveTia
-Partial Public Class frmScript
+Partial Public Class FrmScript
    Inherits Form
 
 #Region "Properties, variables, enums and Delegates / Handlers / Events"
@@ -40,9 +40,9 @@ Partial Public Class frmScript
       Select Case theInterfaceTypename
          Case "Zenrara.rGenerateCode"
             If language = CustomCode.Languages.CSharp Then
-               Return Plugin_C_PROGRAM_INTERF_TemplateCS()
+               Return TemplateForProgramCS()
             End If
-            Return Plugin_C_PROGRAM_INTERF_TemplateVB()
+            Return TemplateForProgramVB()
          Case "Zenrara.IUserTableEx"
             If language = CustomCode.Languages.CSharp Then
                Return TemplateForIUserTableCS()
@@ -59,6 +59,11 @@ Partial Public Class frmScript
                Return TemplateForProgramCS()
             End If
             Return TemplateForProgramVB()
+         Case IEstimand
+            If language = CustomCode.Languages.CSharp Then
+               Return TemplateForBayesEstimandCS()
+            End If
+            Return TemplateForBayesEstimandVB()
          Case "Zenrara.ClassLibrary1.IPlugin",
            "Zenrara.TestCases.Interfaces.I"
             If language = CustomCode.Languages.CSharp Then
@@ -214,7 +219,7 @@ Partial Public Class frmScript
       Dim selectionendPold = Syntax1.Document.OffsetToPosition(selectionendoffset)
       Dim selectionstartLineNumber = selectionstartPos.Line
 
-      If partToRun = WhichPartOfEditorTextToRun.WholeText Then
+      If partToRun = WhichPartOfEditorTextToRun.EntireEditorcontents Then
          Return ScriptSource.Item1 +
                 ScriptSource.Item2 +
                 ScriptSource.Item3
@@ -431,7 +436,7 @@ Partial Public Class frmScript
       Dim noOfLinesToSubtractFromError = NoOfLinesInText(ScriptSource.Item1)
       For Each err As CodeDom.Compiler.CompilerError In compilerResults.Errors
          Dim errorLine = err.Line - noOfLinesToSubtractFromError
-         theComplicatedLines(err.ErrorText, errorLine)
+         AddErrorItem(err.ErrorText, errorLine)
          If errorLine >= 0 Then
             If errorLine >=
                                        Syntax1.Document.Lines.Count Then Continue For
@@ -447,7 +452,7 @@ Partial Public Class frmScript
                   start += 1
                   theLength -= 1
                End While
-               AddIndicatorToSpan(SpanIndicatorLayer.SyntaxErrorKey, 900, theIndicator,
+               SpanArea(SpanIndicatorLayer.SyntaxErrorKey, 900, theIndicator,
                                    New TextRange(start, start + theLength))
             Catch ex As Exception
 
@@ -496,10 +501,10 @@ Partial Public Class frmScript
       Try
 
          ' The user can cancel before anything is changed.
-         If UserCancelsTemplateChange() Then Exit Sub
-         SetTheLanguage(language)
+         If OKToOverWrite() Then Exit Sub
+         set_current_simple_language(language)
          ScriptSource = template
-         UpdateFormForNewScript()
+         set_filename_estimand_Or_errorMessage_ToGui()
          ' Clearing the name makes the caption fall back to the language caption.
          PluginFilename = ""
          ' remove current version of script name
@@ -538,13 +543,13 @@ Partial Public Class frmScript
                                                                           savedGridFiledir)) =
                   MsgBoxResult.Yes Then
                         ' Save it in the plugins directory with the same name
-                        Return SaveForm(savedGridFilename)
+                        Return SaveScriptAs(savedGridFilename)
                      End If
                   End If
                End If
             End If
          Else
-            Return SaveForm("")
+            Return SaveScriptAs("")
          End If
          Dim theStream As FileStream
          Dim theWriter As StreamWriter
@@ -565,7 +570,7 @@ Partial Public Class frmScript
             Return DialogResult.None
          End Try
          Try
-            WriteTheScript(theWriter)
+            WriteScript(theWriter)
          Catch ex As Exception
             ShowErrorWithPreamble(errorCaption, ex)
             theWriter.Close()

@@ -3,15 +3,14 @@ Imports ActiproSoftware.SyntaxEditor
 Imports ActiproSoftware.SyntaxEditor.Addons.VB
 
 Namespace CyveTia
-Partial Public Class frmScript
+Partial Public Class FrmScript
     Inherits System.Windows.Forms.Form
 
     Friend NameListsEnabled As Boolean
-    Private m_NameLists As frmScript.NameLists
     Private m_Initialized As Boolean
     Private m_RegistrySection As String
     Private m_PluginName As String
-    Private m_EditorSettings As ScriptEditorSettings
+    Private m_EditorSettings As CConfigGeneral
     Private m_SaveErrorPreamble As String
     Private m_VBLanguage As VBSyntaxLanguage
     Private m_LoggingLanguage As frmScript.LoggingLanguages
@@ -27,11 +26,11 @@ Partial Public Class frmScript
         Try
             Select Case CustomCode.defaultLanguage
                 Case CustomCode.Languages.VB
-                    SaveFileDialog1.Filter = FileTypeFilterVB(ScriptFileDescription())
+                    SaveFileDialog1.Filter = FileTypeFilter(TypeOfCodeFilesWeAllowUserToOpenOrSave())
                 Case CustomCode.Languages.CSharp
-                    SaveFileDialog1.Filter = FileTypeFilterCS(ScriptFileDescription())
+                    SaveFileDialog1.Filter = FileTypeFilterCS(TypeOfCodeFilesWeAllowUserToOpenOrSave())
                 Case CustomCode.Languages.Unknown
-                    SaveFileDialog1.Filter = FileTypeFilter(ScriptFileDescription())
+                    SaveFileDialog1.Filter = FileTypeFilter(TypeOfCodeFilesWeAllowUserToOpenOrSave())
             End Select
             If SaveFileDialog1.InitialDirectory.Trim() = "" Then
                 SaveFileDialog1.InitialDirectory = Directory.GetCurrentDirectory()
@@ -65,8 +64,8 @@ Partial Public Class frmScript
                     WriteScript(writer)
                     ' An exception in either of these two steps takes the same error path as a
                     ' failed write.
-                    m_EditorSettings.LastFileName = SaveFileDialog1.FileName
-                    SaveEditorSettings()
+                    m_EditorSettings.EditorFilePath = SaveFileDialog1.FileName
+                    m_EditorSettings.WriteConfiguration()
                 Catch ex As Exception
                     ClassLibrary1.GEHandlerModule.ShowErrorWithPreamble(preamble, ex)
                     writer.Close()
@@ -82,7 +81,7 @@ Partial Public Class frmScript
         Catch ex As Exception
             ClassLibrary1.GEHandlerModule.GEHandler(ex)
         Finally
-            UpdateFormState()
+            set_filename_estimand_Or_errorMessage_ToGui()
         End Try
     End Function
 
@@ -120,7 +119,7 @@ Partial Public Class frmScript
             ApplySettings()
         End If
         If m_PluginName = "" OrElse (m_PluginName = "" OrElse m_PluginName = "") Then
-            RunScript(thePartOfTextToRun)
+            PerformCodeCompile(thePartOfTextToRun)
         ElseIf DoCompileGeneric(ConcatenatedScriptSource(), m_PluginName, errors) Is Nothing Then
             If showCompileErrors Then
                 If ShouldShowCompileErrorBox() Then
@@ -224,7 +223,7 @@ Partial Public Class frmScript
     ''' The form state is refreshed each time the window is activated.
     ''' </summary>
     Private Sub frmScript_Activated(sender As Object, e As EventArgs) Handles Me.Activated
-        UpdateFormState()
+        set_filename_estimand_Or_errorMessage_ToGui()
     End Sub
 
     Private Sub SetupNameListsAndEditor()
@@ -298,14 +297,14 @@ Partial Public Class frmScript
         lvwErrors.Columns(1).Text = ClassLibrary1.rr.xr("")
         lvwErrors.GridLines = False
         ' An empty description keeps the designer font.
-        If m_EditorSettings.FontDescription <> "" Then
-            SetEditorFont(FontFromString(m_EditorSettings.FontDescription))
+        If m_EditorSettings.EditorFont <> "" Then
+            SetEditorFont(cstrtofont(m_EditorSettings.EditorFont))
         End If
         LoadNameLists()
         Syntax1.Document.AutoCaseCorrectEnabled = True
         Syntax1.Document.Outlining.Mode = OutliningMode.Automatic
         Syntax1.WordWrap = WordWrapType.Token
-        SetupSyntaxLanguage()
+        InitLanguage()
         ClassLibrary1.rr.LocalizeControls(Me)
         LocalizeMenuItems()
         ' Tooltips are built after localization so they use the translated menu texts.
@@ -328,8 +327,8 @@ Partial Public Class frmScript
         ComboVariableNames.BackColor = ComboParameterNames.BackColor
         ComboParameterNames.DropDownStyle = ComboBoxStyle.DropDownList
         ComboVariableNames.DropDownStyle = ComboBoxStyle.DropDownList
-        UpdateFormState()
-        AddHandler m_VBLanguage.SyntaxEditorIntelliPromptMemberListPreFilter, AddressOf VBLanguage_IntelliPromptMemberListPreFilter
+        set_filename_estimand_Or_errorMessage_ToGui()
+        AddHandler vbLanguage.SyntaxEditorIntelliPromptMemberListPreFilter, AddressOf myCodeRepo_SuppressUnsupportedStatementChecks
         If m_PluginName <> "" Then
             If ScriptSource.Item3.Trim() <> "" Then
                 If Not ScriptSource.Item3.Contains("") Then
@@ -353,13 +352,13 @@ Partial Public Class frmScript
     End Function
 
     Private Sub FillLanguageCombo()
-        ToolStripComboBoxLanguage.Items.Add(ClassLibrary1.rr.xr(LoggingLanguageName(frmScript.LoggingLanguages.CSharp)))
-        ToolStripComboBoxLanguage.Items.Add(ClassLibrary1.rr.xr(LoggingLanguageName(frmScript.LoggingLanguages.FSharp)))
-        ToolStripComboBoxLanguage.Items.Add(ClassLibrary1.rr.xr(LoggingLanguageName(frmScript.LoggingLanguages.PowerShell)))
-        ToolStripComboBoxLanguage.Items.Add(ClassLibrary1.rr.xr(LoggingLanguageName(frmScript.LoggingLanguages.Python)))
+        ToolStripComboBoxLanguage.Items.Add(ClassLibrary1.rr.xr(GetLoggingLanguageString(frmScript.LoggingLanguages.CSharp)))
+        ToolStripComboBoxLanguage.Items.Add(ClassLibrary1.rr.xr(GetLoggingLanguageString(frmScript.LoggingLanguages.FSharp)))
+        ToolStripComboBoxLanguage.Items.Add(ClassLibrary1.rr.xr(GetLoggingLanguageString(frmScript.LoggingLanguages.PowerShell)))
+        ToolStripComboBoxLanguage.Items.Add(ClassLibrary1.rr.xr(GetLoggingLanguageString(frmScript.LoggingLanguages.Python)))
         ' The current language is added as its own final entry and selected, so the selection is
         ' always the last item.
-        Dim selectedIndex As Integer = ToolStripComboBoxLanguage.Items.Add(ClassLibrary1.rr.xr(LoggingLanguageName(m_LoggingLanguage)))
+        Dim selectedIndex As Integer = ToolStripComboBoxLanguage.Items.Add(ClassLibrary1.rr.xr(GetLoggingLanguageString(m_LoggingLanguage)))
         ToolStripComboBoxLanguage.SelectedIndex = selectedIndex
     End Sub
 
@@ -406,7 +405,7 @@ Partial Public Class frmScript
     ''' Matching ignores case by lowering both sides and scans the whole list.
     ''' </summary>
     Private Function IsParameterName(name As String) As Boolean
-        For Each parameterName As String In m_NameLists.ParameterNames
+        For Each parameterName As String In _nameLists.ParameterNames
             If parameterName.ToLower() = name.ToLower() Then
                 Return True
             End If
@@ -418,7 +417,7 @@ Partial Public Class frmScript
     ''' Matching ignores case by lowering both sides and scans the whole list.
     ''' </summary>
     Private Function IsVariableName(name As String) As Boolean
-        For Each variableName As String In m_NameLists.VariableNamesAll
+        For Each variableName As String In _nameLists.VariableNamesAll
             If variableName.ToLower() = name.ToLower() Then
                 Return True
             End If

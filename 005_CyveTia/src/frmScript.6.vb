@@ -6,10 +6,9 @@ Imports ActiproSoftware.SyntaxEditor.Addons.CSharp
 Imports ActiproSoftware.SyntaxEditor.Addons.VB
 
 Namespace CyveTia
-Partial Public Class frmScript
+Partial Public Class FrmScript
     Inherits Form
 
-    Dim nameLists As NameLists
     Dim _editorLoaded As Boolean
 
 #Region "Constants"
@@ -30,33 +29,33 @@ Partial Public Class frmScript
         If insertAt <> -1 Then
             Dim declarations As New StringBuilder
             declarations.AppendLine("" & VariablesClassName)
-            For Each variableName As String In nameLists.VariableNamesAll
+            For Each variableName As String In _nameLists.VariableNamesAll
                 declarations.AppendLine("" & variableName & "")
             Next
             declarations.AppendLine("")
             declarations.AppendLine("" & ParametersClassName)
-            For Each parameterName As String In nameLists.ParameterNames
+            For Each parameterName As String In _nameLists.ParameterNames
                 declarations.AppendLine("" & parameterName & "")
             Next
             declarations.AppendLine("")
             code.Insert(insertAt, declarations.ToString)
         End If
-        For Each variableName As String In nameLists.VariableNamesAll
+        For Each variableName As String In _nameLists.VariableNamesAll
             code.AppendLine("" & VariablesClassName & "/" & variableName & "" & variableName & "")
         Next
         code.AppendLine()
-        For Each variableName As String In nameLists.VariableNamesAll
+        For Each variableName As String In _nameLists.VariableNamesAll
             ' Reserved names keep their first mapping but get no reverse assignment.
             If Not isReservedVariableName(variableName) Then
                 code.AppendLine("" & variableName & "" & VariablesClassName & "/" & variableName)
             End If
         Next
         code.AppendLine()
-        For Each parameterName As String In nameLists.ParameterNames
+        For Each parameterName As String In _nameLists.ParameterNames
             code.AppendLine("" & ParametersClassName & "/" & parameterName & "" & parameterName & "")
         Next
         code.AppendLine()
-        For Each parameterName As String In nameLists.ParameterNames
+        For Each parameterName As String In _nameLists.ParameterNames
             If Not isReservedParameterName(parameterName) Then
                 code.AppendLine("" & parameterName & "" & ParametersClassName & "/" & parameterName)
             End If
@@ -139,19 +138,19 @@ Partial Public Class frmScript
         ' is then cancelled.
         SaveChanges()
 
-        Dim found As Boolean = CheckAllForms()
+        Dim found As Boolean = OKToOverWrite()
         If found Then
             e.Cancel = True
             Exit Sub
         End If
 
         ' The size and the instance flag below change only when the close goes ahead.
-        RemoveHandler vbLanguage.SyntaxEditorIntelliPromptMemberListPreFilter, AddressOf vbLanguage_IntelliPromptMemberListPreFilter
+        RemoveHandler vbLanguage.SyntaxEditorIntelliPromptMemberListPreFilter, AddressOf myCodeRepo_SuppressUnsupportedStatementChecks
         Dim settings As New CRegSettings
         settings.SaveSettingD(_cProgramInWrite, "PluginEditorHeight", Height)
         settings.SaveSettingD(_cProgramInWrite, "PluginEditorWidth", Width)
 
-        Trace.Listeners.Remove("ScriptTraceListener")
+        Trace.Listeners.Remove(rs.cs("tlsynedtab"))
 
         ' Cleared only here, after every cancel path, so the flag stays true while the form is
         ' merely hidden.
@@ -261,7 +260,7 @@ Partial Public Class frmScript
     End Function
 
     Public Sub FileOpen(fileName As String)
-        Dim errorMessage As String = GetStatusEstimandToEstimatefilebody(fileName)
+        Dim errorMessage As String = InternalOpenFile(fileName)
         acontrol.Filename = fileName
         updateUseThisPluginCheck()
     End Sub
@@ -293,14 +292,14 @@ Partial Public Class frmScript
         ' controls.
         Dim userfunctions1 As Boolean = (PluginFilename <> "" AndAlso PluginFilename <> "/")
         setMenuItemUseThisPlugin_Enabled(userfunctions1)
-        ToolStripMenuItem_DisplayFullPath.Checked = acontrol.estimateIsUseful
+        ToolStripMenuItem_DisplayFullPath.Checked = DocInfo.StatusBarShowFullPath
 
         Dim estimandSourceFullPath As String = GetUserFunctionEditorUseThisFilePath()
         Dim estimandSourceFilename As String = System.IO.Path.GetFileNameWithoutExtension(estimandSourceFullPath)
         Dim estimandSourceToText As String
         ' The display-full-path setting picks between the full path and the bare name without
         ' extension.
-        If acontrol.estimateIsUseful Then
+        If DocInfo.StatusBarShowFullPath Then
             estimandSourceToText = estimandSourceFullPath
         Else
             estimandSourceToText = estimandSourceFilename

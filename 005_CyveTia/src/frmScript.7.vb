@@ -4,7 +4,7 @@ Imports ActiproSoftware.SyntaxEditor
 Imports ClassLibrary1
 
 Namespace CyveTia
-Partial Public Class frmScript
+Partial Public Class FrmScript
     Inherits Form
 
 #Region "Members and file opening and saving"
@@ -39,11 +39,11 @@ Partial Public Class frmScript
         ' are already lower case.
         Select Case parts.Extension.ToLower
             Case C_PSP, ".pspb", C_PSS.ToLower
-                If CustomCode.defaultLanguage <> CustomCode.Languages.VB Then SwitchDefaultLanguages(CustomCode.Languages.VB)
+                If CustomCode.defaultLanguage <> CustomCode.Languages.VB Then set_current_simple_language(CustomCode.Languages.VB)
             Case C_SPPS, C_SPSB.ToLower
-                If CustomCode.defaultLanguage <> CustomCode.Languages.CSharp Then SwitchDefaultLanguages(CustomCode.Languages.CSharp)
+                If CustomCode.defaultLanguage <> CustomCode.Languages.CSharp Then set_current_simple_language(CustomCode.Languages.CSharp)
             Case Else
-                If CustomCode.defaultLanguage <> CustomCode.Languages.VB Then SwitchDefaultLanguages(CustomCode.Languages.VB)
+                If CustomCode.defaultLanguage <> CustomCode.Languages.VB Then set_current_simple_language(CustomCode.Languages.VB)
         End Select
 
         Dim s As String = ""
@@ -146,7 +146,7 @@ Partial Public Class frmScript
                 Case MsgBoxResult.Cancel
                     Return True
                 Case MsgBoxResult.Yes
-                    Select Case XSaveFile()
+                    Select Case AskUserToSaveExtensionToDisk()
                         Case DialogResult.OK
                             Return False
                         Case DialogResult.Cancel
@@ -210,7 +210,7 @@ Partial Public Class frmScript
                         Dim s As String = InternalOpenFile(filePath)
                         mScriptFile.SourceFile = filePath
                         PluginFilename = filePath
-                        RunCustomCodeTitle()
+                        set_filename_estimand_Or_errorMessage_ToGui()
 
                     End If
                 End If
@@ -233,7 +233,7 @@ Partial Public Class frmScript
         ' Each shortcut fires only with exactly its modifier: F5 alone runs, Alt+Enter stops,
         ' Alt+S saves. All other keys go to the help helper.
         If e.KeyCode = Keys.F5 AndAlso Not e.Control AndAlso Not e.Shift AndAlso Not e.Alt Then
-            RunCustomCode()
+            RunAll()
             e.SuppressKeyPress = True
             e.Handled = True
         ElseIf e.KeyCode = Keys.Enter AndAlso Not e.Control AndAlso Not e.Shift AndAlso e.Alt Then
@@ -241,7 +241,7 @@ Partial Public Class frmScript
             e.SuppressKeyPress = True
             e.Handled = True
         ElseIf e.KeyCode = Keys.S AndAlso e.Alt AndAlso Not e.Shift AndAlso Not e.Control Then
-            QuickSave()
+            AskUserToSaveExtensionToDisk()
             e.SuppressKeyPress = True
             e.Handled = True
         Else

@@ -1,7 +1,7 @@
 Imports System.Text
 
 Namespace CyveTia
-Partial Public Class frmScript
+Partial Public Class FrmScript
     Inherits System.Windows.Forms.Form
 
     Private IsLoaded As Boolean
@@ -147,7 +147,7 @@ Partial Public Class frmScript
         ' When simple is False, the finished tuple goes through ModifyCodeForRealProject. Whatever
         ' that returns is what the caller receives.
         If Not simple Then
-            result = ModifyCodeForRealProject(result)
+            result = ConcatenateScriptSource(result)
         End If
 
         Return result

@@ -3,16 +3,13 @@ Imports System.IO
 Imports ClassLibrary1
 
 Namespace CyveTia
-Partial Public Class frmScript
+Partial Public Class FrmScript
     Inherits System.Windows.Forms.Form
 
     Friend UseVB As Boolean
     Private CurrentEditorFontIsAllChangeable As Boolean
     Private HelpFileShipped As String
-    Private DocInfo As CodeDocument
-
-    Public Property PluginFilename As String
-    Public Property ScriptSource As Tuple(Of String, String, String)
+    Private DocInfo As CConfigGeneral
 
     Private Sub AppendNameValueWithoutText(ByVal ValueString As String, ByVal sb As StringBuilder)
         Dim s As StringBuilder = sb.Append(vbTab & vbTab & ValueString & vbCrLf)
@@ -191,20 +188,20 @@ Partial Public Class frmScript
         Try
 
 
-            If IsTextChangeLocked() Then
+            If OKToOverWrite() Then
                 Exit Sub
             Else
 
                 OpenFileDialog1.Filter = FileTypeFilter(TypeOfCodeFilesWeAllowUserToOpenOrSave())
 
-                If fixed_display() Then
+                If IsPluginScript() Then
                     OpenFileDialog1.InitialDirectory = ClassLibrary1.GetPaths.Plugins()
                 Else
                     ' Path.GetDirectoryName throws on a path with invalid characters, and a
                     ' missing DocInfo also throws here. Either case falls back to the empty
                     ' directory below instead of aborting the dialog.
                     Try
-                        OpenFileDialog1.InitialDirectory = Path.GetDirectoryName(DocInfo.SourceFilespec)
+                        OpenFileDialog1.InitialDirectory = Path.GetDirectoryName(DocInfo.EditorFilePath)
                     Catch ex As Exception
                         OpenFileDialog1.InitialDirectory = "" 'For current directory
                     End Try
@@ -214,10 +211,10 @@ Partial Public Class frmScript
                 If OpenFileDialog1.ShowDialog() = DialogResult.OK Then
                     Dim FullFilename As String = OpenFileDialog1.FileName
                     Dim SourceFile As String = GetSourceFilespecFromRegularOrReversePath(FullFilename)
-                    ' In fixed display mode the chosen file is opened, but DocInfo.SourceFilespec
+                    ' In fixed display mode the chosen file is opened, but DocInfo.EditorFilePath
                     ' and the file type name are left unchanged.
-                    If Not fixed_display() Then
-                        DocInfo.SourceFilespec = FullFilename
+                    If Not IsPluginScript() Then
+                        DocInfo.EditorFilePath = FullFilename
                         SetFileTypeName()
                     End If
                     ' The extension is compared in lower case, so ".VB" also counts. A .dll is
@@ -228,7 +225,7 @@ Partial Public Class frmScript
                     Else
                         UseVB = False
                     End If
-                    DoFileOpen()
+                    FileOpen(FullFilename)
                 End If
             End If
         Catch ex As Exception
@@ -238,18 +235,18 @@ Partial Public Class frmScript
             ' This runs on every path, including the early Exit Sub for locked text, a cancelled
             ' dialog and a caught exception, because Exit Sub inside Try still passes through
             ' Finally.
-            UpdateToolAndMenuItemStatus()
+            set_filename_estimand_Or_errorMessage_ToGui()
 
         End Try
     End Sub
 
 
     Private Sub MenuItemFileSave_Click(sender As Object, e As EventArgs) Handles MenuItemFileSave.Click
-        Dim z As DialogResult = SaveScriptFile()
+        Dim z As DialogResult = AskUserToSaveExtensionToDisk()
     End Sub
 
     Private Sub MenuItemFileSaveAs_Click(sender As Object, e As EventArgs) Handles MenuItemFileSaveAs.Click
-        Dim dresult As DialogResult = SaveScriptFileAs("")
+        Dim dresult As DialogResult = SaveScriptAs("")
     End Sub
 
     Private Sub MenuItemFilePrintPreview_Click(sender As Object, e As EventArgs) Handles MenuItemFilePrintPreview.Click
@@ -262,7 +259,7 @@ Partial Public Class frmScript
 
     Private Sub PrintPreviewFromText()
         Trace.Assert(CurrentEditorFontIsAllChangeable, "Unexpected editor state")
-        PrepareToPrintFromEditor()
+        setmyname()
         Syntax1.PrintPreview()
     End Sub
 
@@ -276,7 +273,7 @@ Partial Public Class frmScript
 
     Private Sub PrintFromText()
         Trace.Assert(CurrentEditorFontIsAllChangeable, "Unexpected editor state")
-        PrepareToPrintFromEditor()
+        setmyname()
         Syntax1.Print(True)
     End Sub
 
@@ -295,12 +292,12 @@ Partial Public Class frmScript
     Private Sub ToggleUseThisPlugin()
         ' The toolbar button's state is inverted, but the menu item's state is read next. The two
         ' must agree once SetUseThisPluginChecked returns, or the wrong filename is set.
-        SetUseThisPluginChecked(Not ToolStripButtonUseThisPlugin.Checked)
+        setMenuItemUseThisPlugin(Not ToolStripButtonUseThisPlugin.Checked)
         If MenuItemUseThisPlugin.Checked Then
-            SetPluginFilenameToUse(PluginFilename)
+            setActiveFunctionFileToUse(PluginFilename)
         Else
             ' Unchecking passes an empty name rather than PluginFilename.
-            SetPluginFilenameToUse("")
+            setActiveFunctionFileToUse("")
         End If
     End Sub
 
@@ -346,10 +343,10 @@ Partial Public Class frmScript
         ' The result is ignored. On Cancel, FontDialog1.Font still holds the font seeded from the
         ' editor, so the current font is simply reapplied.
         Dim z As DialogResult = FontDialog1.ShowDialog(Me)
-        ApplyNewFontToEditor(FontDialog1.Font)
+        SetEditorFont(FontDialog1.Font)
         ' This reads the font back from the editor rather than from the dialog, so the stored
         ' string matches what ApplyNewFontToEditor actually set.
-        DocInfo.ScriptFontFromUser = ConvertFontToString(Syntax1.Font)
+        DocInfo.EditorFont = ccfonttostr(Syntax1.Font)
     End Sub
 
     Private Sub MenuItemHelpContents_Click(sender As Object, e As EventArgs) Handles MenuItemHelpContents.Click
@@ -400,13 +397,13 @@ Partial Public Class frmScript
     Private Sub ToolStripMenuItem_DoNotUse_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem_DoNotUse.Click
         ' The menus are refreshed after clearing so they match the empty path.
         SetUserFunctionEditorUseThisFilePath("")
-        UpdateToolAndMenuItemStatus()
+        set_filename_estimand_Or_errorMessage_ToGui()
     End Sub
 
     Private Sub ToolStripMenuItem_DisplayFullPath_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem_DisplayFullPath.Click
         ' The flag is flipped first so the refresh that follows shows the new state.
-        DocInfo.user_func_ShowWholeUserFilePath = Not DocInfo.user_func_ShowWholeUserFilePath
-        UpdateToolAndMenuItemStatus()
+        DocInfo.StatusBarShowFullPath = Not DocInfo.StatusBarShowFullPath
+        set_filename_estimand_Or_errorMessage_ToGui()
     End Sub
 End Class
 End Namespace

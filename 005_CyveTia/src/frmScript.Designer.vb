@@ -1,5 +1,5 @@
 Namespace CyveTia
-Partial Class frmScript
+Partial Class FrmScript
     Inherits System.Windows.Forms.Form
 
 

@@ -3,7 +3,7 @@ Imports Zenrara.ClassLibrary1
 Imports ActiproSoftware.SyntaxEditor
 
 Namespace CyveTia
-Partial Public Class frmScript
+Partial Public Class FrmScript
     Inherits System.Windows.Forms.Form
 
     ' *********************** VARIABLES ******************************************************
