@@ -408,7 +408,7 @@ namespace PAAppViewer3
 
             long c = ColumnNumber();
             if (c != -1L)
-                return ((mshtml.IHTMLElement)((mshtml.IHTMLDOMNode)THeadElement).firstChild).children[c].innerText;
+                return ((mshtml.IHTMLElement)((mshtml.IHTMLDOMNode)THeadElement).firstChild).children[(int)c].innerText;
             else
             {
                 return "";

@@ -78,8 +78,7 @@ namespace PAAppViewer3
 				}
 				// The start directory is remembered even when the file is rejected, so the next
 				// open dialog begins in the same folder.
-				CPathDivide cPathDivide = new CPathDivide(cmdlg1Open.FileName);
-				Config.InitDir = cPathDivide.Directory;
+				Config.InitDir = System.IO.Path.GetDirectoryName(cmdlg1Open.FileName);
 			}
 			catch
 			{

@@ -2,13 +2,10 @@
 #pragma warning disable IDE1006
 
 using System;
-using Zenrara.ClassLibrary1;
 using System.Text.Json;
 using System.Text;
 using System.Windows.Forms;
-using Zenrara.DefinedNamespaces;
 using mshtml;
-using SHDocVw;
 
 namespace PAAppViewer3
 {

@@ -21,7 +21,7 @@ namespace PAAppViewer3
             // appendChild takes the node out of eParent2, so index 1 always holds the next node.
             // Index 0 stays in place because only a clone of the first child was appended.
             for (int c = 1, loopTo = i; c <= loopTo; c++)
-                ((IHTMLDOMNode)eParent1).appendChild(((IHTMLDOMNode)eParent2).childNodes(1));
+                ((IHTMLDOMNode)eParent1).appendChild(((IHTMLDOMNode)eParent2).childNodes.item(1));
         }
         private void DoVariableID()
         {
@@ -232,7 +232,7 @@ namespace PAAppViewer3
             for (i = 0; i < childrenCount; i++)
             {
                 IHTMLElement ee;
-                ee = eParent.children(i);
+                ee = eParent.children[i];
                 if (string.Equals(ee.tagName, eChild.tagName, StringComparison.OrdinalIgnoreCase))
                 {
                     tagCount = tagCount + 1;
@@ -535,7 +535,7 @@ namespace PAAppViewer3
 
                 ClassLibrary1.Rr.LocalizeControls(this);
                 TranslatePopupHelp();
-                Module1.frmPopup = new Formclass_frmPopup();
+                Module1.frmPopup = new formclass_frmPopup();
                 // Localization runs first so that the popup is built after the language is set.
                 Module1.frmPopup.Initialize(); // call after the language probably
 

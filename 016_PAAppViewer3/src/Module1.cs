@@ -11,7 +11,7 @@ namespace PAAppViewer3
     static class Module1
     {
         internal static Formclass_frmMain frmMain = null;
-        internal static Formclass_frmPopup frmPopup = null;
+        internal static formclass_frmPopup frmPopup = null;
         internal static ClassLibrary1.Formclass_frmAbout frmAbout = null;
         internal static Formclass_frmOptions frmOptions= null;
         internal static Formclass_frmXPath frmXPath = null;
@@ -108,10 +108,14 @@ namespace PAAppViewer3
             ClassLibrary1.MOutputViewer.CreateStylesheetAndTemplate();
 
         }
+        [STAThread]
         public static void Main()
         {
             ConditionalWrapAddVBClient();
             ClassLibrary1.MOutputViewer.CreateStylesheetAndTemplate();
+            // A file named on the command line opens in a stand-alone viewer.
+            string[] args = Environment.GetCommandLineArgs();
+            new CAAViewer3(true, args.Length > 1 ? System.IO.Path.GetFullPath(args[1]) : "");
         }
 
         private static string MacroRowLabel(mshtml.IHTMLElement OutputElement)

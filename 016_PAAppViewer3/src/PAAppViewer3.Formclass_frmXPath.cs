@@ -4,7 +4,6 @@ using System.Diagnostics;
 using System.Drawing;
 using System.Windows.Forms;
 using static PAAppViewer3.Lib_WhatsThis;
-using static ClassLibrary1.VBFormTools;
 
 namespace PAAppViewer3
 {

@@ -100,7 +100,7 @@ namespace PAAppViewer3
 
 	private string CellContents(mshtml.IHTMLElement ThisTBodyElement, int Row, int Column)
     {
-        return ThisTBodyElement.children(Row).children(Column-1).innerText;                
+        return ThisTBodyElement.children[Row].children[Column-1].innerText;                
     }
 
 
@@ -468,7 +468,7 @@ namespace PAAppViewer3
 
 		try
 		{
-			Module1.gHighlightedElement.ee = iEventObj.srcElement;
+			Module1.gHighlightedElement.Ee = iEventObj.srcElement;
 
 			iEventObj.cancelBubble = true;
 		}
