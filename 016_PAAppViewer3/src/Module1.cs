@@ -6,6 +6,8 @@ using mshtml;
 using ClassLibrary1;
 using System.Text.Json;
 
+[assembly: System.Runtime.CompilerServices.InternalsVisibleTo("PAAppViewer3.Tests")]
+
 namespace PAAppViewer3
 {
     static class Module1
