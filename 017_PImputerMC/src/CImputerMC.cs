@@ -1,4 +1,5 @@
 using System;
+using System.Windows.Forms;
 
 namespace PImputerMC
 {
@@ -7,8 +8,10 @@ namespace PImputerMC
     /// group from the group's recode file, shows the posterior predictive window, and drops its
     /// groups when disposed.
     /// </summary>
-    public partial class CImputerMC : IDisposable
+    public class CImputerMC : IDisposable
     {
+        private FrmPickVariables m_PickVariables;
+
         public static CImputerPersist Persist
         {
             get { return CImputerPersist.Instance; }
@@ -24,16 +27,34 @@ namespace PImputerMC
             CGibbsGroup.MakeFromRecodeFile(amyFileName);
         }
 
+        /// <summary>Opens the posterior predictive window over the groups' data.</summary>
+        public void ShowPlots(Form owner)
+        {
+            m_PickVariables = FrmPickVariables.GetInstance;
+            m_PickVariables.PosteriorPredictiveRequested -= OnPosteriorPredictiveRequested;
+            m_PickVariables.PosteriorPredictiveRequested += OnPosteriorPredictiveRequested;
+            m_PickVariables.Owner = owner;
+            m_PickVariables.Show();
+        }
+
         private void OnPosteriorPredictiveRequested()
         {
             PosteriorPredictiveRequested?.Invoke();
         }
 
-        partial void ClosePlots();
+        /// <summary>The text of one cell of the posterior predictive window's grid.</summary>
+        public string TestGetPosteriorPredictiveGridEntry(int row, int column)
+        {
+            return Convert.ToString(FrmPickVariables.GetInstance.Grid1[row, column]);
+        }
 
         public void Dispose()
         {
-            ClosePlots();
+            if (m_PickVariables != null && !m_PickVariables.IsDisposed)
+            {
+                m_PickVariables.Close();
+            }
+            m_PickVariables = null;
             ModGibbs.colGroups.Clear();
         }
     }
