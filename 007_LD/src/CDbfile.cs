@@ -14,7 +14,7 @@ namespace LD
     /// rowtype_/varname_ moments layout) and workbooks are read; other formats need drivers that
     /// are not available, and opening them reports that the file could not be opened.
     /// </summary>
-    public class CDbfile : IDisposable
+    public partial class CDbfile : IDisposable
     {
         /// <summary>A distinct value of a variable with its label and frequency.</summary>
         public struct DbValue
