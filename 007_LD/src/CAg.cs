@@ -79,7 +79,17 @@ namespace LD
                 return;
             }
             DbaseName = Path.GetFullPath(FileName);
-            DbaseType = CDbfile.DbaseTypeFromConnect(Connect);
+            // The file's extension decides where it has one that names a format (a .txt or .csv
+            // file is text whatever connect string the model file stored), otherwise Connect.
+            string connect = Connect;
+            try
+            {
+                connect = DbfileModuleCommon.ConstructConnect(Path.GetExtension(FileName).TrimStart('.'));
+            }
+            catch (Exception)
+            {
+            }
+            DbaseType = CDbfile.DbaseTypeFromConnect(connect);
             if (DbaseType == VariableDataBaseType.Text && string.IsNullOrEmpty(TableName))
             {
                 TableName = Path.GetFileNameWithoutExtension(FileName);

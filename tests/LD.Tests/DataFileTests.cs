@@ -69,7 +69,7 @@ public class DataFileTests
         CDbfile db = new CDbfile(null, "test");
         db.DbNeed(1);
         db.ag[1].Dbci.Connect = "SPSS";
-        db.ag[1].Dbci.FileName = Sample();
+        db.ag[1].Dbci.FileName = Write("sample.sav", "not read");
         db.ag[1].Dbci.FillIn("");
         Assert.Contains("could not be opened", db.GetDataDimensions(db.ag[1], true, true));
         Assert.Equal(CDbfile.MessageNoDataFile, db.GetDataDimensions(new CAg(), true, true));
