@@ -17,12 +17,12 @@ namespace PImputerMC
     /// </summary>
     public class FrmPosterior : Form
     {
-        /// <summary>The first six are offered for imputed data, the rest for parameters (Density for both).</summary>
+        /// <summary>The first six are offered for imputed data, the rest for parameters (Density for both; Contour draws as Density).</summary>
         public enum EnumPlotType { Trace, Histogram, BarsSorted, Density, Scatterplot, Bivariate, autoCorr, Contour, trace, scatter, surface, histogram2, trace2 }
 
         private static readonly EnumPlotType[] DataUnivariate = { EnumPlotType.Trace, EnumPlotType.Histogram, EnumPlotType.BarsSorted, EnumPlotType.Density };
         private static readonly EnumPlotType[] DataBivariate = { EnumPlotType.Scatterplot, EnumPlotType.Bivariate };
-        private static readonly EnumPlotType[] ParameterUnivariate = { EnumPlotType.trace, EnumPlotType.Density, EnumPlotType.Contour, EnumPlotType.autoCorr };
+        private static readonly EnumPlotType[] ParameterUnivariate = { EnumPlotType.trace, EnumPlotType.Density, EnumPlotType.autoCorr };
         private static readonly EnumPlotType[] ParameterBivariate = { EnumPlotType.scatter, EnumPlotType.surface, EnumPlotType.histogram2, EnumPlotType.trace2 };
 
         public double[] mX;
@@ -179,7 +179,6 @@ namespace PImputerMC
                 case EnumPlotType.Histogram: return "&Histogram";
                 case EnumPlotType.BarsSorted: return "&Sorted values";
                 case EnumPlotType.Density: return "&Density";
-                case EnumPlotType.Contour: return "Density (&rough)";
                 case EnumPlotType.autoCorr: return "&Autocorrelation";
                 case EnumPlotType.Scatterplot:
                 case EnumPlotType.scatter: return "&Scatterplot";
