@@ -28,6 +28,7 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor
     public class EditorViewSelection
     {
         public int CaretOffset { get; set; }
+        public TextPosition StartPosition { get; set; }
     }
 
     public class EditorViewSelectionEventArgs : RoutedEventArgs
@@ -79,6 +80,11 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor
 
         public event EventHandler<RoutedEventArgs> DocumentParseDataChanged;
         public event EventHandler<EditorViewSelectionEventArgs> ViewSelectionChanged;
+        public event EventHandler<RoutedEventArgs> UserInterfaceUpdate;
+
+        public Brush CaretBrush { get; set; }
+        public Brush SelectionMarginBackground { get; set; }
+        public Brush OutliningMarginBackground { get; set; }
 
         public IEditorView ActiveView { get; }
 
@@ -96,6 +102,7 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor
         private void OnParseDataChanged(object sender, EventArgs e)
         {
             DocumentParseDataChanged?.Invoke(this, new RoutedEventArgs());
+            UserInterfaceUpdate?.Invoke(this, new RoutedEventArgs());
         }
     }
 }
@@ -115,6 +122,7 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Highlighting
         Color? BorderColor { get; set; }
         bool? Bold { get; set; }
         bool? Italic { get; set; }
+        ActiproSoftware.Windows.Controls.Rendering.LineKind BorderKind { get; set; }
         ActiproSoftware.Windows.Controls.Rendering.LineKind UnderlineKind { get; set; }
         Color? UnderlineColor { get; set; }
     }
@@ -166,6 +174,7 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Highlighting.Implementat
         public Color? BorderColor { get; set; }
         public bool? Bold { get; set; }
         public bool? Italic { get; set; }
+        public ActiproSoftware.Windows.Controls.Rendering.LineKind BorderKind { get; set; }
         public ActiproSoftware.Windows.Controls.Rendering.LineKind UnderlineKind { get; set; }
         public Color? UnderlineColor { get; set; }
         public ActiproSoftware.Windows.Controls.SyntaxEditor.Highlighting.HighlightingStyleBorderCornerKind BorderCornerKind { get; set; }
@@ -266,5 +275,21 @@ namespace ActiproSoftware.Windows.Controls.Rendering
     {
         None,
         Solid
+    }
+}
+
+namespace ActiproSoftware.Products
+{
+    /// <summary>Records the licence that the program registers; nothing is checked here.</summary>
+    public static class ActiproLicenseManager
+    {
+        public static string Licensee { get; private set; }
+        public static string LicenseKey { get; private set; }
+
+        public static void RegisterLicense(string licensee, string licenseKey)
+        {
+            Licensee = licensee;
+            LicenseKey = licenseKey;
+        }
     }
 }

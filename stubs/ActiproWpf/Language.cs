@@ -78,6 +78,13 @@ namespace ActiproSoftware.Text.Implementation
             return new TagAggregator<T>(this);
         }
 
+        /// <summary>Replaces length characters at offset by the text; the document is parsed again.</summary>
+        public bool ReplaceText(TextChangeTypes type, int offset, int length, string text)
+        {
+            string current = CurrentSnapshot.Text;
+            return SetText(current.Substring(0, offset) + text + current.Substring(offset + length));
+        }
+
         /// <summary>Replaces the whole text (null empties it) and parses it with the language's parser.</summary>
         public bool SetText(string text)
         {

@@ -18,6 +18,11 @@ namespace ActiproSoftware.Text
         Insensitive
     }
 
+    public enum TextChangeTypes
+    {
+        Replace
+    }
+
     public enum LineTerminator
     {
         CarriageReturnNewline,
@@ -151,6 +156,7 @@ namespace ActiproSoftware.Text
         bool HasContent { get; }
         TextRange TextRange { get; }
         string GetText(LineTerminator lineTerminator);
+        string GetSubstring(int offset, int length);
         ITextSnapshotReader GetReader(int offset);
         int PositionToOffset(TextPosition position);
         TextPosition OffsetToPosition(int offset);
@@ -187,6 +193,7 @@ namespace ActiproSoftware.Text
         PropertyDictionary Properties { get; }
         ITagAggregator<T> CreateTagAggregator<T>() where T : ITag;
         bool SetText(string text);
+        bool ReplaceText(TextChangeTypes type, int offset, int length, string text);
     }
 }
 
@@ -242,6 +249,11 @@ namespace ActiproSoftware.Text.Implementation
         public ITextSnapshotReader GetReader(int offset)
         {
             return new TextSnapshotReader(this, offset);
+        }
+
+        public string GetSubstring(int offset, int length)
+        {
+            return Text.Substring(offset, length);
         }
 
         public int PositionToOffset(TextPosition position)
