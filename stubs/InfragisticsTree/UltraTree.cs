@@ -53,15 +53,26 @@ namespace Infragistics.Win.UltraWinTree
         public new event NodeEventHandler AfterLabelEdit;
         public event ValidateLabelEditEventHandler ValidateLabelEdit;
 
+        private bool focusing;
+
+        /// <summary>Taking the focus selects no node (the TreeView would select the first one).</summary>
+        protected override void OnGotFocus(EventArgs e)
+        {
+            focusing = SelectedNode == null;
+            base.OnGotFocus(e);
+            if (focusing) SelectedNode = null;
+            focusing = false;
+        }
+
         protected override void OnAfterSelect(TreeViewEventArgs e)
         {
             base.OnAfterSelect(e);
-            AfterSelect?.Invoke(this, new SelectEventArgs(SelectedNodes));
+            if (!focusing) AfterSelect?.Invoke(this, new SelectEventArgs(SelectedNodes));
         }
 
         /// <summary>
         /// A changed label is first offered to ValidateLabelEdit: if cancelled, editing goes on.
-        /// Otherwise the node takes the new text before AfterLabelEdit is raised.
+        /// Otherwise AfterLabelEdit is raised once the node holds the new text.
         /// </summary>
         protected override void OnAfterLabelEdit(NodeLabelEditEventArgs e)
         {
@@ -70,14 +81,13 @@ namespace Infragistics.Win.UltraWinTree
             if (e.CancelEdit || e.Label == null || node == null) return;
             var validate = new ValidateLabelEditEventArgs(node, e.Label);
             ValidateLabelEdit?.Invoke(this, validate);
-            e.CancelEdit = true;
             if (validate.Cancel)
             {
+                e.CancelEdit = true;
                 BeginInvoke((MethodInvoker)node.BeginEdit);
                 return;
             }
-            node.Text = e.Label;
-            AfterLabelEdit?.Invoke(this, new NodeEventArgs(node));
+            BeginInvoke((MethodInvoker)(() => AfterLabelEdit?.Invoke(this, new NodeEventArgs(node))));
         }
     }
 
