@@ -154,7 +154,7 @@ namespace C1.Win.C1FlexGrid
             get { return row.Visible; }
             set
             {
-                if (!value && grid.CurrentCell != null && grid.CurrentCell.RowIndex == row.Index) grid.CurrentCell = null;
+                if (!value && grid.CurrentCell != null && grid.CurrentCell.RowIndex == row.Index) grid.SetCursor(null);
                 row.Visible = value;
             }
         }
@@ -191,7 +191,7 @@ namespace C1.Win.C1FlexGrid
             if (index < 0 || index >= rows.Count || index == row.Index) return;
             int col = grid.Col;
             bool current = grid.Row == row.Index;
-            grid.CurrentCell = null;
+            grid.SetCursor(null);
             rows.RemoveAt(row.Index);
             rows.Insert(index, row);
             if (current && col >= 0) grid.Select(index, col);
@@ -295,7 +295,7 @@ namespace C1.Win.C1FlexGrid
             get { return col.Visible; }
             set
             {
-                if (!value && grid.CurrentCell != null && grid.CurrentCell.ColumnIndex == col.Index) grid.CurrentCell = null;
+                if (!value && grid.CurrentCell != null && grid.CurrentCell.ColumnIndex == col.Index) grid.SetCursor(null);
                 col.Visible = value;
                 grid.Cols.ApplyExtendLastCol();
             }
