@@ -124,7 +124,8 @@ namespace LD
 
         /// <summary>
         /// Holds a .ZenraraLock file beside the model file while it is in use. Returns 0 when the
-        /// lock is held, 2 when another program holds it, 3 when it cannot be made.
+        /// lock is held, 1 when the folder does not allow one (a read-only folder: the model can
+        /// still be read), 2 when another program holds it, 3 when it cannot be made otherwise.
         /// </summary>
         public static int LockAmw(string path)
         {
@@ -138,6 +139,10 @@ namespace LD
                 s_Lock = new FileStream(Path.ChangeExtension(path, "ZenraraLock"), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.None, 1, FileOptions.DeleteOnClose);
                 s_LockedFile = path;
                 return 0;
+            }
+            catch (UnauthorizedAccessException)
+            {
+                return 1;
             }
             catch (IOException)
             {
