@@ -72,6 +72,11 @@ namespace WellaVik
 
 
 
+        /// <summary>
+        /// Set by DataViewer: true when the viewer runs as its own program.
+        /// </summary>
+        public bool boolGlobalStandAlone;
+
         private string PresetFileName = "";
         private string PresetTableName = "";
 
@@ -1202,7 +1207,8 @@ namespace WellaVik
         DataGridView1.ColumnHeadersVisible = true;
         DataGridView1.RowHeadersVisible = true;
         SetRowHeaders();
-        DataGridView1.AutoResizeRows(DataGridViewAutoSizeRowsMode.AllHeaders);
+        // Rows sized by their headers alone come out too short for Mono to draw the cell text.
+        DataGridView1.AutoResizeRows(DataGridViewAutoSizeRowsMode.DisplayedCells);
         DataGridView1.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.ColumnHeader);
         DataGridView1.AutoResizeRowHeadersWidth(DataGridViewRowHeadersWidthSizeMode.AutoSizeToAllHeaders);
     }
@@ -1344,7 +1350,7 @@ namespace WellaVik
             // their sizes depend on the font.
             DataGridView1.Font = ClassLibrary1.Lib_FontDialog.NewFormsFontFromOldUsingFontDialog(DataGridView1.Font);
             CConfig.Config.GridFont = new ClassLibrary1.ZenraraFont(DataGridView1.Font);
-            DataGridView1.AutoResizeRows(DataGridViewAutoSizeRowsMode.AllHeaders);
+            DataGridView1.AutoResizeRows(DataGridViewAutoSizeRowsMode.DisplayedCells);
             DataGridView1.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.ColumnHeader);
             DataGridView1.AutoResizeRowHeadersWidth(DataGridViewRowHeadersWidthSizeMode.AutoSizeToAllHeaders);
         }

@@ -193,7 +193,8 @@ namespace WellaVik
     }
 
 
-    internal static class DbfileModuleCommonDataViewer
+    [Microsoft.VisualBasic.CompilerServices.StandardModule]
+    public static class DbfileModuleCommonDataViewer
     { // Module: DbfileModuleCommonDataViewer
 
       /// <summary>
@@ -202,7 +203,7 @@ namespace WellaVik
       /// </summary>
       internal static Dictionary<string, string> ConnectStringToExtensionDictionary;
 
-      internal static void DbfileInitializeConstants()
+      public static void DbfileInitializeConstants()
       {
             ConnectStringToExtensionDictionary = new Dictionary<string, string>()
       {

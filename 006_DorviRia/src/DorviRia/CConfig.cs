@@ -6,7 +6,7 @@ namespace DorviRia
 {
     internal class CConfig
     {
-        private static string ConfigFilePath = SupportHelper.GetConfigFilesFolder() + "FileManager.ZenraraConfig2";
+        private static string ConfigFilePath = Su.GetConfigFilesFolder() + "FileManager.ZenraraConfig2";
 
         public Int32 Height { get; set; } = 400;
         public Int32 Width { get; set; } = 600;

@@ -8,6 +8,10 @@ namespace DorviRia
         public static string ThisDir;
         public static ClassLibrary1.CContextHelper gContextHelper;
         /// <summary>
+        /// The program's registry settings (window size, list font and colour).
+        /// </summary>
+        public static ClassLibrary1.CRegSettings reg = new ClassLibrary1.CRegSettings();
+        /// <summary>
         /// Set when table names carry a trailing '$', so lookups must allow for that suffix.
         /// </summary>
         public static bool TableNamesHaveTrailingDollar;

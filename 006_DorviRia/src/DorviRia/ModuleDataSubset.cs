@@ -21,10 +21,9 @@ namespace DorviRia
         // this deals with the cases where the extension varies by case (thanks Linux!)
         public const string DATASUBSET_EXTENSION = "ZenraraP";
         /// <summary>
-        /// Lowercase extension for case-insensitive matching; it differs in spelling from the
-        /// mixed-case constant above.
+        /// Lowercase extension for case-insensitive matching.
         /// </summary>
-        public const string DATASUBSET_EXTENSION_TOLOWER = "amosp";
+        public const string DATASUBSET_EXTENSION_TOLOWER = "zenrarap";
 
         /// <summary>
         /// Numeric values 0 to 2 are stored in subset files, so order must not change.

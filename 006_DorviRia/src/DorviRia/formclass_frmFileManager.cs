@@ -9,12 +9,12 @@ using System.IO;
 using System.Text;
 using WellaVik;
 using ClassLibrary1;
-using static ClassLibrary1.rr;
+using static ClassLibrary1.Rr;
 
 
 namespace DorviRia
 {
-	internal class formclass_frmFileManager : System.Windows.Forms.Form, ZenraraForm
+	internal class Formclass_frmFileManager : System.Windows.Forms.Form, IZenraraForm
 	{
 
     #region Windows Form Designer generated code
@@ -22,7 +22,7 @@ namespace DorviRia
     private IContainer components = null;
     public System.Windows.Forms.ToolTip ToolTip1;
 
-        public formclass_frmFileManager() : base()
+        public Formclass_frmFileManager() : base()
         {
             //This call is required by the Windows Form Designer.
             InitializeComponent();
@@ -70,7 +70,7 @@ namespace DorviRia
 		[System.Diagnostics.DebuggerStepThrough()]private void InitializeComponent()
 		{
             this.components = new System.ComponentModel.Container();
-			System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(formclass_frmFileManager));
+			System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(Formclass_frmFileManager));
 			this.cmdFolder = new System.Windows.Forms.Button();
 			this.cmdRefresh = new System.Windows.Forms.Button();
 			this.cmdOpen = new System.Windows.Forms.Button();
@@ -334,31 +334,31 @@ namespace DorviRia
                 XLate_BeenHere = true;
 
                 this.XLate_Extensions[1] = "ami";
-                this.XLate_Types[1] = xr("488_AMI file (v3.6)");
+                this.XLate_Types[1] = Xr("488_AMI file (v3.6)");
                 this.XLate_Extensions[2] = "amj";
-                this.XLate_Types[2] = xr("489_AMJ file (v3.6)");
+                this.XLate_Types[2] = Xr("489_AMJ file (v3.6)");
                 this.XLate_Extensions[3] = "amd";
-                this.XLate_Types[3] = xr("490_AMD file (v3.6)");
+                this.XLate_Types[3] = Xr("490_AMD file (v3.6)");
                 this.XLate_Extensions[4] = "amp";
-                this.XLate_Types[4] = xr("491_Graphics Output");
+                this.XLate_Types[4] = Xr("491_Graphics Output");
                 this.XLate_Extensions[5] = "amo";
-                this.XLate_Types[5] = xr("492_Text Output (v4)");
+                this.XLate_Types[5] = Xr("492_Text Output (v4)");
                 this.XLate_Extensions[6] = "amw";
-                this.XLate_Types[6] = xr("493_Path Diagram");
+                this.XLate_Types[6] = Xr("493_Path Diagram");
                 this.XLate_Extensions[7] = "ZenraraBasic";
-                this.XLate_Types[7] = xr("494_Zenrara Basic");
+                this.XLate_Types[7] = Xr("494_Zenrara Basic");
                 this.XLate_Extensions[8] = "ZenraraP";
-                this.XLate_Types[8] = xr("495_Data Summary");
+                this.XLate_Types[8] = Xr("495_Data Summary");
                 this.XLate_Extensions[9] = "ZenraraTN";
-                this.XLate_Types[9] = xr("496_Thumbnail for Path Diagram Viewer");
+                this.XLate_Types[9] = Xr("496_Thumbnail for Path Diagram Viewer");
                 this.XLate_Extensions[10] = "ZenraraMatrices";
-                this.XLate_Types[10] = xr("497_Matrix Representation");
+                this.XLate_Types[10] = Xr("497_Matrix Representation");
                 this.XLate_Extensions[11] = "ZenraraTNP";
-                this.XLate_Types[11] = xr("971_Thumbnail for Table Viewer (V4)");
+                this.XLate_Types[11] = Xr("971_Thumbnail for Table Viewer (V4)");
                 this.XLate_Extensions[12] = "ZenraraOutput";
-                this.XLate_Types[12] = xr("499_Text Output");
+                this.XLate_Types[12] = Xr("499_Text Output");
                 this.XLate_Extensions[13] = "ZenraraRecode";
-                this.XLate_Types[13] = xr("12070_Data Recoding Rules");
+                this.XLate_Types[13] = Xr("12070_Data Recoding Rules");
             }
             int I = 0;
             if (ExtensionGiven)
@@ -409,7 +409,7 @@ namespace DorviRia
                     itmX = itmX_loopVariable;
                     if (itmX.Selected)
                     {
-                        Lib_Recycle.DeleteAFile(Module1.ThisDir + "\\" + DisplayName(itmX), true);
+                        Lib_Recycle.DeleteAFile(Path.Combine(Module1.ThisDir, DisplayName(itmX)), true);
                         // The check uses the bare file name, which resolves against the current
                         // directory. SetCurDir keeps that directory equal to Module1.ThisDir.
                         if (!Su.File_exists(DisplayName(itmX)))
@@ -493,25 +493,25 @@ namespace DorviRia
                 }
 
                 CPathDivide FileObj = new CPathDivide(SelectedFileName());
-                string FileName = Module1.ThisDir + "\\" + FileObj.NamePlusExtension;
+                string FileName = Path.Combine(Module1.ThisDir, FileObj.NamePlusExtension);
 
                 switch (FileObj.Extension.ToLower())
                 {
-                    case "amosp":
+                    case "zenrarap":
                         {
-                            formclass_DataViewer2 tabViewer = new formclass_DataViewer2();
+                            Formclass_DataViewer2 tabViewer = new Formclass_DataViewer2();
                             tabViewer.PresetFileAndTable(ZenraraP_FileName, ZenraraP_TableName);
                             tabViewer.ShowDialog();
                             break;
                         }
 
                     case "amw":
-                    case "amosoutput":
+                    case "zenraraoutput":
                         {
                             // The file is opened with whatever program is linked to its type,
-                            // starting in the application folder. The return code is not checked,
-                            // so a failure to open shows no message.
-                            int R = ShellExecute(Handle.ToInt32(), "open", FileName, null, Application.StartupPath, SW_NORMAL);
+                            // starting in the application folder. Where no program is linked, the
+                            // error handler reports it.
+                            Process.Start(new ProcessStartInfo(FileName) { UseShellExecute = true, WorkingDirectory = Application.StartupPath });
                             break;
                         }
 
@@ -587,7 +587,7 @@ namespace DorviRia
                 //translate the form into the selected language
                 LocalizeControls(this);
 
-                SetCurDir(CPDViewerPath.GetValue(System.IO.Directory.GetCurrentDirectory()));
+                SetCurDir(CPDViewerPath.GetValue());
 
                 #region Font and ListView1 BackColor
                 Lib_FontDialog.GetFontSettingsFromRegistry(ListView1, "FileManager\\ListView", Module1.reg);
@@ -664,7 +664,7 @@ namespace DorviRia
         {
             bool blnEdititable = true;
 
-            blnEdititable = !string.Equals(SNote, xr("470_Invalid format"), StringComparison.OrdinalIgnoreCase);
+            blnEdititable = !string.Equals(SNote, Xr("470_Invalid format"), StringComparison.OrdinalIgnoreCase);
 
             blnEdititable = blnEdititable && !IsNoneSelectedInListView();
 
@@ -682,9 +682,9 @@ namespace DorviRia
                 string.Equals(Extension, "ami", StringComparison.OrdinalIgnoreCase) ||
                 string.Equals(Extension, "amj", StringComparison.OrdinalIgnoreCase) ||
                 string.Equals(Extension, "amd", StringComparison.OrdinalIgnoreCase) ||
-                string.Equals(Extension, "amostnp", StringComparison.OrdinalIgnoreCase) ||
+                string.Equals(Extension, "zenraratnp", StringComparison.OrdinalIgnoreCase) ||
                 string.Equals(Extension, "ZenraraBasic", StringComparison.OrdinalIgnoreCase) ||
-                string.Equals(Extension, "amostn", StringComparison.OrdinalIgnoreCase) ||
+                string.Equals(Extension, "zenraratn", StringComparison.OrdinalIgnoreCase) ||
                 string.Equals(Extension, "ZenraraRecode", StringComparison.OrdinalIgnoreCase)
                 )
             {
@@ -858,7 +858,7 @@ namespace DorviRia
                 // The About form is made on first use and then reused.
                 if (Module1.frmAbout == null)
                 {
-                    Module1.frmAbout = new formclass_frmAbout();
+                    Module1.frmAbout = new Formclass_frmAbout();
                 }
 
                 ((Form)Module1.frmAbout).ShowDialog(this);
@@ -890,7 +890,7 @@ namespace DorviRia
 
             if ((object)Module1.frmLogging == null)
             {
-                Module1.frmLogging = new ClassLibrary1.formclass_frmLogging();
+                Module1.frmLogging = new ClassLibrary1.Formclass_frmLogging();
             }
         }
 
@@ -908,7 +908,7 @@ namespace DorviRia
                 System.IO.Directory.SetCurrentDirectory(Path);
             }
             Module1.ThisDir = System.IO.Directory.GetCurrentDirectory();
-            Text = xr("434_DorviRia") + " - " + Module1.ThisDir;
+            Text = Xr("434_DorviRia") + " - " + Module1.ThisDir;
         }
 
         private int Index_Type;
@@ -928,11 +928,11 @@ namespace DorviRia
             ListView1.LabelEdit = false;
             ListView1.HideSelection = false;
             ListView1.Columns.Clear();
-            ListView1.Columns.Add(xr("471_Name"), 50, System.Windows.Forms.HorizontalAlignment.Left);
-            ListView1.Columns.Add(xr("472_Type"), 50, System.Windows.Forms.HorizontalAlignment.Left);
-            ListView1.Columns.Add(xr("473_Date"), 50, System.Windows.Forms.HorizontalAlignment.Left);
-            ListView1.Columns.Add(xr("474_Notes"), 50, System.Windows.Forms.HorizontalAlignment.Left);
-            ListView1.Columns.Add(xr("475_Size"), 50, System.Windows.Forms.HorizontalAlignment.Left);
+            ListView1.Columns.Add(Xr("471_Name"), 50, System.Windows.Forms.HorizontalAlignment.Left);
+            ListView1.Columns.Add(Xr("472_Type"), 50, System.Windows.Forms.HorizontalAlignment.Left);
+            ListView1.Columns.Add(Xr("473_Date"), 50, System.Windows.Forms.HorizontalAlignment.Left);
+            ListView1.Columns.Add(Xr("474_Notes"), 50, System.Windows.Forms.HorizontalAlignment.Left);
+            ListView1.Columns.Add(Xr("475_Size"), 50, System.Windows.Forms.HorizontalAlignment.Left);
 
             ListView1.FullRowSelect = true;
         }
@@ -950,10 +950,10 @@ namespace DorviRia
             try
             {
                 string[] FilePath = null;
-                // The "*.am*" pattern only narrows the search. A file is listed only when XLate
+                // The "*.*" pattern only narrows the search. A file is listed only when XLate
                 // knows its extension, so anything else in the folder is hidden rather than shown
                 // as unknown.
-                FilePath = Directory.GetFiles(Module1.ThisDir, "*.am*");
+                FilePath = Directory.GetFiles(Module1.ThisDir, "*.*");
                 foreach (var FileName_loopVariable in FilePath)
                 {
                     string FileName = FileName_loopVariable;
@@ -980,34 +980,34 @@ namespace DorviRia
                             if (string.IsNullOrEmpty(SNote))
                             {
                                 FilePathDivide.ReInitialize(FileName);
-                                string NamePath = Module1.ThisDir + "\\" + FilePathDivide.NameOnly;
+                                string NamePath = Path.Combine(Module1.ThisDir, FilePathDivide.NameOnly);
                                 switch (FilePathDivide.Extension.ToLower())
                                 {
                                     case "amj":
                                         if (!Su.File_exists(NamePath + ".amw"))
                                         {
-                                            SNote = xr("476_Orphan");
+                                            SNote = Xr("476_Orphan");
                                         }
                                         break;
 
-                                    case "amostn":
+                                    case "zenraratn":
                                         if (!Su.File_exists(NamePath + ".amw"))
                                         {
-                                            SNote = xr("476_Orphan");
+                                            SNote = Xr("476_Orphan");
                                         }
                                         break;
 
-                                    case "amosmatrices":
+                                    case "zenraramatrices":
                                         if (!Su.File_exists(NamePath + ".amw"))
                                         {
-                                            SNote = xr("476_Orphan");
+                                            SNote = Xr("476_Orphan");
                                         }
                                         break;
 
-                                    case "amostnp":
+                                    case "zenraratnp":
                                         if (!Su.File_exists(NamePath + ".amp"))
                                         {
-                                            SNote = xr("476_Orphan");
+                                            SNote = Xr("476_Orphan");
                                         }
                                         break;
 
@@ -1028,7 +1028,7 @@ namespace DorviRia
                                             }
                                             else
                                             {
-                                                SNote = xr("476_Orphan");
+                                                SNote = Xr("476_Orphan");
                                             }
                                         }
                                         break;
@@ -1110,15 +1110,15 @@ namespace DorviRia
 
             switch (Extension.ToLower())
             {
-                case "amosp":
+                case "zenrarap":
                     ReadResult = ReadZenraraP(FileName, false);
                     if (ReadResult == 1)
                     {
-                        f2_1_Desc = xr("476_Orphan");
+                        f2_1_Desc = Xr("476_Orphan");
                     }
                     else if (ReadResult == 2)
                     {
-                        f2_1_Desc = xr("477_Invalid format");
+                        f2_1_Desc = Xr("477_Invalid format");
                     }
                     break;
 
@@ -1127,15 +1127,15 @@ namespace DorviRia
                     // A file under 200 bytes is treated as invalid without being opened.
                     if (new System.IO.FileInfo(FileName).Length < 200)
                     {
-                        f2_1_Desc = xr("477_Invalid format");
+                        f2_1_Desc = Xr("477_Invalid format");
                     }
                     break;
 
-                case "amosmatrices":
+                case "zenraramatrices":
                     ClassLibrary1.CPathDivide divFileName = new ClassLibrary1.CPathDivide(FileName);
-                    if (!ClassLibrary1.Su.File_exists(divFileName.Directory + "\\" + divFileName.NameOnly + ".amw"))
+                    if (!ClassLibrary1.Su.File_exists(Path.Combine(divFileName.Directory, divFileName.NameOnly + ".amw")))
                     {
-                        f2_1_Desc = xr("476_Orphan");
+                        f2_1_Desc = Xr("476_Orphan");
                     }
                     break;
             }
@@ -1224,11 +1224,11 @@ namespace DorviRia
                         // description.
                         if (IsFlatFileExtension(FileObj.Extension))
                         {
-                            TextDescribe.Text = xrMacro("478_Statistics calculated from %1.", ZenraraP_FileName);
+                            TextDescribe.Text = XrMacro("478_Statistics calculated from %1.", ZenraraP_FileName);
                         }
                         else
                         {
-                            TextDescribe.Text = xrMacro2("479_Statistics from the data table, %1, in the file, %2.", Su.RemoveAnyTrailingDollars(SName), ZenraraP_FileName);
+                            TextDescribe.Text = XrMacro2("479_Statistics from the data table, %1, in the file, %2.", Su.RemoveAnyTrailingDollars(SName), ZenraraP_FileName);
                         }
 
                         HasDataSpecification = Su.StreamReaderInputInteger(inFile);
@@ -1249,12 +1249,12 @@ namespace DorviRia
                         // so the fields that follow stay aligned.
                         if (HasDataSpecification != 0)
                         {
-                            AddToDescription(CRLF + xrMacro2("480_Statistics are calculated from cases for which %1 = %2.", SelectionVariable, StrValue));
+                            AddToDescription(CRLF + XrMacro2("480_Statistics are calculated from cases for which %1 = %2.", SelectionVariable, StrValue));
                         }
 
                         NSubSpecs = Su.StreamReaderInputInteger(inFile);
 
-                        AddToDescription(CRLF + xr("481_Statistics are calculated for the following variables:"));
+                        AddToDescription(CRLF + Xr("481_Statistics are calculated for the following variables:"));
                         // With NSubSpecs of zero the heading is added with no names and no closing
                         // full stop. Otherwise the names are joined by commas and the last one is
                         // followed by ".".
@@ -1287,29 +1287,29 @@ namespace DorviRia
 
                         if (HasMissing == ModuleDataSubset.EnumHasMissing.HM_No)
                         {
-                            AddToDescription(CRLF + xr("482_There are no missing values."));
+                            AddToDescription(CRLF + Xr("482_There are no missing values."));
                         }
                         else if (HasMissing == ModuleDataSubset.EnumHasMissing.HM_Yes)
                         {
-                            AddToDescription(CRLF + xr("483_There are some missing values."));
+                            AddToDescription(CRLF + Xr("483_There are some missing values."));
                         }
 
                         if (TryResultForThisModel == ModuleDataSubset.EnumHasFit.HF_TriedAndFailed)
                         {
-                            AddToDescription("\r\n" + xr("484_There was a failed attempt to fit the saturated model."));
+                            AddToDescription("\r\n" + Xr("484_There was a failed attempt to fit the saturated model."));
                         }
                         else if (TryResultForThisModel == ModuleDataSubset.EnumHasFit.HF_TriedAndSucceeded)
                         {
-                            AddToDescription("\r\n" + xr("485_For the saturated model, 'Function of log-likelihood' =") + " " + ResultForThisModel.ToString());
+                            AddToDescription("\r\n" + Xr("485_For the saturated model, 'Function of log-likelihood' =") + " " + ResultForThisModel.ToString());
                         }
 
                         if (TryResultForIndependenceModel == ModuleDataSubset.EnumHasFit.HF_TriedAndFailed)
                         {
-                            AddToDescription("\r\n" + xr("486_There was a failed attempt to fit the independence model."));
+                            AddToDescription("\r\n" + Xr("486_There was a failed attempt to fit the independence model."));
                         }
                         else if (TryResultForIndependenceModel == ModuleDataSubset.EnumHasFit.HF_TriedAndSucceeded)
                         {
-                            AddToDescription("\r\n" + xr("487_For the independence model, 'Function of log-likelihood' =") + " " + ResultForIndependenceModel.ToString());
+                            AddToDescription("\r\n" + Xr("487_For the independence model, 'Function of log-likelihood' =") + " " + ResultForIndependenceModel.ToString());
                         }
                     }
                 }
@@ -1396,54 +1396,54 @@ namespace DorviRia
                 switch (XLate(itmX.SubItems[Index_Type].Text, false).ToLower())
                 {
                     case "ami":
-                        TextDescribe.Text = xr("461_An Zenrara Text input file (Zenrara 3.6).");
+                        TextDescribe.Text = Xr("461_An Zenrara Text input file (Zenrara 3.6).");
                         break;
 
                     case "amj":
-                        TextDescribe.Text = xrMacro("462_An Zenrara 3.6 temporary file. It can be re-created by running Zenrara Graphics 3.6 with %1amw as input.", PlusExtension);
+                        TextDescribe.Text = XrMacro("462_An Zenrara 3.6 temporary file. It can be re-created by running Zenrara Graphics 3.6 with %1amw as input.", PlusExtension);
                         break;
 
                     case "amd":
-                        TextDescribe.Text = xr("463_A Data file in Zenrara 3.6 format.");
+                        TextDescribe.Text = Xr("463_A Data file in Zenrara 3.6 format.");
                         break;
 
                     case "amp":
-                        TextDescribe.Text = xr("464_Graphics output.");
+                        TextDescribe.Text = Xr("464_Graphics output.");
                         break;
 
                     case "amo":
-                        TextDescribe.Text = xr("465_A Text Output file (Zenrara 4).");
+                        TextDescribe.Text = Xr("465_A Text Output file (Zenrara 4).");
                         break;
 
-                    case "amosoutput":
-                        TextDescribe.Text = xr("498_A Text Output file.");
+                    case "zenraraoutput":
+                        TextDescribe.Text = Xr("498_A Text Output file.");
                         break;
 
                     case "amw":
-                        TextDescribe.Text = xr("466_A path diagram file.");
+                        TextDescribe.Text = Xr("466_A path diagram file.");
                         break;
 
-                    case "amosbasic":
-                        TextDescribe.Text = xr("467_An Zenrara Basic program.");
+                    case "zenrarabasic":
+                        TextDescribe.Text = Xr("467_An Zenrara Basic program.");
                         break;
 
-                    case "amosp":
+                    case "zenrarap":
                         ReadZenraraP(PlusExtension + "ZenraraP", true);
                         break;
 
-                    case "amostn":
-                        TextDescribe.Text = xrMacro("468_Thumbnail image of the path diagram in the first group of %1amw", PlusExtension);
+                    case "zenraratn":
+                        TextDescribe.Text = XrMacro("468_Thumbnail image of the path diagram in the first group of %1amw", PlusExtension);
                         break;
 
-                    case "amostnp":
-                        TextDescribe.Text = xrMacro("970_Thumbnail image for the title when %1amp is displayed in the Table Viewer", PlusExtension);
+                    case "zenraratnp":
+                        TextDescribe.Text = XrMacro("970_Thumbnail image for the title when %1amp is displayed in the Table Viewer", PlusExtension);
                         break;
 
-                    case "amosmatrices":
-                        TextDescribe.Text = xrMacro("469_Matrix representation for the model specified in %1amw", PlusExtension);
+                    case "zenraramatrices":
+                        TextDescribe.Text = XrMacro("469_Matrix representation for the model specified in %1amw", PlusExtension);
                         break;
-                    case "amosrecode":
-                        TextDescribe.Text = xr("12072_Data recoding rules.");
+                    case "zenrararecode":
+                        TextDescribe.Text = Xr("12072_Data recoding rules.");
                         break;
 
                 }
@@ -1500,11 +1500,11 @@ namespace DorviRia
                 ListViewItemComparer.DataType DT;
                 if (e.Column == Index_Date)
                 {
-                    DT = ListViewItemComparer.DataType.ATime;
+                    DT = ListViewItemComparer.DataType.xDate;
                 }
                 else
                 {
-                    DT = ListViewItemComparer.DataType.AString;
+                    DT = ListViewItemComparer.DataType.xString;
                 }
                 ListViewItemComparer Comparer = new ListViewItemComparer(e.Column, DT, ListView1_ColumnClick_SortBackwards);
 
