@@ -67,6 +67,10 @@ namespace WellaVik
         internal string data1_DatabaseName;
         internal string data1_ConnectionString;
         internal OleDbConnection data1_theConnection;
+        /// <summary>
+        /// The sheets of the open Excel workbook, or null for other files.
+        /// </summary>
+        internal DataSet data1_ExcelSheets;
         internal string data1_strSQL;
 
 
@@ -675,8 +679,14 @@ namespace WellaVik
                 {
                     data1_DatabaseName = fileName;
                     data1_ConnectionString = Su.MakeAdoConnectionString(ConnectString, data1_DatabaseName, fileName);
-                    data1_theConnection = new OleDbConnection(data1_ConnectionString);
-                    data1_theConnection.Open();
+                    // The Excel OLE DB providers are Windows components: ExcelDataReader reads the
+                    // workbook instead, into the tables that the provider would give.
+                    data1_ExcelSheets = Su.IsConnectExcel(ConnectString) ? Module1.ReadExcelSheets(fileName) : null;
+                    if (data1_ExcelSheets == null)
+                    {
+                        data1_theConnection = new OleDbConnection(data1_ConnectionString);
+                        data1_theConnection.Open();
+                    }
                     Module1.DisplayListOfTables(this, data1_theConnection, GivenTableName);
                     ShowListbox();
                 }
@@ -1021,10 +1031,19 @@ namespace WellaVik
                     // The name goes between square brackets, so spaces in sheet or table names
                     // still work in the SQL.
                     data1_strSQL = "SELECT * FROM [" + StoredTrimmedTableName + "]";
-                    var storedCommand = new OleDbCommand(data1_strSQL, data1_theConnection);
-                    var StoredAdapter = new OleDbDataAdapter(storedCommand);
+                    OleDbCommand storedCommand = null;
+                    OleDbDataAdapter StoredAdapter = null;
                     var storedDataTable = new DataTable();
-                    StoredAdapter.Fill(storedDataTable);
+                    if (storedIsConnectExcel && data1_ExcelSheets != null)
+                    {
+                        storedDataTable = data1_ExcelSheets.Tables[StoredTrimmedTableName].Copy();
+                    }
+                    else
+                    {
+                        storedCommand = new OleDbCommand(data1_strSQL, data1_theConnection);
+                        StoredAdapter = new OleDbDataAdapter(storedCommand);
+                        StoredAdapter.Fill(storedDataTable);
+                    }
                     int storedDataTable_Columns_Count = storedDataTable.Columns.Count;
                     // The array is one longer than the column count, and only indexes 0 to count-1
                     // are used.
@@ -1144,8 +1163,8 @@ namespace WellaVik
                     }
                     AfterSetDataSource();
                     storedDataTable.Dispose();
-                    StoredAdapter.Dispose();
-                    storedCommand.Dispose();
+                    StoredAdapter?.Dispose();
+                    storedCommand?.Dispose();
                     SetRowHeaders();
                 }
             }

@@ -28,13 +28,13 @@ namespace WellaVik
       List1.Items.Clear();
       List1.SelectedIndex = -1;
       string titleTableName = RemoveAnyTrailingDollarOrColon(LGivenTableName);
-      DataTable dt = aConnection.GetSchema("tables"); // as I recall this is some kind of odd way to get the schema of the file
+      DataTable dt = frmDataViewer.data1_ExcelSheets != null ? ExcelSchema(frmDataViewer.data1_ExcelSheets) : aConnection.GetSchema("tables"); // as I recall this is some kind of odd way to get the schema of the file
                                                       // anyway, it sets a "table" to the values of the schema
       short iii = checked((short)dt.Rows.Count);
 
       if (iii == 0)
       {
-        MessageBox.Show(Rr.XrMacro("264_Either the file, %1, does not exist or it contains no data tables.", aConnection.DataSource));
+        MessageBox.Show(Rr.XrMacro("264_Either the file, %1, does not exist or it contains no data tables.", frmDataViewer.data1_DatabaseName));
       }
       else
       {
@@ -65,7 +65,7 @@ namespace WellaVik
         {
           if (!string.IsNullOrEmpty(titleTableName))
           {
-            MessageBox.Show(Rr.XrMacro2("265_There is no table called %1 in the file, %2.", titleTableName, aConnection.DataSource));
+            MessageBox.Show(Rr.XrMacro2("265_There is no table called %1 in the file, %2.", titleTableName, frmDataViewer.data1_DatabaseName));
           }
         }
 
@@ -78,6 +78,53 @@ namespace WellaVik
       }
     }
   
+
+  /// <summary>
+  /// Reads every sheet of an Excel workbook as the Excel OLE DB provider gives it with HDR=No:
+  /// one table per sheet, named "sheet$", columns F1, F2, ..., the sheet's first row as row 0.
+  /// </summary>
+  public static DataSet ReadExcelSheets(string fileName)
+  {
+    var sheets = new DataSet();
+    using (var stream = System.IO.File.OpenRead(fileName))
+    using (var reader = ExcelDataReader.ExcelReaderFactory.CreateReader(stream))
+    {
+      do
+      {
+        DataTable table = sheets.Tables.Add(reader.Name + "$");
+        for (int i = 0; i < reader.FieldCount; i++)
+        {
+          table.Columns.Add("F" + (i + 1), typeof(object));
+        }
+        while (reader.Read())
+        {
+          DataRow row = table.NewRow();
+          for (int i = 0; i < reader.FieldCount; i++)
+          {
+            row[i] = reader.GetValue(i) ?? DBNull.Value;
+          }
+          table.Rows.Add(row);
+        }
+      } while (reader.NextResult());
+    }
+    sheets.AcceptChanges();
+    return sheets;
+  }
+
+  /// <summary>
+  /// The provider's table list ("tables" schema) for the sheets read by ReadExcelSheets.
+  /// </summary>
+  private static DataTable ExcelSchema(DataSet sheets)
+  {
+    var schema = new DataTable();
+    schema.Columns.Add("table_name");
+    schema.Columns.Add("TABLE_TYPE");
+    foreach (DataTable table in sheets.Tables)
+    {
+      schema.Rows.Add(table.TableName, "TABLE");
+    }
+    return schema;
+  }
 
   public static string RemoveAnyTrailingDollarOrColon(string sss)
   {
