@@ -1212,7 +1212,7 @@ public static class Su
         }
         else if (CanPrependTo(RelativePath)) 
         {
-            result = GetBasePath(BasePathOrFile) + "\\" + RelativePath;
+            result = GetBasePath(BasePathOrFile) + System.IO.Path.DirectorySeparatorChar + RelativePath;
         }
         else 
         {
@@ -1254,7 +1254,7 @@ public static class Su
         {
             return false;
         }
-        if (Path.StartsWith("\\")) 
+        if (Path.StartsWith("\\") || Path.StartsWith("/")) 
         {
             return false;
         }
