@@ -14,7 +14,7 @@ namespace LD
     /// rowtype_/varname_ moments layout) and workbooks are read; other formats need drivers that
     /// are not available, and opening them reports that the file could not be opened.
     /// </summary>
-    public partial class CDbfile : IDisposable
+    public class CDbfile : IDisposable
     {
         /// <summary>A distinct value of a variable with its label and frequency.</summary>
         public struct DbValue
@@ -115,6 +115,14 @@ namespace LD
                 case CDatabaseFormat.Rds: return VariableDataBaseType.R;
                 default: return VariableDataBaseType.Uninitialized;
             }
+        }
+
+        /// <summary>Opens the data viewer (011) on a data file and table.</summary>
+        public static void DBFileDataViewer(string fileName, string tableName)
+        {
+            WellaVik.Formclass_DataViewer2 viewer = new WellaVik.Formclass_DataViewer2();
+            viewer.PresetFileAndTable(fileName, tableName);
+            viewer.Show();
         }
 
         #region Model file lock
