@@ -5,12 +5,13 @@ namespace PImputerMC
 {
     /// <summary>
     /// The imputer that the engine and the recode editor create: it makes one Gibbs group per data
-    /// group from the group's recode file, shows the posterior predictive window, and drops its
-    /// groups when disposed.
+    /// group from the group's recode file, shows the posterior predictive window, and drops the
+    /// groups it made when disposed.
     /// </summary>
     public class CImputerMC : IDisposable
     {
         private FrmPickVariables m_PickVariables;
+        private readonly System.Collections.Generic.List<CGibbsGroup> m_Groups = new System.Collections.Generic.List<CGibbsGroup>();
 
         public static CImputerPersist Persist
         {
@@ -24,7 +25,7 @@ namespace PImputerMC
         /// <summary>Makes the next group from its recode file and the raw data the data layer wrote for it.</summary>
         public void MakeNewGibbsGroup(string amyFileName)
         {
-            CGibbsGroup.MakeFromRecodeFile(amyFileName);
+            m_Groups.Add(CGibbsGroup.MakeFromRecodeFile(amyFileName));
         }
 
         /// <summary>Opens the posterior predictive window over the groups' data.</summary>
@@ -55,7 +56,15 @@ namespace PImputerMC
                 m_PickVariables.Close();
             }
             m_PickVariables = null;
-            ModGibbs.colGroups.Clear();
+            // Only this imputer's groups go; another imputer in the program keeps its own.
+            for (int i = ModGibbs.colGroups.Count; i >= 1; i--)
+            {
+                if (m_Groups.Contains((CGibbsGroup)ModGibbs.colGroups[i]))
+                {
+                    ModGibbs.colGroups.Remove(i);
+                }
+            }
+            m_Groups.Clear();
         }
     }
 }
