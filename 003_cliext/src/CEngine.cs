@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 
-public class CEngine : IDisposable {
+public partial class CEngine : IDisposable {
 	private F_PassValueDelegate thePassValue = null;
 
 	private string user_libname = "";
@@ -23,7 +23,7 @@ public class CEngine : IDisposable {
 	public int parse1_n_unobservedvariables;
 	public string project_name = "";
 	public string wls_filename = "";
-	public List<CParameter> ParameterVector=new List<CParameter>();
+	internal List<CParameter> ParameterVector=new List<CParameter>();
 
 	/// <summary>
 	/// This is indexed by matrix number. Entries with an empty string have no named matrix. The
@@ -177,10 +177,10 @@ public class CEngine : IDisposable {
 	public unsafe CBiasTracker* BiasTracker;
 
 	public int[,] isumf=new int[11,21];
-	public double[] cclock_ctime = new double[17];
-	public double[] cclock_ctime2 = new double[17];
+	public double[] cclock_ctime = new double[18];
+	public double[] cclock_ctime2 = new double[18];
 	public double cclock_told;
-	public int[] cclock_ktime = new int[17];
+	public int[] cclock_ktime = new int[18];
 	public int cclock_kold;
 
 	public unsafe double* FwGradient;
@@ -1234,7 +1234,7 @@ public class CEngine : IDisposable {
 			if (GotFlags[60]!=0 && Module1.SaturatedOK(this)) {
 				saturated_model.nparams=Module1.SaturatedNparams(this);
 				saturated_model.ndf=0;
-				saturated_model.f=0.0;
+				saturated_model.FitValue=0.0;
 				if (Module1.IndependenceOK(this)) {
 					null_model.nparams=Module1.IndependenceNparams(this);
 					{
@@ -1246,7 +1246,7 @@ public class CEngine : IDisposable {
 					// The independence discrepancy is taken relative to the saturated fit. For
 					// example, a preset independence fit of 150.0 and a saturated fit of 10.0 give
 					// f 140.0.
-					null_model.f=Module1.IndependenceFit(this)-Module1.SaturatedFit(this);
+					null_model.FitValue=Module1.IndependenceFit(this)-Module1.SaturatedFit(this);
 					m=null_model;
 					{
 						int df;
@@ -1254,7 +1254,7 @@ public class CEngine : IDisposable {
 						// With df of zero or less there is no chi-square tail, so -1.0 marks the
 						// probability as undefined. m and null_model are the same object here.
 						if (df>0) {
-							null_model.probability=Module1.ChiSquareCdf(m.f,df);
+							null_model.probability=Module1.ChiSquareCdf(m.FitValue,df);
 						} else {
 							m.probability= -1.0;
 						}
@@ -1593,7 +1593,7 @@ public class CEngine : IDisposable {
 	{
 		double returnValue;
 		try {
-			returnValue=MostRecentModel.f;
+			returnValue=MostRecentModel.FitValue;
 		}catch (QError qe) {
 			returnValue=UsualCatch(qe);
 			return returnValue;
@@ -1605,7 +1605,7 @@ public class CEngine : IDisposable {
 	{
 		double returnValue;
 		try {
-			returnValue=saturated_model.f;
+			returnValue=saturated_model.FitValue;
 		}catch (QError qe) {
 			returnValue=UsualCatch(qe);
 			return returnValue;
@@ -1617,7 +1617,7 @@ public class CEngine : IDisposable {
 	{
 		double returnValue;
 		try {
-			returnValue=null_model.f;
+			returnValue=null_model.FitValue;
 		}catch (QError qe) {
 			returnValue=UsualCatch(qe);
 			return returnValue;
@@ -1782,7 +1782,7 @@ public class CEngine : IDisposable {
 				df=MostRecentModel.ndf;
 				if (df!=0) {
 					MostRecent=MostRecentModel;
-					returnValue=Module1.practicalChinRightTail(MostRecent.f,
+					returnValue=Module1.practicalChinRightTail(MostRecent.FitValue,
 															   MostRecent.ndf,
 															   Module1.CountFreeDataPoints(this)*0.0025*df);
 					GC.KeepAlive(this);
@@ -1858,7 +1858,7 @@ public class CEngine : IDisposable {
 			if (theGroup==null) {
 				throw new QError(1,ClassLibrary1.Rr.Xr("718_There is no such group."),XmlOutput);
 			}
-			ma=theGroup.marcher.mx(MatrixNumber);
+			ma=theGroup.marcher.GetMatrix(MatrixNumber);
 			if (ma.m_nrows==0 && ma.m_ncolumns==0) {
 				throw new QError(1,ClassLibrary1.Rr.Xr("719_This matrix is not available. Be sure to use the NeedEstimates method."),XmlOutput);
 			}

@@ -101,6 +101,42 @@ public class CMatrixArchiver : System.IDisposable {
         }
     }
 
+    /// <summary>
+    /// Keeps one part (estimates, standard errors or a bound) of matrix MatrixNumber: m x n values
+    /// of x, packed symmetric when nbig is -1, else rows of length nbig (0: n), with the 1-based
+    /// variable numbers of its rows and columns (null: 1, 2, ...).
+    /// </summary>
+    public unsafe void stow(int MatrixNumber, xxtype contents, int nbig, int m, int n, double* x, int* rowmap, int* colmap) {
+        CArchivedMatrix a = m_ArchivedMatrices[MatrixNumber];
+        bool symmetric = nbig == -1;
+        int size = symmetric ? m * (m + 1) / 2 : m * n;
+        double* copy = (double*)Module1.malloc((ulong)(size + 1) * 8uL);
+        for (int i = 0; i < m; i++) {
+            for (int j = 0; j < (symmetric ? i + 1 : n); j++) {
+                copy[symmetric ? i * (i + 1) / 2 + j : i * n + j] = symmetric ? x[i * (i + 1) / 2 + j] : x[i * (nbig > 0 ? nbig : n) + j];
+            }
+        }
+        int* rows = (int*)Module1.malloc((ulong)(m + 1) * 4uL);
+        int* columns = (int*)Module1.malloc((ulong)(n + 1) * 4uL);
+        for (int i = 0; i < m; i++) rows[i] = rowmap != null ? rowmap[i] : i + 1;
+        for (int j = 0; j < n; j++) columns[j] = colmap != null ? colmap[j] : j + 1;
+        Module1.dpd(a.m_RowMap);
+        Module1.dpd(a.m_ColumnMap);
+        a.m_RowMap = rows;
+        a.m_ColumnMap = columns;
+        a.m_shape = symmetric ? CArchivedMatrix.ShapeSymmetric : CArchivedMatrix.ShapeRectangular;
+        a.m_nrows = m;
+        a.m_ncolumns = n;
+        switch (contents) {
+            case xxtype.MC_ESTIMATES: Module1.dpd(a.m_estimates); a.m_estimates = copy; break;
+            case xxtype.MC_STANDARDERRORS: Module1.dpd(a.m_StandardErrors); a.m_StandardErrors = copy; break;
+            case xxtype.MC_PCLOWERBOUNDS: Module1.dpd(a.m_PCLowerBounds); a.m_PCLowerBounds = copy; break;
+            case xxtype.MC_PCUPPERBOUNDS: Module1.dpd(a.m_PCUpperBounds); a.m_PCUpperBounds = copy; break;
+            case xxtype.MC_BCLOWERBOUNDS: Module1.dpd(a.m_BCLowerBounds); a.m_BCLowerBounds = copy; break;
+            default: Module1.dpd(a.m_BCUpperBounds); a.m_BCUpperBounds = copy; break;
+        }
+    }
+
     public CArchivedMatrix GetMatrix(int MatrixNumber) {
         // No range check: an index outside 0 to 23 throws IndexOutOfRangeException.
         return m_ArchivedMatrices[MatrixNumber];

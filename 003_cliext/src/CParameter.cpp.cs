@@ -8,7 +8,7 @@ using System.Windows.Forms;
 /// <summary>
 /// A labelled parameter with a used flag that starts at 0.
 /// </summary>
-public class CParameter {
+internal class CParameter {
     private string m_label;
     private int m_used;
 

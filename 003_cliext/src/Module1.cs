@@ -9,307 +9,119 @@ using System.Xml;
 
 internal partial class Module1
 {
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern void free(void* memory);
+	// The C runtime and Win32 calls of the native engine, done in managed code: memory comes from
+	// the process heap (Marshal), so free and DeleteArray release what malloc, new and NewArray return.
+	internal unsafe static void free(void* memory)
+	{
+		if (memory != null) Marshal.FreeHGlobal((IntPtr)memory);
+	}
 
-	[MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern void delete(void* pointer, ulong size);
+	internal unsafe static void delete(void* pointer, ulong size)
+	{
+		free(pointer);
+	}
 
-	[MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern void* @new(ulong size);
+	internal unsafe static void* @new(ulong size)
+	{
+		return malloc(size);
+	}
 
-	[MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern void DeleteArray(void* pointer, ulong size);
+	internal unsafe static void DeleteArray(void* pointer, ulong size)
+	{
+		free(pointer);
+	}
 
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern void* malloc(ulong size);
+	internal unsafe static void* malloc(ulong size)
+	{
+		return (void*)Marshal.AllocHGlobal((IntPtr)(long)Math.Max(size, 1uL));
+	}
 
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern ulong fread(void* buffer, ulong size, ulong count, _iobuf* stream);
+	internal unsafe static void* memmove(void* destination, void* source, ulong count)
+	{
+		System.Buffer.MemoryCopy(source, destination, count, count);
+		return destination;
+	}
 
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern int fseek(_iobuf* stream, int offset, int origin);
+	internal unsafe static char* NativeWcsrchr(char* text, [MarshalAs(UnmanagedType.U2)] char c)
+	{
+		char* found = null;
+		for (; ; text++) { if (*text == c) found = text; if (*text == '\0') return found; }
+	}
 
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern void* memmove(void* destination, void* source, ulong count);
+	internal unsafe static uint GetTempFileNameW(char* pathName, char* prefix, uint unique, char* tempFileName)
+	{
+		string name = Path.Combine(new string(pathName), new string(prefix) + (unique != 0 ? unique : (uint)Environment.TickCount).ToString("X") + ".tmp");
+		for (int i = 0; i < name.Length; i++) tempFileName[i] = name[i];
+		tempFileName[name.Length] = '\0';
+		return unique != 0 ? unique : 1u;
+	}
 
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern int ftell(_iobuf* stream);
+	internal unsafe static char* NativeWcschr(char* text, [MarshalAs(UnmanagedType.U2)] char c)
+	{
+		for (; ; text++) { if (*text == c) return text; if (*text == '\0') return null; }
+	}
 
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern void* realloc(void* memory, ulong size);
+	internal unsafe static int MessageBoxW(HWND__* window, char* text, char* caption, uint type)
+	{
+		return (int)System.Windows.Forms.MessageBox.Show(new string(text), new string(caption), (System.Windows.Forms.MessageBoxButtons)(type & 0xF), (System.Windows.Forms.MessageBoxIcon)(type & 0xF0));
+	}
 
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern __crt_locale_pointers* _create_locale(int category, sbyte* locale);
+	internal unsafe static long DispatchMessageW(tagMSG* message)
+	{
+		System.Windows.Forms.Application.DoEvents();
+		return 0;
+	}
 
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern double _wcstod_l(char* text, char** end, __crt_locale_pointers* locale);
+	private unsafe static char* wcstokNext;
 
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern double wcstod(char* text, char** end);
+	internal unsafe static char* wcstok(char* text, char* delimiters, char** context)
+	{
+		char* s = text != null ? text : (context != null ? *context : wcstokNext);
+		if (s == null) return null;
+		while (*s != '\0' && NativeWcschr(delimiters, *s) != null) s++;
+		char* token = null, e = s;
+		if (*s != '\0')
+		{
+			token = s;
+			while (*e != '\0' && NativeWcschr(delimiters, *e) == null) e++;
+			if (*e != '\0') *e++ = '\0';
+		}
+		if (context != null) *context = e; else wcstokNext = e;
+		return token;
+	}
 
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern ulong fwrite(void* buffer, ulong size, ulong count, _iobuf* stream);
+	// No C stream is ever opened here; there is nothing to close.
+	internal unsafe static int fclose(_iobuf* stream)
+	{
+		return 0;
+	}
 
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern int _fileno(_iobuf* stream);
+	internal static void exit(int status)
+	{
+		Environment.Exit(status);
+	}
 
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal static extern int _setmode(int fileHandle, int mode);
+	internal unsafe static char* NativeWcsstr(char* text, char* subString)
+	{
+		string s = new string(text);
+		int k = s.IndexOf(new string(subString), StringComparison.Ordinal);
+		return k < 0 ? null : text + k;
+	}
 
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern int fflush(_iobuf* stream);
+	internal static int clock()
+	{
+		return Environment.TickCount;
+	}
 
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern char* fgetws(char* buffer, int count, _iobuf* stream);
+	internal unsafe static void* NewArray(ulong size)
+	{
+		return malloc(size);
+	}
 
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern sbyte* fgets(sbyte* buffer, int count, _iobuf* stream);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal static extern double sqrt(double x);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal static extern double pow(double x, double y);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern char* wcsncpy(char* destination, char* source, ulong count);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal static extern double fabs(double x);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern char* NativeWcsrchr(char* text, [MarshalAs(UnmanagedType.U2)] char c);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern uint GetTempFileNameW(char* pathName, char* prefix, uint unique, char* tempFileName);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern char* NativeWcschr(char* text, [MarshalAs(UnmanagedType.U2)] char c);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern int _wcsicmp(char* first, char* second);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern int MessageBoxW(HWND__* window, char* text, char* caption, uint type);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern long DispatchMessageW(tagMSG* message);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern int PeekMessageW(tagMSG* message, HWND__* window, uint filterMin, uint filterMax, uint removeMessage);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern int TranslateMessage(tagMSG* message);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern sbyte* setlocale(int category, sbyte* locale);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern char* wcstok(char* text, char* delimiters, char** context);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal static extern int _flushall();
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern int fclose(_iobuf* stream);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal static extern void exit(int status);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern char* NativeWcsstr(char* text, char* subString);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern _iobuf* _wfopen(char* fileName, char* mode);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern int spssValidateVarname(sbyte* name);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern char* _wgetenv(char* name);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern char* _itow(int value, char* buffer, int radix);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern int WideCharToMultiByte(uint codePage, uint flags, char* wideText, int wideLength, sbyte* multiByteText, int multiByteLength, sbyte* defaultChar, int* usedDefaultChar);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal static extern int clock();
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern void* calloc(ulong count, ulong size);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern int wcsncmp(char* first, char* second, ulong count);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern int* _errno();
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern sbyte** __sys_errlist();
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern _iobuf* fopen(sbyte* fileName, sbyte* mode);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern _iobuf* __acrt_iob_func(uint index);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern int ferror(_iobuf* stream);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal static extern int setmode(int fileHandle, int mode);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern int fileno(_iobuf* stream);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal static extern uint GetUserDefaultLCID();
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern int GetLocaleInfoA(uint locale, uint type, sbyte* data, int size);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern ulong mbstowcs(char* destination, sbyte* source, ulong count);
-
-	[MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern int dgeev_(sbyte* jobvl, sbyte* jobvr, int* n, double* a, int* lda, double* wr, double* wi, double* vl, int* ldvl, double* vr, int* ldvr, double* work, int* lwork, int* info);
-
-	[MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern int dspev_(sbyte* jobz, sbyte* uplo, int* n, double* ap, double* w, double* z, int* ldz, double* work, int* info);
-
-	[MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern int dsptrd_(sbyte* uplo, int* n, double* ap, double* d, double* e, double* tau, int* info);
-
-	[MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern void* NewArray(ulong size);
-
-	[MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
-	[SuppressUnmanagedCodeSecurity]
-	internal unsafe static extern void DeleteArray(void* pointer);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal static extern void Sleep(uint milliseconds);
-
-	[DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-	[MethodImpl(MethodImplOptions.Unmanaged)]
-	[SuppressUnmanagedCodeSecurity]
-	internal static extern void abort();
+	internal unsafe static void DeleteArray(void* pointer)
+	{
+		free(pointer);
+	}
 
 	[return: MarshalAs(UnmanagedType.U1)]
 	internal static bool EqualsIgnoreCase(string stringA, string stringB)
@@ -709,16 +521,6 @@ internal partial class Module1
 	internal unsafe static XmlElement ppml(XmlElement ParentNode, int m, int n, double* x_L, string UntranslatedTitle1, string UntranslatedTitle2, int nbig, ref List<ZenraraVariable> labr_L, ref List<ZenraraVariable> labc_L, int* indobr_L, int* indobc_L, int labfl, CEngine ce)
 	{
 		return ppml(ParentNode, m, n, x_L, UntranslatedTitle1, UntranslatedTitle2, nbig, ref labr_L, ref labc_L, indobr_L, indobc_L, labfl, null, 0, ce);
-	}
-
-	internal unsafe static void alphan_english(char* x, double* farg, int* key, ulong maxChars)
-	{
-		cwo(x, farg, key, maxChars, english: true);
-	}
-
-	internal unsafe static void alphan_current_locale(char* x, double* farg, int* key, ulong maxChars)
-	{
-		cwo(x, farg, key, maxChars, english: false);
 	}
 
 	internal static group_record GetGroupByNumber(int i, CEngine ce)
@@ -1126,10 +928,10 @@ internal partial class Module1
 
 	internal static void histogram_init(CHistogram x, double smallest, double largest)
 	{
-		x.n = 0;
-		x.s2 = 0.0;
+		x.SampleCount = 0;
+		x.Variance = 0.0;
 		x.xbar = 0.0;
-		x.d = 0.0;
+		x.Deviation = 0.0;
 		// Widens a degenerate range so step is never zero: largest is raised to at least smallest
 		// + |smallest|*1e-6 and at least smallest + 1e-6. For smallest = 2, largest = 2, the upper
 		// end becomes 2.000002 and step = 0.000002/14.
@@ -1160,13 +962,13 @@ internal partial class Module1
 			int num = (int)((value - x.start) / step);
 			int[] array = x.count;
 			array[num]++;
-			int num2 = x.n + 1;
-			x.n = num2;
+			int num2 = x.SampleCount + 1;
+			x.SampleCount = num2;
 			if (num2 == 1)
 			{
 				x.xbar = value;
-				x.d = value;
-				x.s2 = 0.0;
+				x.Deviation = value;
+				x.Variance = 0.0;
 				return;
 			}
 			// Welford's running update: xbar moves by d/n and s2 accumulates d*(value - new xbar),
@@ -1174,10 +976,10 @@ internal partial class Module1
 			// 2*(3-2) = 2.
 			double xbar = x.xbar;
 			double num3 = value - xbar;
-			x.d = num3;
+			x.Deviation = num3;
 			double num4 = num3 / (double)num2 + xbar;
 			x.xbar = num4;
-			x.s2 = x.d * (value - num4) + x.s2;
+			x.Variance = x.Deviation * (value - num4) + x.Variance;
 		}
 	}
 
@@ -1189,7 +991,7 @@ internal partial class Module1
 		XmlElement tablenode = ce.XmlOutput.packager.LittleStartTable(ParentNode, 3, stringTitle3, stringTitle3, helptitle);
 		// The table title is emitted even when there is nothing to draw; only the rows are
 		// skipped.
-		if (x.n == 0 || x.step == 0.0)
+		if (x.SampleCount == 0 || x.step == 0.0)
 		{
 			return;
 		}
@@ -1222,7 +1024,7 @@ internal partial class Module1
 			XmlElement xmlElement2 = packager.StartRow(tablenode, "");
 			if (i == 7)
 			{
-				packager.SprintLeft(xmlElement2, ClassLibrary1.Su.Macro("N = %1", x.n), 7609);
+				packager.SprintLeft(xmlElement2, ClassLibrary1.Su.Macro("N = %1", x.SampleCount), 7609);
 			}
 			else if (i == 8)
 			{
@@ -1231,11 +1033,11 @@ internal partial class Module1
 			}
 			else if (i == 9)
 			{
-				double num5 = x.n;
+				double num5 = x.SampleCount;
 				XmlElement xmlElement4 = packager.SprintLeft(xmlElement2, "");
 				// Standard error of the mean: sqrt(s2 / ((n-1) n)). With n = 1 the divisor is zero
 				// and the result is not finite.
-				packager.FPrintMacro1(xmlElement4, ClassLibrary1.Rr.Xr("47_S. e. = %1"), Math.Sqrt(x.s2 / ((num5 - 1.0) * num5)), 7610);
+				packager.FPrintMacro1(xmlElement4, ClassLibrary1.Rr.Xr("47_S. e. = %1"), Math.Sqrt(x.Variance / ((num5 - 1.0) * num5)), 7610);
 			}
 			else
 			{
@@ -1432,7 +1234,7 @@ internal partial class Module1
 		// nparams = -1 marks a model that is not yet fitted; RemoveUnfittedModels drops these.
 		model.probability = double.MinValue;
 		model.nparams = -1;
-		model.f = 0.0;
+		model.FitValue = 0.0;
 		model.is_defined = 0;
 		// The memory is uninitialised and comes from malloc, so it must be released with free.
 		model.AddinFitMeasures = (double*)malloc((ulong)NAddinFitMeasures * 8uL);
@@ -1499,13 +1301,13 @@ internal partial class Module1
 			if (num > 0)
 			{
 				double num2 = num;
-				double f = m.f;
+				double f = m.FitValue;
 				// Point estimate is chi-square minus df, clipped at 0 below; the bounds come from
 				// a 90% interval using the 0.05 and 0.95 points.
 				m.noncentrality = f - num2;
 				long value = bmu;
 				m.noncentrality_lo = general_find_noncentrality(num2, 0.05, f, value);
-				double num3 = (m.noncentrality_hi = general_find_noncentrality(m.ndf, 0.95, m.f, value));
+				double num3 = (m.noncentrality_hi = general_find_noncentrality(m.ndf, 0.95, m.FitValue, value));
 				if (m.noncentrality < 0.0)
 				{
 					m.noncentrality = 0.0;
@@ -1834,19 +1636,19 @@ internal partial class Module1
 
 	internal static double ComputeNestedFitRatio(model m1, model m2, model m3)
 	{
-		if (m1.ndf != 0 && m2.ndf != 0 && m3.ndf != 0 && m3.f != 0.0)
+		if (m1.ndf != 0 && m2.ndf != 0 && m3.ndf != 0 && m3.FitValue != 0.0)
 		{
 			// Blank when any model has zero df or the null model's f is zero.
-			return (m1.f / (double)m1.ndf - m2.f / (double)m2.ndf) / (m3.f / (double)m3.ndf);
+			return (m1.FitValue / (double)m1.ndf - m2.FitValue / (double)m2.ndf) / (m3.FitValue / (double)m3.ndf);
 		}
 		return double.MinValue;
 	}
 
 	internal static double ComputeNestedFitRatioMinusOne(model m1, model m2, model m3)
 	{
-		if (m1.ndf != 0 && m2.ndf != 0 && m3.ndf != 0 && m3.f != 0.0)
+		if (m1.ndf != 0 && m2.ndf != 0 && m3.ndf != 0 && m3.FitValue != 0.0)
 		{
-			return (m1.f / (double)m1.ndf - m2.f / (double)m2.ndf) / (m3.f / (double)m3.ndf - 1.0);
+			return (m1.FitValue / (double)m1.ndf - m2.FitValue / (double)m2.ndf) / (m3.FitValue / (double)m3.ndf - 1.0);
 		}
 		return double.MinValue;
 	}
@@ -1855,13 +1657,13 @@ internal partial class Module1
 	{
 		if (m1.nparams >= 0 && m2.nparams >= 0 && m3.nparams >= 0)
 		{
-			double num = m1.f - (double)m1.ndf;
+			double num = m1.FitValue - (double)m1.ndf;
 			// Noncentrality terms (f - df) are clipped at 0; the first model's value is raised to
 			// at least the second model's, so the result is never negative.
 			double num2 = ((!(num > 0.0)) ? 0.0 : num);
-			double num3 = m2.f - (double)m2.ndf;
+			double num3 = m2.FitValue - (double)m2.ndf;
 			double num4 = ((!(num3 > 0.0)) ? 0.0 : num3);
-			double num5 = m3.f - (double)m3.ndf;
+			double num5 = m3.FitValue - (double)m3.ndf;
 			double num6 = ((!(num5 > 0.0)) ? 0.0 : num5);
 			double num7 = ((!(num2 > num4)) ? num4 : num2);
 			double num8 = ((!(num6 > num4)) ? num4 : num6);
@@ -1878,12 +1680,12 @@ internal partial class Module1
 	{
 		if (m1.nparams >= 0 && m2.nparams >= 0 && m3.nparams >= 0)
 		{
-			double f = m3.f;
+			double f = m3.FitValue;
 			if (f == 0.0)
 			{
 				return double.MinValue;
 			}
-			return (m1.f - m2.f) / f;
+			return (m1.FitValue - m2.FitValue) / f;
 		}
 		return double.MinValue;
 	}
@@ -1893,12 +1695,12 @@ internal partial class Module1
 		if (m1.nparams >= 0 && m2.nparams >= 0 && m3.nparams >= 0)
 		{
 			double num = m2.ndf;
-			double f = m3.f;
+			double f = m3.FitValue;
 			if (f == num)
 			{
 				return double.MinValue;
 			}
-			return (m1.f - m2.f) / (f - num);
+			return (m1.FitValue - m2.FitValue) / (f - num);
 		}
 		return double.MinValue;
 	}
@@ -1977,7 +1779,7 @@ internal partial class Module1
 				packager.SprintLeftClass(xmlElement7, model5.name, 0, "B3");
 				packager.IPrint(xmlElement7, num4);
 				// The chi-square difference uses the larger f from the more constrained model.
-				double x = model5.f - model4.f;
+				double x = model5.FitValue - model4.FitValue;
 				dout93(xmlElement7, x, packager);
 				if (ShouldUseFitMeasures(ce) != 0)
 				{
@@ -2038,7 +1840,7 @@ internal partial class Module1
 			{
 				throw new QError(2, ClassLibrary1.Rr.Xr("718_There is no such group."), ce.XmlOutput);
 			}
-			CArchivedMatrix cArchivedMatrix = g.marcher.mx(MatrixNumber);
+			CArchivedMatrix cArchivedMatrix = g.marcher.GetMatrix(MatrixNumber);
 			// A matrix with neither row nor column map was never stored.
 			if (cArchivedMatrix.m_RowMap == null && cArchivedMatrix.m_ColumnMap == null)
 			{
@@ -2266,15 +2068,6 @@ internal partial class Module1
 		return (double)G.nsize / (double)ce.glo_nstot;
 	}
 
-	internal unsafe static double ComputeDiagonalScore(int n, double* s, int* nparams, double* diagonal, int needmo)
-	{
-		if (needmo != 0)
-		{
-			return dcc(n, s, nparams, diagonal, needmo);
-		}
-		return dcb(n, s, nparams, diagonal, 0);
-	}
-
 	internal unsafe static model null_models(CEngine ce)
 	{
 		double* ptr = null;
@@ -2341,7 +2134,7 @@ internal partial class Module1
 			fit_measures(model, group_record.weight, scov, scov, group_record.nobsvm, gfactfun(group_record, ce), ce);
 		}
 		FitMakeAllPostCallsToAddin(model.AddinFitMeasures);
-		model.f = 0.0;
+		model.FitValue = 0.0;
 		// A saturated model uses every data moment as a parameter and has zero df.
 		model.nparams = ce.DegreesOfFreedomModel;
 		model.ndf = 0;
@@ -2531,16 +2324,6 @@ internal partial class Module1
 		string text = ce.parse1_this_group.name;
 		ce.XmlOutput.Xml_NewGroupNode(text, text);
 		initgr(ce);
-	}
-
-	internal unsafe static int ValidateVariableName(char* variableName, XmlOutputter xo)
-	{
-		int result;
-		using (AnyWidthString anyWidthString = new AnyWidthString(variableName, xo))
-		{
-			result = spssValidateVarname(anyWidthString.multi());
-		}
-		return result;
 	}
 
 	internal static group_record FindGroupByName(string sGroupName, CEngine ce)
@@ -2757,11 +2540,6 @@ internal partial class Module1
 			return path + "\\";
 		}
 		return string.Copy(path);
-	}
-
-	internal static int ResolveAmosemFile(XmlOutputter xo)
-	{
-		return ddy(xo.AmosemFileName, "", xo);
 	}
 
 	internal unsafe static ulong ReadHugeBufferSize(CHugeBuffer* buffer)
@@ -3067,11 +2845,6 @@ internal partial class Module1
 		remark(advance_level, string.Format(stringFormat, aDouble, anInt), ce);
 	}
 
-	internal unsafe static char* psout_n(char* s, CEngine ce)
-	{
-		return dgq(s, 10, ce);
-	}
-
 	internal static int IsAdfOrWls(CEngine ce)
 	{
 		int glo_kftype = ce.glo_kftype;
@@ -3215,23 +2988,6 @@ internal partial class Module1
 	internal static int TriangularSize(int nvariables)
 	{
 		return (nvariables + 1) * nvariables / 2;
-	}
-
-	internal unsafe static void ComputeCovarianceOfCovariance(int* ipick, double** x, int nvariables, int ncases, double* original_covar, double* original_means, int type_of_cov, int type_of_covcov, double* covcov, int* ind, CEngine ce)
-	{
-		*ind = 0;
-		if (type_of_covcov == 1)
-		{
-			dln(nvariables, covcov);
-		}
-		else if (type_of_covcov == 2)
-		{
-			dlm(ipick, x, nvariables, ncases, original_covar, original_means, covcov);
-		}
-		else if (type_of_covcov == 3)
-		{
-			dls(ipick, x, nvariables, ncases, original_covar, type_of_cov, covcov, ind, ce);
-		}
 	}
 
 	internal unsafe static void wls_read_cleanup(_iobuf* fp_wls)
@@ -3536,11 +3292,6 @@ internal partial class Module1
 		return num4;
 	}
 
-	internal unsafe static void jfopen(JFILE* fpp, char* access, string fname, char* message, char* sourcefile, int lineno, XmlOutputter xo)
-	{
-		jfopen(fpp, access, CstrFromString(fname), message, sourcefile, lineno, xo);
-	}
-
 	internal unsafe static void ReleasePermuteTrack(permute_track* ptrack)
 	{
 	}
@@ -3625,11 +3376,6 @@ internal partial class Module1
 
 	internal unsafe static void DebugPrintVector(char* message, double* x, int n)
 	{
-	}
-
-	internal unsafe static void tridiagonalize(int n, double* a, double* b, double* c, double* wu, double* wp)
-	{
-		dmu(n, a, b, c, wu, wp);
 	}
 
 	internal unsafe static void ComputeEigenvalues(int* n, double* a, double* wr, double* wi, int* iv1, double* fv1, int* ierr)

@@ -73,13 +73,22 @@ public class group_record : System.IDisposable {
     /// </summary>
     public group_record next;
     public string name;
-    public readonly CMatrixArchiver marcher;
+    public readonly CMatrixArchiver marcher = new CMatrixArchiver();
     public int KuciFilePosition;
     public int KuciNValues;
     public int index;
     public int CouldntComputeImpliedCorrelation;
     public int CouldntComputeAllImpliedCorrelation;
     public int CouldntComputeStandardizedEffect;
+    /// <summary>
+    /// The group's model as specified (paths, covariances, variances, means, intercepts), and its
+    /// data: cases of the variables DataNames, or packed covariances and means with nsize.
+    /// </summary>
+    internal List<CModelElement> Elements = new List<CModelElement>();
+    internal string[] DataNames;
+    internal double[][] Cases;
+    internal double[] InputCovariances;
+    internal double[] InputMeans;
 
     /// <summary>
     /// Count is never negative, so the uint cast keeps its value. This throws

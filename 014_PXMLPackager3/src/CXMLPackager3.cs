@@ -74,7 +74,7 @@ namespace PXMLPackager3
             return openLine;
         }
 
-        public XmlElement AddLine(XmlElement ToNode, string S, int HelpID)
+        public XmlElement AddLine(XmlElement ToNode, string S, int HelpID = 0)
         {
             XmlElement addLine = null;
             if (SkipOutput())
@@ -139,7 +139,7 @@ namespace PXMLPackager3
             return newElement;
         }
 
-        public XmlElement AddPiece(XmlElement ToNode, string sTagName, string S, int HelpID)
+        public XmlElement AddPiece(XmlElement ToNode, string sTagName, string S, int HelpID = 0)
         {
             XmlElement addPiece = null;
             if (SkipOutput())
@@ -358,7 +358,7 @@ namespace PXMLPackager3
             return result;
         }
 
-        public XmlElement Sprint(XmlElement ToNode, string S, int HelpID)
+        public XmlElement Sprint(XmlElement ToNode, string S, int HelpID = 0)
         {
             if (SkipOutput())
             {
@@ -379,7 +379,7 @@ namespace PXMLPackager3
             return result;
         }
 
-        public XmlElement SprintRowHeader(XmlElement ToNode, string S, int HelpID)
+        public XmlElement SprintRowHeader(XmlElement ToNode, string S, int HelpID = 0)
         {
             XmlElement result = SprintGeneric("th", ToNode, S, HelpID);
             if (result != null)
@@ -451,7 +451,7 @@ namespace PXMLPackager3
             return result;
         }
 
-        public XmlElement SprintLeft(XmlElement ToNode, string S, int HelpID)
+        public XmlElement SprintLeft(XmlElement ToNode, string S, int HelpID = 0)
         {
             if (SkipOutput())
             {
@@ -460,7 +460,7 @@ namespace PXMLPackager3
             return SprintLeftGeneric("td", ToNode, S, HelpID);
         }
 
-        public XmlElement SprintLeftRowHeader(XmlElement ToNode, string S, int HelpID)
+        public XmlElement SprintLeftRowHeader(XmlElement ToNode, string S, int HelpID = 0)
         {
             XmlElement result = SprintRowHeader(ToNode, S, HelpID);
             if (result != null)
@@ -559,7 +559,7 @@ namespace PXMLPackager3
             return result;
         }
 
-        public XmlElement IPrint(XmlElement ToNode, int LValue, int HelpID)
+        public XmlElement IPrint(XmlElement ToNode, int LValue, int HelpID = 0)
         {
             if (SkipOutput())
             {
@@ -627,7 +627,7 @@ namespace PXMLPackager3
             return SprintCenter(ToNode, value.ToString(), HelpID);
         }
 
-        public XmlElement FPrint(XmlElement ToNode, double value, int HelpID)
+        public XmlElement FPrint(XmlElement ToNode, double value, int HelpID = 0)
         {
             if (SkipOutput())
             {
@@ -660,7 +660,7 @@ namespace PXMLPackager3
             return fPrintSingle;
         }
 
-        public XmlElement FPrintMacro1(XmlElement ToNode, string S, double value, int HelpID)
+        public XmlElement FPrintMacro1(XmlElement ToNode, string S, double value, int HelpID = 0)
         {
             if (SkipOutput())
             {
@@ -890,7 +890,7 @@ namespace PXMLPackager3
             return indentedNode;
         }
 
-        public XmlElement StartTable(XmlElement ToNode, ref XmlElement AboveTableNode, ref XmlElement TableNode, int NColumns, string NodeCaption, string Caption, int HelpID)
+        public XmlElement StartTable(XmlElement ToNode, ref XmlElement AboveTableNode, ref XmlElement TableNode, int NColumns, string NodeCaption, string Caption, int HelpID = 0)
         {
             if (SkipOutput())
             {
@@ -1056,8 +1056,10 @@ namespace PXMLPackager3
         public void OpenAppNode(string CurrentDatasetName, string CurrentFullFileName, string ShortAppName, string LongAppName, string HelpFileTitle, string DateTime1, string DateTime2, string DateTime3)
         {
             CPathDivide P2k = new CPathDivide(LongAppName);
-            // The base path for Save is taken from LongAppName's directory and bare file name.
-            LongProjectName = P2k.Directory + "\\" + P2k.NameOnly;
+            // The base path for Save is taken from LongAppName's directory and bare file name, with
+            // either separator.
+            string LongAppPath = LongAppName.Replace('\\', Path.DirectorySeparatorChar);
+            LongProjectName = Path.Combine(Path.GetDirectoryName(LongAppPath) ?? "", Path.GetFileNameWithoutExtension(LongAppPath));
 
             objDOM = new XmlDocument();
 
