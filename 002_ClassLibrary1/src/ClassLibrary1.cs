@@ -27,8 +27,8 @@ namespace ClassLibrary1
 		private string mExtension;
 
 		/// <summary>
-		/// Splits at the last backslash and then at the last dot of the remaining name. With no
-		/// backslash, Directory is "". With no dot, or a trailing dot, Extension is "". Example:
+		/// Splits at the last backslash or slash and then at the last dot of the remaining name. With no
+		/// separator, Directory is "". With no dot, or a trailing dot, Extension is "". Example:
 		/// "C:\a\b.txt" gives "C:\a", "b", "txt". A dot only in a folder name is not used, because
 		/// the dot search runs on the name alone.
 		/// </summary>
@@ -37,7 +37,7 @@ namespace ClassLibrary1
 			mFullPath = xFullpath;
 			checked
 			{
-				int num = xFullpath.LastIndexOf("\\") + 1;
+				int num = xFullpath.LastIndexOfAny(new[] { '\\', '/' }) + 1;
 				string text;
 				if (num == 0)
 				{
@@ -955,6 +955,27 @@ namespace ClassLibrary1
 		{
 			target.Font = Source.Font;
 			target.ForeColor = Source.ForeColor;
+		}
+
+		/// <summary>Applies the font saved in the section, if any.</summary>
+		public static void GetFontSettingsFromRegistry(Control c, string section, CRegSettings reg)
+		{
+			string name = reg.GetSetting_Renamed(section, "FontName", "");
+			if (string.IsNullOrEmpty(name)) return;
+			c.Font = new Font(name, (float)reg.GetSettingD(section, "FontSize", c.Font.SizeInPoints),
+				Su.GetFontStyle(reg.GetSettingB(section, "FontBold", false), reg.GetSettingB(section, "FontItalic", false), false, false));
+		}
+
+		/// <summary>Lets the user pick a font for the control and saves it in the section.</summary>
+		public static void SetFont(Control c, System.Windows.Forms.FontDialog dialog, string section, CRegSettings reg)
+		{
+			dialog.Font = c.Font;
+			if (dialog.ShowDialog() != DialogResult.OK) return;
+			c.Font = dialog.Font;
+			reg.SaveSetting_Renamed(section, "FontName", c.Font.Name);
+			reg.SaveSettingD(section, "FontSize", c.Font.SizeInPoints);
+			reg.SaveSettingB(section, "FontBold", c.Font.Bold);
+			reg.SaveSettingB(section, "FontItalic", c.Font.Italic);
 		}
 	}
 }
