@@ -2,6 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 
+[assembly: System.Runtime.CompilerServices.InternalsVisibleTo("Zenrara.EngineLib")]
+
 /// <summary>One element of a group's model as the caller gives it.</summary>
 internal class CModelElement
 {
@@ -316,5 +318,14 @@ public partial class CEngine
 	public double ParameterStandardErrorW(int k)
 	{
 		return ThetaCovariance != null && k >= 1 && k <= ThetaCovariance.GetLength(0) ? Math.Sqrt(ThetaCovariance[k - 1, k - 1]) : double.NaN;
+	}
+}
+
+public partial class CEngine
+{
+	/// <summary>P(X &gt; chiSquare) for a chi-square with df degrees of freedom.</summary>
+	public static double ChiSquareUpperTail(double chiSquare, double df)
+	{
+		return Module1.ChiSquareCdf(chiSquare, df);
 	}
 }

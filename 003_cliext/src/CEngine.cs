@@ -1886,7 +1886,7 @@ public partial class CEngine : IDisposable {
 	{
 		int returnValue;
 		try {
-			CMatrixArchiver theMarcher=first_group.marcher;
+			CMatrixArchiver theMarcher=first_group?.marcher;
 			switch(MatrixContents) {
 				case CMatrixArchiver.xxtype.MC_STANDARDERRORS:
 					//used to trigger bootstrap

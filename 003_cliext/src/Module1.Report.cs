@@ -19,7 +19,7 @@ internal sealed class CEstimateRow
 /// </summary>
 internal partial class Module1
 {
-	private static readonly string[] EstimateTables = { "Regression Weights:", "Standardized Regression Weights:", "Means:", "Intercepts:", "Covariances:", "Correlations:", "Variances:", "Squared Multiple Correlations:" };
+	internal static readonly string[] EstimateTables = { "Regression Weights:", "Standardized Regression Weights:", "Means:", "Intercepts:", "Covariances:", "Correlations:", "Variances:", "Squared Multiple Correlations:" };
 
 	/// <summary>The sample size that multiplies the discrepancy: N - G with unbiased moments, else N less the ChiCorrect value.</summary>
 	internal static double EffectiveN(CEngine ce)
@@ -140,7 +140,7 @@ internal partial class Module1
 		return mo == 0 ? c : Mb.Dense(c.RowCount, c.ColumnCount, (i, j) => c[i, j] - c[i, 0] * c[j, 0]);
 	}
 
-	private static bool[] Endogenous(CFitGroupSpec s)
+	internal static bool[] Endogenous(CFitGroupSpec s)
 	{
 		bool[] e = new bool[s.nv];
 		for (int k = 0; k < s.pTo.Length; k++) if (!(s.g.needmo != 0 && s.pFrom[k] == 0)) e[s.pTo[k]] = true;
@@ -148,7 +148,7 @@ internal partial class Module1
 	}
 
 	/// <summary>An unobserved exogenous variable with one path out, of fixed weight (an error term).</summary>
-	private static bool[] UniqueVariables(CFitGroupSpec s)
+	internal static bool[] UniqueVariables(CFitGroupSpec s)
 	{
 		bool[] endo = Endogenous(s), u = new bool[s.nv];
 		int[] nOut = new int[s.nv];
@@ -276,6 +276,7 @@ internal partial class Module1
 	internal unsafe static void summa(double* theta_L, model m, bool show, ref int admiss, ref int stable, CEngine.F_PassValueDelegate passValue, CEngine ce)
 	{
 		XmlOutputter xo = ce.XmlOutput;
+		summaShow = show;
 		admiss = 1;
 		stable = 1;
 		int[] got = ce.GotFlags;
@@ -298,10 +299,8 @@ internal partial class Module1
 			Archive(g, 3, cor(gm.P), all, all, true);
 			Archive(g, 4, Mb.Dense(nv, 1, (i, j) => endo[i] && cov[i, i] > 0 ? ScalarSmc(gm, cov, unique, i, mo) : 0.0), all, new[] { 0 }, false);
 
-			int[] vars = Enumerable.Range(mo, nv - mo).ToArray();
-			int[] obs = s.obs.Skip(mo).ToArray();
-			int[] rows = vars.Where(v => endo[v]).ToArray();
-			int[] cols = vars.Where(v => !unique[v] && Enumerable.Range(0, s.pTo.Length).Any(k => s.pFrom[k] == v)).ToArray();
+			int[] vars, obs, rows, cols, latent;
+			EstimateVariables(s, out vars, out obs, out rows, out cols, out latent);
 			if (got[51] != 0 && rows.Length > 0 && cols.Length > 0)
 			{
 				Matrix<double> total = gm.B - Mb.DenseIdentity(nv), direct = gm.A, indirect = total - direct;
@@ -315,7 +314,6 @@ internal partial class Module1
 					Show(EMatrixType.StandardizedIndirectEffects, g, std(indirect), rows, cols, false, ce);
 				}
 			}
-			int[] latent = vars.Where(v => Array.IndexOf(s.obs, v) < 0 && !unique[v]).ToArray();
 			if (got[55] != 0 && latent.Length > 0)
 			{
 				Matrix<double> so = Mb.Dense(obs.Length, obs.Length, (i, j) => cov[obs[i], obs[j]]);
@@ -327,7 +325,7 @@ internal partial class Module1
 			}
 			if (got[50] != 0) ShowMoments(EMatrixType.AllImpliedCovariances, g, gm.C, cov, vars, cor, ce);
 			if (got[33] != 0) ShowMoments(EMatrixType.ImpliedCovariances, g, gm.C, cov, obs, cor, ce);
-			if (got[34] != 0)
+			if (got[34] != 0 && show)
 			{
 				Matrix<double> sm = Mb.Dense(nv, nv);
 				for (int i = 0; i < s.obs.Length; i++)
@@ -351,7 +349,7 @@ internal partial class Module1
 				if (pdef == 0 && eig < -1e-10)
 				{
 					admiss = 0;
-					AddModelNote(ClassLibrary1.Su.Macro(ClassLibrary1.Rr.NoTranslate("The covariance matrix of the exogenous variables of group %1 is not positive definite: this solution is not admissible."), g.name), 0, ce);
+					if (show) AddModelNote(ClassLibrary1.Su.Macro(ClassLibrary1.Rr.NoTranslate("The covariance matrix of the exogenous variables of group %1 is not positive definite: this solution is not admissible."), g.name), 0, ce);
 				}
 			}
 			if (!IsRecursive(g))
@@ -364,10 +362,27 @@ internal partial class Module1
 				double index = 0.0;
 				for (int i = 0; i < nv; i++) index = Math.Max(index, Math.Sqrt(wr[i] * wr[i] + wi[i] * wi[i]));
 				free(a); free(wr); free(wi);
-				xo.GroupNote(ClassLibrary1.Su.Macro(ClassLibrary1.Rr.NoTranslate("Stability index = %1"), index.ToString("0.000")));
+				if (show) xo.GroupNote(ClassLibrary1.Su.Macro(ClassLibrary1.Rr.NoTranslate("Stability index = %1"), index.ToString("0.000")));
 				if (index >= 1.0) stable = 0;
 			}
 		}
+	}
+
+	/// <summary>
+	/// The variables (0-based, without the constant) of a group's matrices: all, observed, the
+	/// rows (endogenous) and columns (with effects, not unique) of the effects, and the rows
+	/// (unobserved, not unique) of the factor score weights.
+	/// </summary>
+	internal static void EstimateVariables(CFitGroupSpec s, out int[] vars, out int[] obs, out int[] rows, out int[] cols, out int[] latent)
+	{
+		bool[] endo = Endogenous(s), unique = UniqueVariables(s);
+		int mo = s.g.needmo;
+		vars = Enumerable.Range(mo, s.nv - mo).ToArray();
+		obs = s.obs.Skip(mo).ToArray();
+		rows = vars.Where(v => endo[v]).ToArray();
+		cols = vars.Where(v => !unique[v] && s.pFrom.Where((f, k) => f == v).Any()).ToArray();
+		int[] o = s.obs;
+		latent = vars.Where(v => Array.IndexOf(o, v) < 0 && !unique[v]).ToArray();
 	}
 
 	private static double ScalarSmc(CGroupMoments gm, Matrix<double> cov, bool[] unique, int v, int mo)
@@ -386,8 +401,16 @@ internal partial class Module1
 	}
 
 	/// <summary>Writes and archives the rows x columns part of x (0-based variable indices).</summary>
+	/// <summary>False while summa only archives (an evaluation for the engine's caller).</summary>
+	private static bool summaShow = true;
+
 	private unsafe static void Show(EMatrixType t, group_record g, Matrix<double> x, int[] rows, int[] cols, bool symmetric, CEngine ce)
 	{
+		if (!summaShow)
+		{
+			Archive(g, (int)t, x, rows, cols, symmetric);
+			return;
+		}
 		int m = rows.Length, n = cols.Length;
 		double* p = Buffer(x, rows, cols, symmetric);
 		int* ri = VariableIndices(rows), ci = VariableIndices(cols);

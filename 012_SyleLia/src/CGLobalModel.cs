@@ -1,6 +1,5 @@
 using ClassLibrary1;
 using MiscZenraraTypes;
-using PZenrara;
 using PXMLPersist;
 using System;
 using System.IO;
@@ -395,7 +394,7 @@ namespace SyleLia
             }
             if (!string.IsNullOrWhiteSpace(m_ap.Crit1Text))
             {
-                m_Sem.Crit1(ClassLibrary1.NumericHelper.Val(m_ap.Crit1Text));
+                m_Sem.Crit1(NumericHelper.Val(m_ap.Crit1Text));
             }
             if (!string.IsNullOrWhiteSpace(m_ap.Crit2Text))
             {

@@ -1,4 +1,3 @@
-using PZenrara;
 using System;
 
 namespace SyleLia
