@@ -11,17 +11,9 @@ namespace SyleLia
         private CEngine.FBootUserCallBack_CalculateEstimandDelegate estimandCalculate;
         private CEngine.FBootUserCallBack_EstimandLabelDelegate estimandLabel;
 
-        /// <summary>
-        /// Ends the specification once (groups, baseline models) before the first fit; the progress
-        /// window is shown from here on when it is enabled.
-        /// </summary>
+        /// <summary>Ends the specification once (groups, baseline models) before the first fit.</summary>
         private void Specify()
         {
-            if (displayEnabled && display == null)
-            {
-                display = new Formclass_EngineDisplay();
-                display.Show();
-            }
             if (Engine.SpecificationDone) return;
             Check(ce.CovPart2());
             Check(ce.FitDefaultModels());
@@ -35,21 +27,27 @@ namespace SyleLia
         {
             Specify();
             Show(Rr.NoTranslate("Fitting model ") + modelNumber);
-            return ce.FitModelByNumber(modelNumber, estimandInitialize, estimandCalculate, estimandLabel, CallBacks.PassValueCallback);
+            return Shown(ce.FitModelByNumber(modelNumber, estimandInitialize, estimandCalculate, estimandLabel, CallBacks.PassValueCallback));
         }
 
         public int FitModel(string modelName)
         {
             Specify();
             Show(Rr.NoTranslate("Fitting model ") + modelName);
-            return ce.FitModelByNameW(modelName, estimandInitialize, estimandCalculate, estimandLabel, CallBacks.PassValueCallback);
+            return Shown(ce.FitModelByNameW(modelName, estimandInitialize, estimandCalculate, estimandLabel, CallBacks.PassValueCallback));
         }
 
         public int FitAllModels()
         {
             Specify();
             Show(Rr.NoTranslate("Fitting all models"));
-            return ce.FitAllModels(estimandInitialize, estimandCalculate, estimandLabel, CallBacks.PassValueCallback);
+            return Shown(ce.FitAllModels(estimandInitialize, estimandCalculate, estimandLabel, CallBacks.PassValueCallback));
+        }
+
+        private int Shown(int result)
+        {
+            Show(result == 0 ? Rr.NoTranslate("Chi-square = ") + ce.MinimumDiscrepancy().ToString("0.000") : Rr.NoTranslate("Not fitted: ") + result);
+            return result;
         }
 
         public double Cmin() { return Engine.MinimumDiscrepancy(); }

@@ -63,7 +63,7 @@ namespace SyleLia
         private readonly LD.CDbfile db = new LD.CDbfile(null, "ZenraraEngine");
         private PImputerMC.CImputerMC imputer;
         private Formclass_EngineDisplay display;
-        private bool displayEnabled, textOutput, skipScTerm, hideShutdownErrors, packSymmetric = true, wasInverted, finished, disposed;
+        private bool textOutput, skipScTerm, hideShutdownErrors, packSymmetric = true, wasInverted, finished, disposed;
         private bool useUserDefinedEstimand = true;
 
         private CEngine Engine
@@ -132,8 +132,12 @@ namespace SyleLia
         /// <summary>Shows the engine's progress in a small window.</summary>
         public void EnableDisplay(bool Enable = true)
         {
-            displayEnabled = Enable;
-            if (!Enable && display != null)
+            if (Enable && display == null)
+            {
+                display = new Formclass_EngineDisplay();
+                display.Show();
+            }
+            else if (!Enable && display != null)
             {
                 display.Close();
                 display = null;

@@ -209,4 +209,41 @@ public class EngineTests
 		}
 		Assert.Equal(se[0], se[1]);
 	}
+
+	[Fact]
+	public unsafe void UserDefinedEstimandIsBootstrappedThroughTheCallbacks()
+	{
+		CEngine ce = NewEngine("estimand");
+		ce.zz_Bootstrap(30);
+		ce.zz_Seed(7);
+		ce.NextgroupCommand();
+		ce.PutRawData(new[] { "x", "y" }, Cases(60, 9, z => new[] { z[0], 0.5 * z[0] + z[1] }));
+		ce.SpecifyElement(1, "y", "x", "", 0, 0);
+		ce.SpecifyElement(1, "y", "e", "", 1, 1);
+		Assert.Equal(0, ce.CovPart2());
+		Assert.Equal(0, ce.FitDefaultModels());
+		int calls = 0;
+		CEngine.FBootUserCallBack_InitializeDelegate init = (ref int rows, ref int columns) => { rows = columns = 0; return 0; };
+		CEngine.FBootUserCallBack_CalculateEstimandDelegate calculate = (group, sample, count) =>
+		{
+			if (count == -1) return 1;
+			int n = 0;
+			ce.BootGetRegressionWeightsDimensions(ref n);
+			double[] w = new double[n];
+			ce.BootGetRegressionWeights(w, new int[n], new int[n]);
+			ce.resultMatrixTemp[0] = 2.0 * w[0];
+			calls++;
+			return 0;
+		};
+		CEngine.FBootUserCallBack_EstimandLabelDelegate label = (select, index, character, group) => character < 7 ? "twice b"[character] : 0;
+		Assert.Equal(0, ce.FitModelByNumber(1, init, calculate, label, null));
+		Assert.Equal(0, ce.CovPart4());
+		ce.XmlOutput.Save();
+		Assert.Equal(2 + 30, calls);
+		var doc = System.Xml.Linq.XDocument.Load(Path.Combine(Path.GetTempPath(), "EngineTests_estimand.ZenraraOutput"));
+		var se = doc.Descendants("div").First(d => (string)d.Attribute("ntype") == "bootstrapstandarderrors").Descendants("tr")
+			.Select(r => r.Elements().Select(c => (string)c).ToArray()).Where(c => c.Length > 3 && c[1] != "SE").ToList();
+		double b = double.Parse(se.First(c => c[2] == "x")[3]), twice = double.Parse(se.First(c => c[0] == "twice b")[3]);
+		Assert.Equal(2.0 * b, twice, 2);
+	}
 }
