@@ -2,15 +2,9 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using ClassLibrary1;
-using SharedExtensionMethodsForZenrara;
-using LibraryColorAccess;
-using AppViewerExtensionMethods;
 using SyleLia;
 
 using SyleLia.t;
-using EngineU;
-using LibraryModelVariableDictionary;
-using XmlPersist;
 
 namespace SyleLia
 {
