@@ -34,9 +34,10 @@ public class XmlOutputter
 		packager.OpenAppNode("", projectName, Path.GetFileName(projectName), projectName, "", now, now, now);
 	}
 
+	/// <summary>Writes the document, unless output is suppressed.</summary>
 	public void Save()
 	{
-		packager.Save();
+		if (!suppressing) packager.Save();
 	}
 
 	public XmlElement Xml_GetRootNode()
