@@ -301,30 +301,29 @@ internal partial class Module1
 
 			int[] vars, obs, rows, cols, latent;
 			EstimateVariables(s, out vars, out obs, out rows, out cols, out latent);
-			if (got[51] != 0 && rows.Length > 0 && cols.Length > 0)
+			// Every matrix is archived for the engine's callers; the options decide what is shown.
+			if (rows.Length > 0 && cols.Length > 0)
 			{
 				Matrix<double> total = gm.B - Mb.DenseIdentity(nv), direct = gm.A, indirect = total - direct;
-				Show(EMatrixType.TotalEffects, g, total, rows, cols, false, ce);
-				Show(EMatrixType.DirectEffects, g, direct, rows, cols, false, ce);
-				Show(EMatrixType.IndirectEffects, g, indirect, rows, cols, false, ce);
-				if (got[32] != 0)
-				{
-					Show(EMatrixType.StandardizedTotalEffects, g, std(total), rows, cols, false, ce);
-					Show(EMatrixType.StandardizedDirectEffects, g, std(direct), rows, cols, false, ce);
-					Show(EMatrixType.StandardizedIndirectEffects, g, std(indirect), rows, cols, false, ce);
-				}
+				bool effects = got[51] != 0, standardized = effects && got[32] != 0;
+				Show(EMatrixType.TotalEffects, g, total, rows, cols, false, ce, effects);
+				Show(EMatrixType.DirectEffects, g, direct, rows, cols, false, ce, effects);
+				Show(EMatrixType.IndirectEffects, g, indirect, rows, cols, false, ce, effects);
+				Show(EMatrixType.StandardizedTotalEffects, g, std(total), rows, cols, false, ce, standardized);
+				Show(EMatrixType.StandardizedDirectEffects, g, std(direct), rows, cols, false, ce, standardized);
+				Show(EMatrixType.StandardizedIndirectEffects, g, std(indirect), rows, cols, false, ce, standardized);
 			}
-			if (got[55] != 0 && latent.Length > 0)
+			Matrix<double> so = Mb.Dense(obs.Length, obs.Length, (i, j) => cov[obs[i], obs[j]]);
+			if (latent.Length > 0 && Math.Abs(so.Determinant()) > 0.0)
 			{
-				Matrix<double> so = Mb.Dense(obs.Length, obs.Length, (i, j) => cov[obs[i], obs[j]]);
 				Matrix<double> w = Mb.Dense(nv, nv);
 				Matrix<double> fsw = Mb.Dense(latent.Length, obs.Length, (i, j) => cov[latent[i], obs[j]]) * so.Inverse();
 				for (int i = 0; i < latent.Length; i++)
 					for (int j = 0; j < obs.Length; j++) w[latent[i], obs[j]] = fsw[i, j];
-				Show(EMatrixType.FactorScoreWeights, g, w, latent, obs, false, ce);
+				Show(EMatrixType.FactorScoreWeights, g, w, latent, obs, false, ce, got[55] != 0);
 			}
-			if (got[50] != 0) ShowMoments(EMatrixType.AllImpliedCovariances, g, gm.C, cov, vars, cor, ce);
-			if (got[33] != 0) ShowMoments(EMatrixType.ImpliedCovariances, g, gm.C, cov, obs, cor, ce);
+			ShowMoments(EMatrixType.AllImpliedCovariances, g, gm.C, cov, vars, cor, ce, got[50] != 0);
+			ShowMoments(EMatrixType.ImpliedCovariances, g, gm.C, cov, obs, cor, ce, got[33] != 0);
 			if (got[34] != 0 && show)
 			{
 				Matrix<double> sm = Mb.Dense(nv, nv);
@@ -393,20 +392,20 @@ internal partial class Module1
 	}
 
 	/// <summary>Implied covariances (t), correlations (t + 1) and, when means are modeled, means (t + 2).</summary>
-	private static void ShowMoments(EMatrixType t, group_record g, Matrix<double> c, Matrix<double> cov, int[] vars, Func<Matrix<double>, Matrix<double>> cor, CEngine ce)
+	private static void ShowMoments(EMatrixType t, group_record g, Matrix<double> c, Matrix<double> cov, int[] vars, Func<Matrix<double>, Matrix<double>> cor, CEngine ce, bool display)
 	{
-		if (g.needmo != 0) Show(t + 2, g, Mb.Dense(1, c.ColumnCount, (i, j) => c[j, 0]), new[] { 0 }, vars, false, ce);
-		Show(t, g, cov, vars, vars, true, ce);
-		if (ce.GotFlags[32] != 0 && !ce.SkipStandardizedImpliedMoments) Show(t + 1, g, cor(cov), vars, vars, true, ce);
+		if (g.needmo != 0) Show(t + 2, g, Mb.Dense(1, c.ColumnCount, (i, j) => c[j, 0]), new[] { 0 }, vars, false, ce, display);
+		Show(t, g, cov, vars, vars, true, ce, display);
+		if (!ce.SkipStandardizedImpliedMoments) Show(t + 1, g, cor(cov), vars, vars, true, ce, display && ce.GotFlags[32] != 0);
 	}
 
-	/// <summary>Writes and archives the rows x columns part of x (0-based variable indices).</summary>
 	/// <summary>False while summa only archives (an evaluation for the engine's caller).</summary>
 	private static bool summaShow = true;
 
-	private unsafe static void Show(EMatrixType t, group_record g, Matrix<double> x, int[] rows, int[] cols, bool symmetric, CEngine ce)
+	/// <summary>Archives the rows x columns part of x (0-based variable indices), and writes it when display is set.</summary>
+	private unsafe static void Show(EMatrixType t, group_record g, Matrix<double> x, int[] rows, int[] cols, bool symmetric, CEngine ce, bool display)
 	{
-		if (!summaShow)
+		if (!summaShow || !display)
 		{
 			Archive(g, (int)t, x, rows, cols, symmetric);
 			return;

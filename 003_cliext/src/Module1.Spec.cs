@@ -376,10 +376,10 @@ internal partial class Module1
 		return true;
 	}
 
-	/// <summary>The sample covariances, correlations and means of the group, shown (option 24) and archived.</summary>
+	/// <summary>The sample covariances, correlations and means of the group, archived, and shown with option 24.</summary>
 	private unsafe static void SampleMomentsOutput(group_record g, CEngine ce)
 	{
-		if (ce.GotFlags[24] == 0) return;
+		bool show = ce.GotFlags[24] != 0;
 		XmlOutputter xo = ce.XmlOutput;
 		int mo = g.needmo, p = g.nobsvm - mo;
 		double* cov = (double*)malloc((ulong)(p * (p + 1) / 2 + 1) * 8uL);
@@ -388,21 +388,18 @@ internal partial class Module1
 		dbo(mo, g.nobsvm, g.scov, cov, mean, ce);
 		for (int i = 0; i < p; i++)
 			for (int j = 0; j <= i; j++) cor[PackedIndex(i, j)] = cov[PackedIndex(i, j)] / Math.Sqrt(cov[PackedIndex(i, i)] * cov[PackedIndex(j, j)]);
-		XmlElement sec = xo.packager.StartSection(xo.Xml_CurrentGroupNode(), "samplemoments", ClassLibrary1.Rr.NoTranslate("Sample Moments"), "same", 0);
+		XmlElement sec = show ? xo.packager.StartSection(xo.Xml_CurrentGroupNode(), "samplemoments", ClassLibrary1.Rr.NoTranslate("Sample Moments"), "same", 0) : null;
 		List<ZenraraVariable> vv = g.VariableVector;
 		int* idx = g.indobs + mo;
 		if (mo != 0)
 		{
-			ppml(sec, 1, p, mean, CEngine.MatrixNames[15], "", 0, ref vv, ref vv, null, idx, 1, ce);
+			if (show) ppml(sec, 1, p, mean, CEngine.MatrixNames[15], "", 0, ref vv, ref vv, null, idx, 1, ce);
 			g.marcher.stow(15, CMatrixArchiver.xxtype.MC_ESTIMATES, 0, 1, p, mean, null, idx);
 		}
-		ppml(sec, p, p, cov, CEngine.MatrixNames[13], "", -1, ref vv, ref vv, idx, idx, 1, ce);
+		if (show) ppml(sec, p, p, cov, CEngine.MatrixNames[13], "", -1, ref vv, ref vv, idx, idx, 1, ce);
 		g.marcher.stow(13, CMatrixArchiver.xxtype.MC_ESTIMATES, -1, p, p, cov, idx, idx);
-		if (ce.GotFlags[32] != 0)
-		{
-			ppml(sec, p, p, cor, CEngine.MatrixNames[14], "", -1, ref vv, ref vv, idx, idx, 1, ce);
-			g.marcher.stow(14, CMatrixArchiver.xxtype.MC_ESTIMATES, -1, p, p, cor, idx, idx);
-		}
+		if (show && ce.GotFlags[32] != 0) ppml(sec, p, p, cor, CEngine.MatrixNames[14], "", -1, ref vv, ref vv, idx, idx, 1, ce);
+		g.marcher.stow(14, CMatrixArchiver.xxtype.MC_ESTIMATES, -1, p, p, cor, idx, idx);
 		free(cov); free(cor); free(mean);
 	}
 
