@@ -8,7 +8,7 @@ using System.Windows.Media;
 using System.Windows;
 using System.Windows.Controls;
 using ADRAW;
-using C = Zenrara.ClassLibrary1.Rr;
+using C = ClassLibrary1.Rr;
 using CConfig;
 using AmConfig = CConfig.ConfigZenrara;
 using static DRAW.DRAW1;
@@ -23,7 +23,7 @@ using static Zenrara.Module1d;
 using static Zenrara.Module1e;
 using static Zenrara.MiscFunc;
 using static ADRAW.MForms;
-using static Zenrara.ClassLibrary1.GEHandlerModule;
+using static ClassLibrary1.GEHandlerModule;
 
 namespace Zenrara
 {

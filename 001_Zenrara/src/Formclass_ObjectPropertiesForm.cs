@@ -729,7 +729,7 @@ namespace Zenrara
 				ADRAW.FormerlyHO = 0;
 			}
 			MformCode.UpdateOpenWindows();
-			MPicturePd2.DeleteAnyBlankCaptions();
+			MPicturePD.DeleteAnyBlankCaptions();
 		}
 
 		private void ComboTitlePosition_SelectedIndexChanged(System.Object eventSender, System.EventArgs eventArgs)

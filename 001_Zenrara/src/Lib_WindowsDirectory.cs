@@ -1,7 +1,7 @@
 using System.Runtime.InteropServices;
 using System.Text;
 using ClassLibraryMain;
-using Zenrara.LD;
+using LD;
 using Zenrara.Utils;
 using ClassLibrary1;
 namespace Zenrara;

@@ -12,7 +12,7 @@ using System.Windows.Forms;
 using Zenrara.NSSpecSearch;
 using Microsoft.VisualBasic;
 using Zenrara.NSLoadListsIncomplete;
-using Zenrara.LD;
+using LD;
 
 namespace Zenrara
 {
@@ -1563,7 +1563,7 @@ namespace Zenrara
 
                     // Arguments are passed as element 2 and then element 1, the reverse of this
                     // method's parameter order.
-                    MPicturePd2.DragPropertiesForOneElement(
+                    MPicturePD.DragPropertiesForOneElement(
                         Pd.GetPDElement(theElement2),
                         Pd.GetPDElement(theElement1));
                 }

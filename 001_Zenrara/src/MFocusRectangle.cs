@@ -1,8 +1,8 @@
-using static ADRAW;
+using static Zenrara.ADRAW;
 using static ClassLibrary1.CFocusRectangle;
 using static ClassLibrary1.Conversions;
 using static ClassLibrary1.GEHandlerModule;
-using static Pd;
+using static Zenrara.Pd;
 using System;
 
 

@@ -13,7 +13,6 @@ using static Zenrara.MformCode;
 using static Zenrara.Module1b;
 using static Zenrara.MODULE1;
 using static Zenrara.MODULE2;
-using static Zenrara.MPicturePd2;
 using static Zenrara.Pd;
 using LibraryPmsg;
 using LibraryColorAccess;
@@ -22,7 +21,7 @@ using System.Windows.Forms;
 
 namespace Zenrara
 {
-	static class MPicturePD
+	static partial class MPicturePD
 	{
 		private static bool PicturePD_MouseMove_Busy = false;
 

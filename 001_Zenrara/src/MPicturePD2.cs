@@ -7,7 +7,7 @@ using static System.Math;
 
 namespace Zenrara;
 
-internal static class MPicturePd2
+internal static partial class MPicturePD
 {
     #region Move Logic
 

@@ -409,7 +409,7 @@ namespace Zenrara
 			for (int j = 1; j <= Pd.NGroups; j++)
 			{
 				List<string> l = new List<string>();
-				this.Pd.GroupSelect(j);
+				Pd.GroupSelect(j);
 				foreach (PDElement e in Pd.PDElements)
 				{
 					if (e.IsVariable())
@@ -725,7 +725,6 @@ namespace Zenrara
 		}
 
 
-		delegate void DelegateSubOneStringArgument(string s);
 		/// <summary>
 		/// Exceptions from queueing are dropped so that the watcher thread never fails.
 		/// </summary>

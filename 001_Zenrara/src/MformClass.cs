@@ -600,7 +600,7 @@ namespace Zenrara
                     {
                         // Here Dragging_Int is the index of the source object whose properties are
                         // copied onto the target.
-                        MPicturePd2.DragPropertiesForOneElement(ThTarget, ADRAW.qq[ADRAW.Dragging_Int]);
+                        MPicturePD.DragPropertiesForOneElement(ThTarget, ADRAW.qq[ADRAW.Dragging_Int]);
                         break;
                     }
 

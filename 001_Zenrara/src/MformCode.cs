@@ -1,15 +1,15 @@
 using static ClassLibrary1.CConfig;
-using static ADRAW;
+using static Zenrara.ADRAW;
 using Infragistics.Win;
-using static MODULE1;
-using static MODULE2;
-using static MPicturePD;
-using static MTextMonitor;
+using static Zenrara.MODULE1;
+using static Zenrara.MODULE2;
+using static Zenrara.MPicturePD;
+using static Zenrara.MTextMonitor;
 using ClassLibrary1;
 using static ClassLibrary1.Conversions;
 using static ClassLibrary1.GEHandlerModule;
-using static Module1e;
-using static Pd;
+using static Zenrara.Module1e;
+using static Zenrara.Pd;
 
 using static System.Array;
 using static System.Math;

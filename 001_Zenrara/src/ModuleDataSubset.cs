@@ -2,7 +2,7 @@ namespace Zenrara
 {
     #region Usings
 
-    using LDDataset = Zenrara.LD.LDDataset;
+    using LDDataset = LD.LDDataset;
 
     #endregion Usings
 

@@ -1,13 +1,13 @@
-using static ADRAW;
+using static Zenrara.ADRAW;
 using Infragistics.Win;
-using static MODULE1;
-using static MODULE2;
+using static Zenrara.MODULE1;
+using static Zenrara.MODULE2;
 using ClassLibrary1;
 using static ClassLibrary1.Conversions;
 using static ClassLibrary1.GEHandlerModule;
-using static Module1e;
+using static Zenrara.Module1e;
 using static LibraryColorAccess.CNBC;
-using static Pd;
+using static Zenrara.Pd;
 
 using System;
 using static System.Array;

@@ -1,8 +1,7 @@
 using System;
 using System.Windows.Controls;
 using ClassLibrary1;
-using Wpf_Mform;
-using PDElementType = Pd.PDElementType;
+using PDElementType = Zenrara.Pd.PDElementType;
 
 namespace Zenrara
 {

@@ -8,7 +8,7 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Controls.Primitives;
 using System.Windows.Media;
-using static Zenrara.TestLexer;
+using Zenrara.TestLexer;
 using ActiproSoftware.Text;
 using ActiproSoftware.Text.CodeCompletion;
 using ActiproSoftware.Text.Parsing;

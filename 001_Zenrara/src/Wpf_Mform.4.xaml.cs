@@ -522,8 +522,16 @@ namespace Zenrara
             InnerGrid.Children.Add(TabControlView);
 
             // loupe
-            LoupeCanvas = new Canvas();
-            LoupeEllipse = new Ellipse();
+            // The loupe shows only while the magnifier tool is on. Its brush paints the outer
+            // viewbox; ZoomChanged0 and the mouse handler move the brush's window in pixels.
+            LoupeCanvas = new Canvas { Visibility = Visibility.Collapsed };
+            LoupeEllipse = new Ellipse
+            {
+                Width = 200,
+                Height = 200,
+                Stroke = System.Windows.Media.Brushes.Black,
+                Fill = new System.Windows.Media.VisualBrush { ViewboxUnits = System.Windows.Media.BrushMappingMode.Absolute }
+            };
             LoupeCanvas.Children.Add(LoupeEllipse);
             Grid.SetColumn(LoupeCanvas, 1);
             InnerGrid.Children.Add(LoupeCanvas);
@@ -538,26 +546,5 @@ namespace Zenrara
             root.Children.Add(InnerGrid);
             Content = root;
         }
-
-        /// <summary>
-        /// Forwards the spare button's click to Command125_SpareCommand.
-        /// </summary>
-        private void buttonSpare_Click_1(object sender, RoutedEventArgs e)
-        {
-
-            Command125_SpareCommand ();
-
-
-
-
-
-
-        }
-
-
-
-
-
-
     }
 }

@@ -7,7 +7,7 @@ using System.Windows.Shapes;
 
 namespace Zenrara;
 
-public partial class Wpf_Mform : System.Windows.Window, System.Windows.Markup.IComponentConnector
+public partial class Wpf_Mform : System.Windows.Window
 {
 
     #region autocomplete
@@ -35,6 +35,7 @@ public partial class Wpf_Mform : System.Windows.Window, System.Windows.Markup.IC
     internal const string STRING_SYNTAXTHEMES = "SyntaxThemes";
 
     private System.Windows.Forms.Timer _timer2;
+    private System.IO.FileSystemWatcher _TheFileSystemWatcher;
     internal int gWpfSettingsChangeCounter;
 
     #endregion
@@ -88,8 +89,6 @@ public partial class Wpf_Mform : System.Windows.Window, System.Windows.Markup.IC
     private const string HelpPrefix = "ag-mf-";
 
     #endregion
-    internal System.Windows.Controls.Menu TheMainMenu;
-
     [System.Runtime.InteropServices.DllImport("user32.dll", EntryPoint = "ShutdownBlockReasonCreate", ExactSpelling = true, CharSet = System.Runtime.InteropServices.CharSet.Ansi, SetLastError = true)]
     public static extern bool ShutdownBlockReasonCreate(System.IntPtr hWnd, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPWStr)] string reason);
     /// <summary>
@@ -100,209 +99,6 @@ public partial class Wpf_Mform : System.Windows.Window, System.Windows.Markup.IC
     public static extern void RemarkCallbackInitialize([System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.FunctionPtr)] SyleLia.ZenraraEngine.NewShowTextInDefaultViewerCallback callbackPointer);
     [System.Runtime.InteropServices.DllImport("UnmanagedProject", CharSet = System.Runtime.InteropServices.CharSet.Unicode)]
     public static extern int MakeRemark(int advanceLevel, string message);
-
-
-    #region Syntax Coloration
-
-    internal System.Windows.Controls.MenuItem MenuFile;
-
-    internal System.Windows.Controls.MenuItem MenuItemFileExplorer;
-
-    internal System.Windows.Controls.MenuItem MenuItemSpare2;
-
-    internal System.Windows.Controls.MenuItem MenuItemApiLog;
-
-    internal System.Windows.Controls.MenuItem MenuItemVersionsView;
-
-    internal System.Windows.Controls.MenuItem MenuItemSpare3;
-
-    internal System.Windows.Controls.MenuItem MenuExportTo;
-
-    internal System.Windows.Controls.MenuItem MenuItemLavaan;
-
-    internal System.Windows.Controls.MenuItem MenuItemOpenMx;
-
-    internal System.Windows.Controls.MenuItem MenuItemStan;
-
-    internal System.Windows.Controls.MenuItem MenuItemRStan;
-
-    internal System.Windows.Controls.MenuItem MenuItemSpare4;
-
-    internal System.Windows.Controls.MenuItem MenuVersionHistory;
-
-    internal System.Windows.Controls.MenuItem MenuItemVersionCommit;
-
-    internal System.Windows.Controls.MenuItem MenuPlugins;
-
-    internal System.Windows.Controls.Primitives.StatusBar StatusBar1;
-    internal System.Windows.Controls.Primitives.StatusBarItem StatusBarItem1;
-    internal System.Windows.Controls.ContextMenu ContextMenuStatusBar;
-
-    internal System.Windows.Controls.MenuItem ContextMenuStatusEditThis;
-
-    internal System.Windows.Controls.MenuItem ContextMenuStatusSelectEstimand;
-
-    internal System.Windows.Controls.MenuItem ContextMenuStatusEditSomeEstimand;
-
-    internal System.Windows.Controls.MenuItem ContextMenuStatusCreateNewEstimand;
-
-    internal System.Windows.Controls.MenuItem ContextMenuStatusDoNotUse;
-
-    internal System.Windows.Controls.MenuItem ContextMenuStatusDisplayFullPath;
-
-    internal System.Windows.Controls.TextBlock TextBlockUseThisFile;
-
-    internal System.Windows.Controls.ToolBarTray ToolBarTray1;
-
-    internal System.Windows.Controls.ToolBar ToolBar0;
-
-    internal System.Windows.Controls.Primitives.ToggleButton Cmd101_Observed_Button;
-
-    internal System.Windows.Controls.Primitives.ToggleButton Cmd085_PropObject_Button;
-
-    internal System.Windows.Controls.ToolBar ToolBar1;
-
-    internal System.Windows.Controls.Primitives.ToggleButton Cmd086_PropDrag_Button;
-
-    internal System.Windows.Controls.ToolBar ToolBar2;
-
-    internal System.Windows.Controls.Primitives.ToggleButton Cmd074_Smart_Button;
-
-    internal System.Windows.Controls.Primitives.ToggleButton Cmd025_Loupe_Button;
-
-    internal System.Windows.Controls.ToolBar ToolBar3;
-
-    internal System.Windows.Controls.Primitives.ToggleButton Cmd054_Square_Button;
-
-    internal System.Windows.Controls.Primitives.ToggleButton Cmd055_Golden_Button;
-
-    internal System.Windows.Controls.Primitives.ToggleButton Cmd060_FullScreen_Button;
-
-    internal System.Windows.Controls.Primitives.ToggleButton Cmd072_Outline_Button;
-
-    internal System.Windows.Controls.Grid InnerGrid;
-    internal System.Windows.Controls.StackPanel StackPanelIO;
-
-    internal System.Windows.Controls.Primitives.ToggleButton ButtonInput;
-
-    internal System.Windows.Controls.Primitives.ToggleButton ButtonOutput;
-    internal System.Windows.Controls.Image ButtonOutputImage;
-
-    internal System.Windows.Controls.Button buttonDiagnostics;
-
-    internal System.Windows.Controls.Button buttonSpare;
-
-    internal System.Windows.Controls.ListBox GroupListBase;
-
-    internal System.Windows.Controls.ListBox ModelListBase;
-
-    internal System.Windows.Controls.ListBox StyleListBase;
-
-    internal System.Windows.Controls.ListBox wpfListBoxRemark;
-
-    internal System.Windows.Controls.ListBox ListboxAmwFiles;
-
-    internal System.Windows.Controls.TabControl TabControlView;
-
-    internal System.Windows.Controls.TabItem TabPathDiagram;
-
-    internal System.Windows.Controls.ScrollViewer MyScrollViewer;
-    internal System.Windows.Controls.Viewbox OuterViewBox;
-    internal System.Windows.Controls.Viewbox InnerViewBox;
-
-    internal System.Windows.Controls.Grid MyGrid;
-
-    internal DrawingCanvas Canvas1;
-
-    #region Path Diagram Context Menus
-
-    internal System.Windows.Controls.ContextMenu TheContextMenu;
-
-    internal System.Windows.Controls.MenuItem ContextMenu_Cmd085_PropObject;
-
-    internal System.Windows.Controls.Separator SeparatorAfterPropObject;
-
-    internal System.Windows.Controls.MenuItem ContextMenu_Cmd112_DataRecode;
-
-    internal System.Windows.Controls.Separator SeparatorAfterDataRecode;
-
-    internal System.Windows.Controls.MenuItem ContextMenu_Cmd101_Observed;
-
-    internal System.Windows.Controls.MenuItem ContextMenu_cmd002_Unobserved;
-
-    internal System.Windows.Controls.MenuItem ContextMenu_Cmd003_Arrow;
-
-    internal System.Windows.Controls.MenuItem ContextMenu_Cmd004_Covar;
-
-    internal System.Windows.Controls.Separator SeparatorAfterCovar;
-
-    internal System.Windows.Controls.MenuItem ContextMenu_Cmd005_Erase;
-
-    internal System.Windows.Controls.MenuItem ContextMenu_Cmd009_Move;
-
-    internal System.Windows.Controls.MenuItem ContextMenu_Cmd010_Copy;
-
-    internal System.Windows.Controls.MenuItem ContextMenu_Cmd023_MoveP;
-
-    internal System.Windows.Controls.MenuItem ContextMenu_Cmd024_CShape;
-
-    internal System.Windows.Controls.MenuItem ContextMenu_Cmd066_Pretty;
-
-    internal System.Windows.Controls.MenuItem ContextMenu_Cmd022_Toggle;
-
-    internal System.Windows.Controls.MenuItem ContextMenu_Cmd075_Rotate;
-
-    internal System.Windows.Controls.MenuItem ContextMenu_Cmd076_Reflect;
-
-    internal System.Windows.Controls.MenuItem ContextMenu_Cmd006_Title;
-
-    internal System.Windows.Controls.Separator SeparatorAfterTitle;
-
-    internal System.Windows.Controls.MenuItem ContextMenu_Cmd025_Loupe;
-
-    internal System.Windows.Controls.MenuItem ContextMenu_Cmd030_Scroll;
-
-    internal System.Windows.Controls.MenuItem ContextMenu_Cmd008_Zoom;
-
-    internal System.Windows.Controls.MenuItem ContextMenu_Cmd031_ZoomIn;
-
-    internal System.Windows.Controls.MenuItem ContextMenu_Cmd032_ZoomOut;
-
-    internal System.Windows.Controls.MenuItem ContextMenu_Cmd033_ZoomPage;
-
-    #endregion
-
-    internal System.Windows.Controls.TabItem TabSyntax;
-    internal System.Windows.Controls.RowDefinition GridSyntaxRowSplitter;
-    internal System.Windows.Controls.RowDefinition GridSyntaxRowParseTree;
-
-    internal ActiproSoftware.Windows.Controls.SyntaxEditor.SyntaxEditor editor;
-
-    internal System.Windows.Controls.ListView errorListView;
-
-    internal System.Windows.Controls.GridViewColumn ColumnLine;
-
-    internal System.Windows.Controls.GridViewColumn ColumnChar;
-
-    /// <summary>
-    /// Description column of the error list.
-    /// </summary>
-    internal System.Windows.Controls.GridViewColumn ColumnDescription;
-
-    internal System.Windows.Controls.GridSplitter astOutputGridSplitter;
-
-    internal ActiproSoftware.Windows.Controls.SyntaxEditor.SyntaxEditor astOutputEditor;
-    internal System.Windows.Controls.GridSplitter InteractiveSplitter;
-    /// <summary>
-    /// This is the interactive command box. Completion and arrow-key cycling are wired in
-    /// SubscribeToEvents.
-    /// </summary>
-    internal System.Windows.Controls.TextBox InteractiveText;
-
-    #endregion
-    internal System.Windows.Controls.Canvas LoupeCanvas;
-    internal System.Windows.Shapes.Ellipse LoupeEllipse;
-    private bool _contentLoaded;
 
 
     /// <summary>

@@ -5,7 +5,7 @@ using ClassLibrary1;
 
 using System.Windows;
 using System.Windows.Controls;
-using Zenrara.LD;
+using LD;
 
 namespace Zenrara;
 /// <summary>

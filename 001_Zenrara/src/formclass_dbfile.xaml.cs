@@ -1,7 +1,7 @@
 using Zenrara;
 using Zenrara.AdoG;
 using Zenrara.Builders;
-using Zenrara.ClassLibrary1;
+using ClassLibrary1;
 using Zenrara.EngineU;
 using Zenrara.FebU;
 using LibraryColorAccess;
@@ -10,7 +10,7 @@ using System;
 using System.Collections.Specialized;
 using System.Windows.Forms;
 using C1.Win.C1FlexGrid;
-using static Zenrara.LD.CDbfile;
+using static LD.CDbfile;
 
 namespace Zenrara
 {

@@ -4,7 +4,7 @@ using ActiproSoftware.Text.Projection;
 using ActiproSoftware.Windows.Controls.SyntaxEditor;
 using ActiproSoftware.Windows.Controls.SyntaxEditor.Highlighting;
 using ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt;
-using Zenrara.ClassLibrary1;
+using ClassLibrary1;
 using Zenrara.TestLexer;
 using Microsoft.Win32;
 using System;
@@ -617,7 +617,7 @@ namespace Zenrara
 
             // When the parse tree is turned off, its pane and the splitter are collapsed to zero
             // height.
-            if (Zenrara.ClassLibrary1.Technical.ParseTree())
+            if (ClassLibrary1.Technical.ParseTree())
             {
             }
             else

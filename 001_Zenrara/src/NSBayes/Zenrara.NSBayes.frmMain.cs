@@ -155,7 +155,7 @@ namespace Zenrara.NSBayes
 
 			A.c9a3d036d229932f4bf721c5347770970.cf787556f8ec3360f6d2d8763c5fb5dc9 (c55b37cd3b3d7917ae0c8b2ae69e6f3d0, setAnalyzeState);
 			cdf9ed34850a53913b4c140f7775292e9 = new A.c2f59ed1ccb2ba9fe90da320a9b17466c ();
-			cdf9ed34850a53913b4c140f7775292e9.Text = rr.xr(A.c80f14bd64520be7fb411aebed9f37025.c5344a8267b66b1390bebb4c5b6d4ca07(155881)); 
+			cdf9ed34850a53913b4c140f7775292e9.Text = Rr.Xr(A.c80f14bd64520be7fb411aebed9f37025.c5344a8267b66b1390bebb4c5b6d4ca07(155881)); 
 			// The main form is disabled around the computation and enabled again after the
 			// progress window closes.
 			A.c9a3d036d229932f4bf721c5347770970.c48bf45caa5cc12568dc520f6c6b00a3b (this, false);
@@ -177,7 +177,7 @@ namespace Zenrara.NSBayes
 
 			A.c9a3d036d229932f4bf721c5347770970.cf787556f8ec3360f6d2d8763c5fb5dc9 (c55b37cd3b3d7917ae0c8b2ae69e6f3d0, setAnalyzeState);
 			cdf9ed34850a53913b4c140f7775292e9 = new A.c2f59ed1ccb2ba9fe90da320a9b17466c ();
-			cdf9ed34850a53913b4c140f7775292e9.Text = rr.xr(
+			cdf9ed34850a53913b4c140f7775292e9.Text = Rr.Xr(
 				A.c80f14bd64520be7fb411aebed9f37025.c5344a8267b66b1390bebb4c5b6d4ca07(159455)
 				);
 
@@ -241,8 +241,8 @@ namespace Zenrara.NSBayes
 					theFrmFitSummary.c704d2057def5254004d3c55826f68b98.BringToFront();
 
                     var txt = (A.c9a3d036d229932f4bf721c5347770970.c66bfcbefb03f51099d9be9be814a011a)
-                        ? rr.xr(A.c80f14bd64520be7fb411aebed9f37025.c5344a8267b66b1390bebb4c5b6d4ca07(159499))
-                        : rr.xr(A.c80f14bd64520be7fb411aebed9f37025.c5344a8267b66b1390bebb4c5b6d4ca07(159618));
+                        ? Rr.Xr(A.c80f14bd64520be7fb411aebed9f37025.c5344a8267b66b1390bebb4c5b6d4ca07(159499))
+                        : Rr.Xr(A.c80f14bd64520be7fb411aebed9f37025.c5344a8267b66b1390bebb4c5b6d4ca07(159618));
 
                     theFrmFitSummary.c704d2057def5254004d3c55826f68b98.Text = txt;
                 }

@@ -491,13 +491,13 @@ namespace Zenrara.NSBayes
 
             if (A.brmVB6Module4.BayesOptions.ShowStandardError)
                 ListProperties.Items.Add(new A.strPropertyNameAnddescription(A.StringTable.Get(151155),
-                    ClassLibrary1.rr.xr(A.StringTable.Get(155089))));
+                    ClassLibrary1.Rr.Xr(A.StringTable.Get(155089))));
 
             if (A.brmVB6Module4.BayesOptions.ShowStandardDeviation)
-                ListProperties.Items.Add(new A.strPropertyNameAnddescription(A.StringTable.Get(151160), ClassLibrary1.rr.xr(A.StringTable.Get(155130))));
+                ListProperties.Items.Add(new A.strPropertyNameAnddescription(A.StringTable.Get(151160), ClassLibrary1.Rr.Xr(A.StringTable.Get(155130))));
 
 			if (A.brmVB6Module4.BayesOptions.ShowConvergence)
-                ListProperties.Items.Add(new A.strPropertyNameAnddescription(A.StringTable.Get(151165), ClassLibrary1.rr.xr(A.StringTable.Get(155179))));
+                ListProperties.Items.Add(new A.strPropertyNameAnddescription(A.StringTable.Get(151165), ClassLibrary1.Rr.Xr(A.StringTable.Get(155179))));
 
             if (A.brmVB6Module4.BayesOptions.ShowMedian)
                 ListProperties.Items.Add(new A.strPropertyNameAnddescription(A.StringTable.Get(151170), A.brmVB6Module4.MedianDescription()));
@@ -569,7 +569,7 @@ namespace Zenrara.NSBayes
 		{
 			if (!string.IsNullOrEmpty(newCaption))
 			{
-				UltraToolbarsManager1.Tools[name].SharedProps.Caption = ClassLibrary1.rr.xr(newCaption);
+				UltraToolbarsManager1.Tools[name].SharedProps.Caption = ClassLibrary1.Rr.Xr(newCaption);
 			}
 		}
 
@@ -601,9 +601,9 @@ namespace Zenrara.NSBayes
 			
 				// Localize Grouplists
 
-                ToolTip1.SetToolTip(ListGroups, ClassLibrary1.rr.xr("Bayesian data groups"));
-                ToolTip1.SetToolTip(ListMatrices, ClassLibrary1.rr.xr("Parameters of group model"));
-                ToolTip1.SetToolTip(ListProperties, ClassLibrary1.rr.xr("Properties/statistics"));
+                ToolTip1.SetToolTip(ListGroups, ClassLibrary1.Rr.Xr("Bayesian data groups"));
+                ToolTip1.SetToolTip(ListMatrices, ClassLibrary1.Rr.Xr("Parameters of group model"));
+                ToolTip1.SetToolTip(ListProperties, ClassLibrary1.Rr.Xr("Properties/statistics"));
 						
 				// Grid initializations
 
@@ -634,9 +634,9 @@ namespace Zenrara.NSBayes
 				
 				LocalizeMenus();
 
-                ClassLibrary1.rr.LocalizeControls(this);
+                ClassLibrary1.Rr.LocalizeControls(this);
 
-                Text = ClassLibrary1.rr.xr("Detail Profile");
+                Text = ClassLibrary1.Rr.Xr("Detail Profile");
 			}
 			catch (Exception ex)
 			{
@@ -1016,7 +1016,7 @@ namespace Zenrara.NSBayes
 					if (eventArgs.Button == MouseButtons.Right)
 					{
 						GridDerived.Select(r1, c1);
-                        MenuItem12.Text = ClassLibrary1.rr.xr("Detail Profile");
+                        MenuItem12.Text = ClassLibrary1.Rr.Xr("Detail Profile");
                         MenuItem12.Enabled = A.brmVB6Module4.MainForm.GetOpenForm("Bayesian Context") == null;
                         ContextMenu1.Show(GridDerived, GridDerived.PointToClient(System.Windows.Forms.Control.MousePosition));
 					}

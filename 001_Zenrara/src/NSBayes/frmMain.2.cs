@@ -80,7 +80,7 @@ namespace Zenrara.NSBayes
 		{
 			string fileName = null;
 			SaveFileDialog saveFileDialog = new SaveFileDialog();
-			saveFileDialog.Filter = Su.Macro(mr.xmr(158962), rr.xr(mr.xmr(159035)));
+			saveFileDialog.Filter = Su.Macro(mr.xmr(158962), Rr.Xr(mr.xmr(159035)));
 			saveFileDialog.RestoreDirectory = true;
 			if (saveFileDialog.ShowDialog() == DialogResult.OK)
 			{
@@ -95,7 +95,7 @@ namespace Zenrara.NSBayes
 
 		private void reflect_on_file(string s_bF_id)
 		{
-			string xr = rr.xr(mr.xmr(159086));
+			string xr = Rr.Xr(mr.xmr(159086));
 			string text = Su.Macro(xr, s_bF_id);
 			FileStream fileStream = null;
 			StreamWriter streamWriter = null;
@@ -207,7 +207,7 @@ namespace Zenrara.NSBayes
 			g.jcP(c55b37cd3b3d7917ae0c8b2ae69e6f3d0, false);
 			g.aw_.set_files_to_undefined();
 			hide_t_compile_submenu();
-			reflect_on_w_compile(rr.xr(mr.xmr(159252)), 3);
+			reflect_on_w_compile(Rr.Xr(mr.xmr(159252)), 3);
 		}
 
 		private void create_clik_ToolClick(object eventSender, ToolClickEventArgs eventArgs)
@@ -380,7 +380,7 @@ namespace Zenrara.NSBayes
 
 		private void scss(C1.Win.C1FlexGrid.C1FlexGrid myGrid_ps, C1.Win.C1FlexGrid.PrintGridFlags flags_gridrow_gridcol)
 		{
-			string text = rr.xr(mr.xmr(159377));
+			string text = Rr.Xr(mr.xmr(159377));
 			string text2 = text;
 			string text3 = text2;
 			string xr = mr.xmr(2347);
@@ -389,7 +389,7 @@ namespace Zenrara.NSBayes
 			string obj = selectedTab.Text;
 			// The print header joins a fixed title with the text of the selected tab, so a tab
 			// must be selected.
-			string text4 = rr.xrMacro(xmr, obj);
+			string text4 = Rr.XrMacro(xmr, obj);
 			text2 = text3 + xr + text4;
 			bool num = myGrid_ps.PrintGrid(mr.xmr(155943), flags_gridrow_gridcol, text2, "");
 		}

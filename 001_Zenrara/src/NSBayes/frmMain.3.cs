@@ -69,9 +69,9 @@ namespace Zenrara.NSBayes
 				string lblInstructions1 = Cs(157619);
 				SharedProps sharedProp = tools[lblInstructions1].SharedProps;
 				string str = Cs(160425);
-				// The tooltip text goes through rr.xr and is then copied to the caption, so this
+				// The tooltip text goes through Rr.Xr and is then copied to the caption, so this
 				// tool shows the same text as its caption and as its tooltip.
-				sharedProp.ToolTipText = rr.xr(str);
+				sharedProp.ToolTipText = Rr.Xr(str);
 				RootToolsCollection sharedProp1 = this.UBar1.Tools;
 				string instructions2 = Cs(157619);
 				SharedProps sharedProp2 = sharedProp1[instructions2].SharedProps;
@@ -89,7 +89,7 @@ namespace Zenrara.NSBayes
 				ToolTip toolTip1 = this.ToolTip1;
 				Label lblStatusDescr = this.c8868390326c81993d1111721789391f9;
 				string statusDescrTip = Cs(160482);
-				toolTip1.SetToolTip(lblStatusDescr, rr.xr(statusDescrTip));
+				toolTip1.SetToolTip(lblStatusDescr, Rr.Xr(statusDescrTip));
 				RootToolsCollection tools3 = this.UBar1.Tools;
 				string runButton3 = Cs(157680);
 				ToolBase item4 = tools3[runButton3];
@@ -101,21 +101,21 @@ namespace Zenrara.NSBayes
 				ToolTip toolTip = this.ToolTip1;
 				Label lblStatus = this.c73680b8d8f64128eaa9437ad012baae4;
 				string statusTip = Cs(160549);
-				toolTip.SetToolTip(lblStatus, rr.xr(statusTip));
+				toolTip.SetToolTip(lblStatus, Rr.Xr(statusTip));
 				RootToolsCollection runButton5 = this.UBar1.Tools;
 				string toolbarBase1 = Cs(157715);
 				ToolBase item5 = runButton5[toolbarBase1];
-				item5.SharedProps.ToolTipText = rr.xr(Cs(160584));
+				item5.SharedProps.ToolTipText = Rr.Xr(Cs(160584));
 				RootToolsCollection tools5 = this.UBar1.Tools;
 				string doMapWizard = Cs(157734);
 				ToolBase tool5 = tools5[doMapWizard];
 				string mapWizardTip = Cs(160643);
-				tool5.SharedProps.ToolTipText = rr.xr(mapWizardTip);
+				tool5.SharedProps.ToolTipText = Rr.Xr(mapWizardTip);
 				RootToolsCollection tools6 = this.UBar1.Tools;
 				string runButton6 = Cs(157773);
 				ToolBase tool6 = tools6[runButton6];
 				string runButtonTip = Cs(160686);
-				tool6.SharedProps.ToolTipText = rr.xr(runButtonTip);
+				tool6.SharedProps.ToolTipText = Rr.Xr(runButtonTip);
 				RootToolsCollection tools7 = this.UBar1.Tools;
 				string doFileExplorer = Cs(157472);
 				ToolBase tool7 = tools7[doFileExplorer];
@@ -192,12 +192,12 @@ namespace Zenrara.NSBayes
 				Grid1.DragMode = C1.Win.C1FlexGrid.DragModeEnum.AutomaticCopy;
 				// Localisation runs after all captions and tooltips above are set, so it is
 				// applied on top of them.
-				rr.LocalizeControls(this);
+				Rr.LocalizeControls(this);
 				Form form = pd.form();
 				// Owner is set before subscribing, so the form stays tied to the pd form whose
 				// unload it intercepts.
 				Owner = form;
-				pd.QueryUnload += new pd.QueryUnloadEventHandler(ZenraraTools_QueryUnload);
+				Pd.QueryUnload += new Pd.QueryUnloadEventHandler(ZenraraTools_QueryUnload);
 			}
 			catch (Exception ee)
             {
@@ -214,7 +214,7 @@ namespace Zenrara.NSBayes
 		/// </summary>
 		private void ZenraraTools_QueryUnload(ref bool cancel)
 		{
-			MsgBoxResult result = this.MessageBox(rr.xr(Cs(160774)), MsgBoxStyle.Information | MsgBoxStyle.SystemModal);
+			MsgBoxResult result = this.MessageBox(Rr.Xr(Cs(160774)), MsgBoxStyle.Information | MsgBoxStyle.SystemModal);
 			cancel = true;
 		}
 
@@ -245,7 +245,7 @@ namespace Zenrara.NSBayes
 			{
 				RootToolsCollection tools = this.UBar1.Tools;
 				ToolBase item = tools[who];
-				((ToolPropsBase)item.SharedProps).Caption = rr.xr(what);
+				((ToolPropsBase)item.SharedProps).Caption = Rr.Xr(what);
 			}
 		}
 	}

@@ -191,7 +191,7 @@ namespace Zenrara.NSBayes
 
             //run form
             cdf9ed34850a53913b4c140f7775292e9 = new frmShowRun();
-            cdf9ed34850a53913b4c140f7775292e9.Text = ClassLibrary1.rr.xr("Running ...");
+            cdf9ed34850a53913b4c140f7775292e9.Text = ClassLibrary1.Rr.Xr("Running ...");
             // This window stays hidden while the run is in progress and is shown again afterwards.
             MenuModule.PM_SetVisib(this, false);
             cdf9ed34850a53913b4c140f7775292e9.Owner = this;
@@ -394,8 +394,8 @@ namespace Zenrara.NSBayes
                     // Column 1 of the clicked row is selected first, so the menu handlers read
                     // that row through Selection.r2.
                     Grid1.Select(Grid1.MouseRow, 1);
-                    ce4bea01e61c774a9c28d5283cd156457.Text = ClassLibrary1.rr.xr("Edit...");
-                    c4b76b966c1acf015e977f3636a8e47a1.Text = ClassLibrary1.rr.xr("Help...");
+                    ce4bea01e61c774a9c28d5283cd156457.Text = ClassLibrary1.Rr.Xr("Edit...");
+                    c4b76b966c1acf015e977f3636a8e47a1.Text = ClassLibrary1.Rr.Xr("Help...");
                     // Editing is disabled while the HtmlViewer1 form is open, and help is disabled
                     // while the estimand editor is visible.
                     this.ce4bea01e61c774a9c28d5283cd156457.Enabled = this.FindOpenForm("HtmlViewer1") == null;

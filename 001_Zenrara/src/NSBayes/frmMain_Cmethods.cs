@@ -172,16 +172,16 @@ namespace Zenrara.NSBayes
             Grid1[1, (int)GridColumn.Kurtosis] = A.Globals.KurtosisHeader();
             Grid1[1, (int)GridColumn.Minimum] = A.Globals.MinimumHeader();
             Grid1[1, (int)GridColumn.Maximum] = A.Globals.MaximumHeader();
-            Grid1[1, (int)GridColumn.Remark] = ClassLibrary1.rr.xr(A.StringTable.GetString(19938));
+            Grid1[1, (int)GridColumn.Remark] = ClassLibrary1.Rr.Xr(A.StringTable.GetString(19938));
             Grid1.Rows[1].TextAlign = TextAlignEnum.CenterCenter;
 
-            AddRows(ref row, group, 1, ClassLibrary1.rr.xr(A.StringTable.GetString(161458)));
-            AddRows(ref row, group, 2, ClassLibrary1.rr.xr(A.StringTable.GetString(161507)));
-            AddRows(ref row, group, 3, ClassLibrary1.rr.xr(A.StringTable.GetString(161530)));
-            AddRows(ref row, group, 4, ClassLibrary1.rr.xr(A.StringTable.GetString(161563)));
-            AddRows(ref row, group, 5, ClassLibrary1.rr.xr(A.StringTable.GetString(161598)));
+            AddRows(ref row, group, 1, ClassLibrary1.Rr.Xr(A.StringTable.GetString(161458)));
+            AddRows(ref row, group, 2, ClassLibrary1.Rr.Xr(A.StringTable.GetString(161507)));
+            AddRows(ref row, group, 3, ClassLibrary1.Rr.Xr(A.StringTable.GetString(161530)));
+            AddRows(ref row, group, 4, ClassLibrary1.Rr.Xr(A.StringTable.GetString(161563)));
+            AddRows(ref row, group, 5, ClassLibrary1.Rr.Xr(A.StringTable.GetString(161598)));
             // The last section passes -1 and takes its caption from the selected tab's text.
-            AddRows(ref row, group, -1, ClassLibrary1.rr.xrMacro(A.StringTable.GetString(161629), TabControl1.SelectedTab.Text));
+            AddRows(ref row, group, -1, ClassLibrary1.Rr.XrMacro(A.StringTable.GetString(161629), TabControl1.SelectedTab.Text));
 
             Grid1.Rows.Count = checked(row + 1);
             FormatGridRows();

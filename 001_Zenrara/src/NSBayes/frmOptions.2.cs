@@ -553,7 +553,7 @@ namespace Zenrara.NSBayes
             else
             {
                 string prompt = A.c80f14bd64520be7fb411aebed9f37025.c5344a8267b66b1390bebb4c5b6d4ca07(167283);
-                MsgBoxResult val = Su.StdMsgBox(rr.NoTranslate(prompt));
+                MsgBoxResult val = Su.StdMsgBox(Rr.NoTranslate(prompt));
             }
         }
     }

@@ -220,7 +220,7 @@ namespace Zenrara.NSBayes
                 // stored.
                 this.tabOptions.SelectedIndex = Convert.ToInt32(AppData.BayesGlobals.GetSetting(AppData.StringTable.GetString(167596), 0.ToString()));
                 HelpHelper.AddHelpRequestedHandlers(this, new HelpEventHandler(this.frmOptions_HelpRequested));
-                rr.LocalizeControls(this);
+                Rr.LocalizeControls(this);
                 // This copy runs after localization, so Label14 receives the translated text of
                 // Label10.
                 this.Label14.Text = this.Label10.Text;

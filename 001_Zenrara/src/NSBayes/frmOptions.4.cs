@@ -200,8 +200,8 @@ namespace Zenrara.NSBayes
                     // directly only when no main form exists.
                     if (null != frmMain._frmMain)
                     {
-                        string stitle = ClassLibrary1.rr.xr(MiscStringsU.LoadResString(167611));
-                        string sbreak = ClassLibrary1.rr.xr(MiscStringsU.LoadResString(167829));
+                        string stitle = ClassLibrary1.Rr.Xr(MiscStringsU.LoadResString(167611));
+                        string sbreak = ClassLibrary1.Rr.Xr(MiscStringsU.LoadResString(167829));
                         string smesg = MiscStringsU.LoadResString(2291);
                         string sout = stitle + smesg + sbreak;
                         string s2 = System.Convert.ToString(frmMain.nThinRequested);

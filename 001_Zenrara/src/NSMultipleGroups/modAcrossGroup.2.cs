@@ -126,7 +126,7 @@ namespace Zenrara.NSMultipleGroups
         /// </summary>
         public static void AcrossGroupMain(string testID)
         {
-            rr.Init(ALib.Constant.Zenrara.ProductNameMultipleGroupAnalysis);
+            Rr.Init(ALib.Constant.Zenrara.ProductNameMultipleGroupAnalysis);
             CreatePrefixArray();
             ParameterNamePrefixesUsedByUser = new HashSet<string>();
             multipleGroupReg = new CRegSettings();
@@ -140,18 +140,18 @@ namespace Zenrara.NSMultipleGroups
             groupInfo.c521c7c8af23c874bccb5ab3d6bf6304e();
             if (groupInfo.c234c9cbbaeab88f749f07d0ee88d4f08 < 2)
             {
-                rr.xrMsgBox(ALib.Constant.Zenrara.MsgTooFewGroupsForMultipleGroupAnalysis, MsgBoxStyle.SystemModal);
+                Rr.XrMsgBox(ALib.Constant.Zenrara.MsgTooFewGroupsForMultipleGroupAnalysis, MsgBoxStyle.SystemModal);
                 return;
             }
             modelInfo.c521c7c8af23c874bccb5ab3d6bf6304e(1);
             if (((modelInfo.c2409aa2aaaf96e2fcaaedeb40e9e9665 == 0)))
             {
-                rr.xrMsgBox(ALib.Constant.Zenrara.MsgTooFewObservedVariablesForMultipleGroupAnalysis, MsgBoxStyle.SystemModal);
+                Rr.XrMsgBox(ALib.Constant.Zenrara.MsgTooFewObservedVariablesForMultipleGroupAnalysis, MsgBoxStyle.SystemModal);
                 return;
             }
             if (string.IsNullOrEmpty(testID))
             {
-                iResult = (int)rr.xrMsgBox(ALib.Constant.Zenrara.MsgTestIdNotSpecifiedForMultipleGroupAnalysis, (MsgBoxStyle.OkCancel | MsgBoxStyle.SystemModal));
+                iResult = (int)Rr.XrMsgBox(ALib.Constant.Zenrara.MsgTestIdNotSpecifiedForMultipleGroupAnalysis, (MsgBoxStyle.OkCancel | MsgBoxStyle.SystemModal));
                 if ((iResult == ((int)MsgBoxResult.Cancel)))
                 {
                     return;
@@ -181,7 +181,7 @@ namespace Zenrara.NSMultipleGroups
             // Models are reduced to one before the default pattern is set, so the models added
             // later start from a single base.
             LeaveOneModel();
-            pd.PopAllButtons();
+            Pd.PopAllButtons();
             mainForm.CreateDefaultPattern();
             mainForm.SetDefaultPattern();
         }
@@ -256,7 +256,7 @@ namespace Zenrara.NSMultipleGroups
                 // Column 0 maps to the macro's base letter and each later column to the next
                 // character code, so custom columns 0, 1, 2 get distinct names from consecutive
                 // letters.
-                SModelName = rr.xrMacro(ALib.Constant.Zenrara.MacroMeasurementErrorConstraintsWithUniqueColumnNumber, (int)Strings.Chr((Strings.Asc(ALib.Constant.Zenrara.MeasurementErrorConstraintsMacroColumnLetter) + Column)));
+                SModelName = Rr.XrMacro(ALib.Constant.Zenrara.MacroMeasurementErrorConstraintsWithUniqueColumnNumber, (int)Strings.Chr((Strings.Asc(ALib.Constant.Zenrara.MeasurementErrorConstraintsMacroColumnLetter) + Column)));
             }
 
             // Under the default pattern, a column whose constraints match the previous column's
@@ -294,13 +294,13 @@ namespace Zenrara.NSMultipleGroups
         {
             string[] AvailableModels = null;
             string[] ConstraintDescriptionLines = null;
-            pd.GetModels(ref AvailableModels, ref ConstraintDescriptionLines);
+            Pd.GetModels(ref AvailableModels, ref ConstraintDescriptionLines);
 
             // Delete all models but one.
             for (int i = 1, loopTo = AvailableModels.GetUpperBound(0); i < loopTo; i += 1)
-                pd.ModelDelete();
+                Pd.ModelDelete();
 
-            pd.ModelRedefine(1, rr.xr(ALib.Constant.Zenrara.ModelConstrainedName), "");
+            Pd.ModelRedefine(1, Rr.Xr(ALib.Constant.Zenrara.ModelConstrainedName), "");
         }
 
         /// <summary>
@@ -321,7 +321,7 @@ namespace Zenrara.NSMultipleGroups
 
         public static void DefineNewModel(string ModelName, string ModelConstraints)
         {
-            pd.ModelAdd(ModelName, ModelConstraints);
+            Pd.ModelAdd(ModelName, ModelConstraints);
         }
 
         /// <summary>
@@ -457,7 +457,7 @@ namespace Zenrara.NSMultipleGroups
         private static void ApplyConstraints()
         {
             {
-                var withBlock = pd.GetButton(ALib.Constant.Zenrara.ModelFitDialogName, ALib.Constant.Zenrara.ModelFitConstraintsMenuButtonText);
+                var withBlock = Pd.GetButton(ALib.Constant.Zenrara.ModelFitDialogName, ALib.Constant.Zenrara.ModelFitConstraintsMenuButtonText);
                 withBlock.PerformClick();
             }
         }

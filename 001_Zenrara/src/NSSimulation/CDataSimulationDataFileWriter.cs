@@ -206,7 +206,7 @@ internal class CDataSimulationDataFileWriter : IDisposable {
         }
 
         _ = Interaction.MsgBox("IBM SPSS Statistics error number = " + k.ToString(), MsgBoxStyle.SystemModal);
-        throw new Zenrara.ClassLibrary1.Su.ExceptionOldVB(1, "IBM SPSS Statistics error number = " + k.ToString());
+        throw new ClassLibrary1.Su.ExceptionOldVB(1, "IBM SPSS Statistics error number = " + k.ToString());
     }
 
     public void WriteHeaderText(string CompletedFileName, string[] Names) {

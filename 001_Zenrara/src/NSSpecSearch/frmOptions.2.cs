@@ -10,7 +10,7 @@ using System.Windows.Forms;
 namespace Zenrara.NSSpecSearch
 {
 	[EditorBrowsable(EditorBrowsableState.Advanced)]
-	public class frmOptions : Form, ClassLibrary1.rr.ZenraraForm
+	public class frmOptions : Form, ClassLibrary1.Rr.IZenraraForm
 	{
 		private IContainer components;
 
@@ -952,7 +952,7 @@ namespace Zenrara.NSSpecSearch
 		private void cmdLineColor_Click(object sender, EventArgs e)
 		{
 			frmSpecSearch.DefInstance.ShowColorDialog();
-			pd.DiagramRedrawDiagram();
+			Pd.DiagramRedrawDiagram();
 		}
 
 		private void ShowAlgorithmOption()
@@ -1137,7 +1137,7 @@ namespace Zenrara.NSSpecSearch
 			try
 			{
 				this.suppressEvents = true;
-				ClassLibrary1.rr.LocalizeControls(this);
+				ClassLibrary1.Rr.LocalizeControls(this);
 				checked
 				{
 					int i;
@@ -1221,21 +1221,21 @@ namespace Zenrara.NSSpecSearch
 				// is used when exactly one model is projected.
 				if (num == 1)
 				{
-					this.LabelCount.Text = ClassLibrary1.rr.xr(reqs.StringTable.Get(121602));
+					this.LabelCount.Text = ClassLibrary1.Rr.Xr(reqs.StringTable.Get(121602));
 				}
 				else
 				{
-					this.LabelCount.Text = ClassLibrary1.rr.xrMacro(reqs.StringTable.Get(121659), num.ToString(reqs.StringTable.Get(121720)));
+					this.LabelCount.Text = ClassLibrary1.Rr.XrMacro(reqs.StringTable.Get(121659), num.ToString(reqs.StringTable.Get(121720)));
 				}
 				break;
 			case 3:
 				if (num == 1)
 				{
-					this.LabelCount.Text = ClassLibrary1.rr.xr(reqs.StringTable.Get(121731));
+					this.LabelCount.Text = ClassLibrary1.Rr.Xr(reqs.StringTable.Get(121731));
 				}
 				else
 				{
-					this.LabelCount.Text = ClassLibrary1.rr.xrMacro(reqs.StringTable.Get(121806), num.ToString());
+					this.LabelCount.Text = ClassLibrary1.Rr.XrMacro(reqs.StringTable.Get(121806), num.ToString());
 				}
 				break;
 			// No projection is shown for annealing.

@@ -912,7 +912,7 @@ namespace Zenrara.NSSpecSearch
                         var tempRefParam3 = sCmd.Substring(0, iPos - 1);
                         sCmd = tempRefParam3.Trim(new char[] { ' ' });
                     }
-                    Microsoft.VisualBasic.MsgBoxResult tempLateYes = Microsoft.VisualBasic.Interaction.MsgBox(ClassLibrary1.rr.xrMacro(ZenraraFormsCode.Code500.GEStr(129934), sCmd), Microsoft.VisualBasic.MsgBoxStyle.SystemModal, null);
+                    Microsoft.VisualBasic.MsgBoxResult tempLateYes = Microsoft.VisualBasic.Interaction.MsgBox(ClassLibrary1.Rr.XrMacro(ZenraraFormsCode.Code500.GEStr(129934), sCmd), Microsoft.VisualBasic.MsgBoxStyle.SystemModal, null);
                 }
             }
             catch (Exception ex)
@@ -1116,12 +1116,12 @@ namespace Zenrara.NSSpecSearch
                 Font oldFont = Label2_2.Font;
                 Label2_2.Font = new Font("Arial", oldFont.Size, ClassLibrary1.Su.GetFontStyle(oldFont.Bold, oldFont.Italic, oldFont.Strikeout, oldFont.Underline), oldFont.Unit, oldFont.GdiCharSet);
                 Label2_2.Hide();
-                PrepareChart(PicturePlot_2, ZenraraFormsCode.Code500.GEStr(80902), ClassLibrary1.rr.xr(ZenraraFormsCode.Code500.GEStr(131721)));
+                PrepareChart(PicturePlot_2, ZenraraFormsCode.Code500.GEStr(80902), ClassLibrary1.Rr.Xr(ZenraraFormsCode.Code500.GEStr(131721)));
                 // Adds the second series to PicturePlot_2, which DrawLine uses for the reference
                 // line. PrepareChart leaves each chart with only one series.
                 PicturePlot_2.ChartGroups[0].ChartData.SeriesList.AddNewSeries();
-                PrepareChart(PicturePlot_3, ZenraraFormsCode.Code500.GEStr(80902), ClassLibrary1.rr.xr(ZenraraFormsCode.Code500.GEStr(131721)));
-                PrepareChart(PicturePlot_4, ZenraraFormsCode.Code500.GEStr(80902), ClassLibrary1.rr.xr(ZenraraFormsCode.Code500.GEStr(131721)));
+                PrepareChart(PicturePlot_3, ZenraraFormsCode.Code500.GEStr(80902), ClassLibrary1.Rr.Xr(ZenraraFormsCode.Code500.GEStr(131721)));
+                PrepareChart(PicturePlot_4, ZenraraFormsCode.Code500.GEStr(80902), ClassLibrary1.Rr.Xr(ZenraraFormsCode.Code500.GEStr(131721)));
                 Panel1.BorderStyle = BorderStyle.Fixed3D;
                 PicturePlot.SetBounds(0, 0, 0, 0, BoundsSpecified.Location);
                 PictureFit.SetBounds(0, PicturePlot.Height, PicturePlot.Width, 0, BoundsSpecified.X | BoundsSpecified.Y | BoundsSpecified.Width);
@@ -1136,7 +1136,7 @@ namespace Zenrara.NSSpecSearch
                 Label1_2.Height = PictureValue.ClientRectangle.Height - Label1_2.Top;
                 Label1_2.Text = "";
                 UpdateToolbar();
-                ClassLibrary1.rr.LocalizeControls(this);
+                ClassLibrary1.Rr.LocalizeControls(this);
                 RoundCorners(PicturePlot_3);
                 RoundCorners(PicturePlot_4);
                 RoundCorners(PicturePlot_2);
@@ -1153,7 +1153,7 @@ namespace Zenrara.NSSpecSearch
 
         private void SetToolCaption(string key, string caption)
         {
-            UltraToolbarsManager1.Tools[key].SharedProps.Caption = ClassLibrary1.rr.xr(caption);
+            UltraToolbarsManager1.Tools[key].SharedProps.Caption = ClassLibrary1.Rr.Xr(caption);
             UltraToolbarsManager1.Tools[key].SharedProps.Tag = caption.Split(new char[] { '_' })[0];
         }
 
@@ -2111,7 +2111,7 @@ namespace Zenrara.NSSpecSearch
                     {
                         m_PlotArrayCount = CalculateDelta(xy, ref xydelta);
                         bool tempLateYes = PlotArray(Chart2, xydelta, m_PlotArrayCount);
-                        Chart2.ChartArea.AxisY.Text = ClassLibrary1.rr.xrMacro(ZenraraFormsCode.Code500.GEStr(132047), ZenraraSpecSearchCode.gpColumnNames[col].sLabel);
+                        Chart2.ChartArea.AxisY.Text = ClassLibrary1.Rr.XrMacro(ZenraraFormsCode.Code500.GEStr(132047), ZenraraSpecSearchCode.gpColumnNames[col].sLabel);
                     }
                 }
                 else if (n > 0)
@@ -2233,7 +2233,7 @@ namespace Zenrara.NSSpecSearch
                                 // cannot end up behind this form, and then restored from the
                                 // setting.
                                 TopMost = false;
-                                var about = new ClassLibrary1.formclass_frmAbout();
+                                var about = new ClassLibrary1.Formclass_frmAbout();
                                 about.ShowDialog(this);
                                 TopMost = ZenraraSpecSearchCode.SpecMDIFormTopmost == CheckState.Checked;
                                 Tool.Checked = false;
@@ -2315,15 +2315,15 @@ namespace Zenrara.NSSpecSearch
         {
             if (RadioPlot_Scatter.Checked)
             {
-                return ClassLibrary1.rr.xr(ZenraraFormsCode.Code500.GEStr(132115));
+                return ClassLibrary1.Rr.Xr(ZenraraFormsCode.Code500.GEStr(132115));
             }
             else if (RadioPlot_Scree.Checked)
             {
-                return ClassLibrary1.rr.xr(ZenraraFormsCode.Code500.GEStr(132150));
+                return ClassLibrary1.Rr.Xr(ZenraraFormsCode.Code500.GEStr(132150));
             }
             else
             {
-                return ClassLibrary1.rr.xr(ZenraraFormsCode.Code500.GEStr(132183));
+                return ClassLibrary1.Rr.Xr(ZenraraFormsCode.Code500.GEStr(132183));
             }
         }
 
@@ -2348,14 +2348,14 @@ namespace Zenrara.NSSpecSearch
         private void RptError(Exception e)
         {
             string message;
-            message = ClassLibrary1.rr.xr(ZenraraFormsCode.Code500.GEStr(53318)) + ZenraraFormsCode.Code500.GEStr(2291) + e.Message;
+            message = ClassLibrary1.Rr.Xr(ZenraraFormsCode.Code500.GEStr(53318)) + ZenraraFormsCode.Code500.GEStr(2291) + e.Message;
             System.Windows.Forms.MessageBox.Show(message);
         }
 
         private void PrtError(Exception e)
         {
             string message;
-            message = ClassLibrary1.rr.xr(ZenraraFormsCode.Code500.GEStr(53419)) + ZenraraFormsCode.Code500.GEStr(2291) + e.Message;
+            message = ClassLibrary1.Rr.Xr(ZenraraFormsCode.Code500.GEStr(53419)) + ZenraraFormsCode.Code500.GEStr(2291) + e.Message;
             System.Windows.Forms.DialogResult tempCompareVar = System.Windows.Forms.MessageBox.Show(message);
         }
 

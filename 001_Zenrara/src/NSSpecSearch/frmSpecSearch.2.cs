@@ -1,6 +1,6 @@
 namespace Zenrara.NSSpecSearch
 {
-	public partial class frmSpecSearch : System.Windows.Forms.Form, ClassLibrary1.rr.ZenraraForm
+	public partial class frmSpecSearch : System.Windows.Forms.Form, ClassLibrary1.Rr.IZenraraForm
 	{
 		#region Code
 

@@ -15,7 +15,7 @@ using Zenrara.AppViewer;
 
 namespace Zenrara.NSSpecSearch
 {
-	public partial class frmSpecSearch : System.Windows.Forms.Form, ClassLibrary1.rr.ZenraraForm
+	public partial class frmSpecSearch : System.Windows.Forms.Form, ClassLibrary1.Rr.IZenraraForm
 	{
 		public static frmSpecSearch DefInstance
 		{
@@ -121,7 +121,7 @@ namespace Zenrara.NSSpecSearch
 						case "TBAR_SPECIALIZED_SEARCH": 
 							// The path diagram is saved to its file before the view changes, so
 							// edits are on disk first.
-							pd.PDElements.SaveToFile(pd.pathNameForPD);
+							Pd.PDElements.SaveToFile(pd.pathNameForPD);
 							ShowOrHideAll(true);
 							// The two specialized buttons act as a pair; turning one on turns the
 							// other off before highlighting is recomputed.
@@ -130,7 +130,7 @@ namespace Zenrara.NSSpecSearch
 							HighlightOrNot();
 							break;
 						case "TBAR_SPECIALIZED_HELP": 
-							pd.PDElements.SaveToFile(pd.pathNameForPD);
+							Pd.PDElements.SaveToFile(pd.pathNameForPD);
 							ShowOrHideAll(true);
 							StateButtonTool SpecAlizedHelp = (StateButtonTool)UBar1.Tools["TBAR_SPECIALIZED_SEARCH"];
 							SpecAlizedHelp.Checked = false;
@@ -143,9 +143,9 @@ namespace Zenrara.NSSpecSearch
 							OptionOff();
 							CountTheOptionalArrows();
 							DefInstance.DisplayInputDisableOutput();
-							if (pd.PDElements.Count == 0)
+							if (Pd.PDElements.Count == 0)
 							{
-								ClassLibrary1.rr.xrMsgBox("There is no path diagram to search.", MsgBoxStyle.SystemModal);
+								ClassLibrary1.Rr.XrMsgBox("There is no path diagram to search.", MsgBoxStyle.SystemModal);
 							}
 							else if ((g.NumberOfOptionalArrows != 0 || g.SearchMode == 2) && !DefInstance.AnyConstrainedOptionalArrows())
 							{
@@ -242,24 +242,24 @@ namespace Zenrara.NSSpecSearch
 							TopMost = false;
 							if (cc757e91b5a50362186eaecd085548fb1)
 							{
-								bool localPrintGrid = Grid1.PrintGrid(ClassLibrary1.rr.xr("/ss /F"), C1.Win.C1FlexGrid.PrintGridFlags.ShowPreviewDialog);
+								bool localPrintGrid = Grid1.PrintGrid(ClassLibrary1.Rr.Xr("/ss /F"), C1.Win.C1FlexGrid.PrintGridFlags.ShowPreviewDialog);
 							}
 							else
 							{
-								bool localPrintGrid1 = Grid1.PrintGrid(ClassLibrary1.rr.xr("/ss /F"), C1.Win.C1FlexGrid.PrintGridFlags.None);
+								bool localPrintGrid1 = Grid1.PrintGrid(ClassLibrary1.Rr.Xr("/ss /F"), C1.Win.C1FlexGrid.PrintGridFlags.None);
 							}
 							TopMost = AlwaysOnTop.CheckState == CheckState.Checked;
 							localToggle.Checked = false;
 							break;
 						case "tbar_tabular": 
 							TopMost = false;
-							bool localPrintGrid100 = Grid1.PrintGrid(ClassLibrary1.rr.xr("/ss /F"), C1.Win.C1FlexGrid.PrintGridFlags.ShowPrintDialog);
+							bool localPrintGrid100 = Grid1.PrintGrid(ClassLibrary1.Rr.Xr("/ss /F"), C1.Win.C1FlexGrid.PrintGridFlags.ShowPrintDialog);
 							TopMost = AlwaysOnTop.CheckState == CheckState.Checked;
 							localToggle.Checked = false;
 							break;
 						case "tbar_about": 
 							TopMost = false;
-							ClassLibrary1.formclass_frmAbout FrmAbout = new ClassLibrary1.formclass_frmAbout();
+							ClassLibrary1.Formclass_frmAbout FrmAbout = new ClassLibrary1.Formclass_frmAbout();
 							FrmAbout.ShowDialog(this);
 							TopMost = AlwaysOnTop.CheckState == CheckState.Checked;
 							localToggle.Checked = false;
@@ -281,7 +281,7 @@ namespace Zenrara.NSSpecSearch
 							ShowColorDialog();
 							break;
 						case "Save": 
-							pd.FileSave();
+							Pd.FileSave();
 							break;
 					}
 				}
@@ -326,7 +326,7 @@ namespace Zenrara.NSSpecSearch
 			bool localChecked = ((StateButtonTool)UBar1.Tools["TBAR_SPECIALIZED_SEARCH"]).Checked;
 			if (localChecked || ((StateButtonTool)UBar1.Tools["TBAR_SPECIALIZED_HELP"]).Checked)
 			{
-				pd.PopAllButtons();
+				Pd.PopAllButtons();
 				pd.HighlightArrows();
 			}
 			else
@@ -345,7 +345,7 @@ namespace Zenrara.NSSpecSearch
 			{
 				WaitCursor waitCursor = new WaitCursor();
 				g.ZenraraDecPlacesFromRegistry = N;
-				ClassLibrary1.rr.RegSettings.SaveSetting_Renamed("Unchangeable", "dp", System.Convert.ToString(g.ZenraraDecPlacesFromRegistry));
+				ClassLibrary1.Rr.RegSettings.SaveSetting_Renamed("Unchangeable", "dp", System.Convert.ToString(g.ZenraraDecPlacesFromRegistry));
 				// Dispose is not in a finally block, so an exception while saving leaves the wait
 				// cursor in place.
 				waitCursor.Dispose();
@@ -382,14 +382,14 @@ namespace Zenrara.NSSpecSearch
 			{
 				try
 				{
-					Width = Convert.ToInt32(ClassLibrary1.rr.RegSettings.GetSettingD("Unchangeable", "WW", Width));
+					Width = Convert.ToInt32(ClassLibrary1.Rr.RegSettings.GetSettingD("Unchangeable", "WW", Width));
 				}
 				catch
 				{
 				}
 				try
 				{
-					Height = Convert.ToInt32(ClassLibrary1.rr.RegSettings.GetSettingD("Unchangeable", "WH", Height));
+					Height = Convert.ToInt32(ClassLibrary1.Rr.RegSettings.GetSettingD("Unchangeable", "WH", Height));
 				}
 				catch
 				{
@@ -410,19 +410,19 @@ namespace Zenrara.NSSpecSearch
 				// written.
 				NotTooSmall();
 				
-				ClassLibrary1.rr.RegSettings.SaveSettingD("Unchangeable", "WW", (double)Width);
-				ClassLibrary1.rr.RegSettings.SaveSettingD("Unchangeable", "WH", (double)Height);
+				ClassLibrary1.Rr.RegSettings.SaveSettingD("Unchangeable", "WW", (double)Width);
+				ClassLibrary1.Rr.RegSettings.SaveSettingD("Unchangeable", "WH", (double)Height);
 				Grid1.Visible = false;
 			}
 		}
 		
 		public void ShowColorDialog()
 		{
-			c4bb8cd8b3806c51263849ce396e9fee8.Color = ClassLibrary1.rr.MagicColor_STR_TO_COL(ClassLibrary1.rr.MagicColor);
+			c4bb8cd8b3806c51263849ce396e9fee8.Color = ClassLibrary1.Rr.MagicColor_STR_TO_COL(ClassLibrary1.Rr.MagicColor);
 			DialogResult localShowDialog = c4bb8cd8b3806c51263849ce396e9fee8.ShowDialog();
 			// The colour is saved whatever button closed the dialog; on Cancel it keeps the colour
 			// loaded at the start, so the stored value does not change.
-			SetMagicColor(ClassLibrary1.rr.COLOR_TO_B(c4bb8cd8b3806c51263849ce396e9fee8.Color));
+			SetMagicColor(ClassLibrary1.Rr.COLOR_TO_B(c4bb8cd8b3806c51263849ce396e9fee8.Color));
 		}
 		
 		/// <summary>
@@ -431,9 +431,9 @@ namespace Zenrara.NSSpecSearch
 		/// </summary>
 		public void SetMagicColor(string color)
 		{
-			ClassLibrary1.rr.MagicColor = color;
+			ClassLibrary1.Rr.MagicColor = color;
 			pd.RedrawOptional();
-			ClassLibrary1.rr.RegSettings.SaveSetting_Renamed("Unchangeable", "mc", ClassLibrary1.rr.MagicColor);
+			ClassLibrary1.Rr.RegSettings.SaveSetting_Renamed("Unchangeable", "mc", ClassLibrary1.Rr.MagicColor);
 		}
 	}
 }

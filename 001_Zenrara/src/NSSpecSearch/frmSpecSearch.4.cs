@@ -9,7 +9,7 @@ namespace Zenrara.NSSpecSearch
 	using Microsoft.VisualBasic;
 	using MiscTypeLib;
 
-	public partial class frmSpecSearch : Form, rr.ZenraraForm
+	public partial class frmSpecSearch : Form, Rr.IZenraraForm
 	{
 		/// <summary>
 		/// Returns true, after showing one message, for the first visible optional path or
@@ -20,7 +20,7 @@ namespace Zenrara.NSSpecSearch
 		{
 			string value = null;
 			string value2 = null;
-			IEnumerator enumerator = pd.PDElements.GetEnumerator();
+			IEnumerator enumerator = Pd.PDElements.GetEnumerator();
 			try
 			{
 				while (enumerator.MoveNext())
@@ -44,11 +44,11 @@ namespace Zenrara.NSSpecSearch
 								bool flag2 = pDElement.IsPath();
 								if (flag2)
 								{
-									Interaction.MsgBox(rr.xrMacro2(StringTable.Get(125562), value, value2), MsgBoxStyle.SystemModal, null);
+									Interaction.MsgBox(Rr.XrMacro2(StringTable.Get(125562), value, value2), MsgBoxStyle.SystemModal, null);
 								}
 								else
 								{
-									Interaction.MsgBox(rr.xrMacro2(StringTable.Get(125928), value, value2), MsgBoxStyle.SystemModal, null);
+									Interaction.MsgBox(Rr.XrMacro2(StringTable.Get(125928), value, value2), MsgBoxStyle.SystemModal, null);
 								}
 								return true;
 							}
@@ -103,7 +103,7 @@ namespace Zenrara.NSSpecSearch
 			}
 			// These two tools stay disabled whenever the checkbox is cleared, and this runs after
 			// the loop so it overrides the enabling done there.
-			if (!pd.GetCheckBox(StringTable.Get(126314), StringTable.Get(60506)).Checked)
+			if (!Pd.GetCheckBox(StringTable.Get(126314), StringTable.Get(60506)).Checked)
 			{
 				UBar1.Tools[StringTable.Get(121924)].SharedProps.Enabled = false;
 				UBar1.Tools[StringTable.Get(121947)].SharedProps.Enabled = false;
@@ -147,7 +147,7 @@ namespace Zenrara.NSSpecSearch
 		{
 			bool result = false;
 			SpecSearchModule.NOptionalResponses = 0;
-			IEnumerator enumerator = pd.PDElements.GetEnumerator();
+			IEnumerator enumerator = Pd.PDElements.GetEnumerator();
 			try
 			{
 				while (enumerator.MoveNext())
@@ -174,7 +174,7 @@ namespace Zenrara.NSSpecSearch
 			}
 			else
 			{
-				CheckBox checkBox = pd.GetCheckBox(StringTable.Get(117974), StringTable.Get(6595));
+				CheckBox checkBox = Pd.GetCheckBox(StringTable.Get(117974), StringTable.Get(6595));
 				CheckState checkState = checkBox.CheckState;
 				bool flag = checkState == CheckState.Checked;
 				frmOptions.DefInstance.chkNull3.Enabled = flag;
@@ -222,7 +222,7 @@ namespace Zenrara.NSSpecSearch
 		{
 			bool result = false;
 			bool flag = false;
-			CheckBox checkBox = pd.GetCheckBox(StringTable.Get(117974), StringTable.Get(10892));
+			CheckBox checkBox = Pd.GetCheckBox(StringTable.Get(117974), StringTable.Get(10892));
 			CheckBox checkBox2 = checkBox;
 			CheckState checkState = checkBox2.CheckState;
 			bool flag2 = checkState == CheckState.Checked;
@@ -244,7 +244,7 @@ namespace Zenrara.NSSpecSearch
 			bool result;
 			if (pd.ApplyAnalysisProperties(Sem) != 0)
 			{
-				Interaction.MsgBox(rr.xr(StringTable.Get(126355)), MsgBoxStyle.SystemModal, null);
+				Interaction.MsgBox(Rr.Xr(StringTable.Get(126355)), MsgBoxStyle.SystemModal, null);
 				result = true;
 			}
 			else
@@ -270,10 +270,10 @@ namespace Zenrara.NSSpecSearch
 			}
 			try
 			{
-				PDElementCollection pDElements = pd.PDElements;
+				PDElementCollection pDElements = Pd.PDElements;
 				if (pDElements.Count == 0)
 				{
-					rr.xrMsgBox(StringTable.Get(126501), MsgBoxStyle.SystemModal);
+					Rr.XrMsgBox(StringTable.Get(126501), MsgBoxStyle.SystemModal);
 					return true;
 				}
 				// The array is indexed from 1 to NOptionalResponses, so it holds one slot more
@@ -285,7 +285,7 @@ namespace Zenrara.NSSpecSearch
 					c5e590c0405a5204340fb5dd2920e9447 = new string[checked(SpecSearchModule.NOptionalResponses + 1)];
 				}
 				num = 0;
-				IEnumerator enumerator = pd.PDElements.GetEnumerator();
+				IEnumerator enumerator = Pd.PDElements.GetEnumerator();
 				try
 				{
 					while (enumerator.MoveNext())
@@ -323,23 +323,23 @@ namespace Zenrara.NSSpecSearch
 				{
 					return true;
 				}
-				if (pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(6926)).Checked)
+				if (Pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(6926)).Checked)
 				{
 					SpecSearchModule.HasChiSquare = true;
 				}
-				else if (pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(7025)).Checked)
+				else if (Pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(7025)).Checked)
 				{
 					SpecSearchModule.HasChiSquare = true;
 				}
-				else if (pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(7140)).Checked)
+				else if (Pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(7140)).Checked)
 				{
 					SpecSearchModule.HasChiSquare = false;
 				}
-				else if (pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(7253)).Checked)
+				else if (Pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(7253)).Checked)
 				{
 					SpecSearchModule.HasChiSquare = false;
 				}
-				else if (pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(7366)).Checked)
+				else if (Pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(7366)).Checked)
 				{
 					SpecSearchModule.HasChiSquare = true;
 				}
@@ -355,14 +355,14 @@ namespace Zenrara.NSSpecSearch
 			}
 			catch
 			{
-				rr.xrMsgBox(StringTable.Get(126590), MsgBoxStyle.SystemModal);
+				Rr.XrMsgBox(StringTable.Get(126590), MsgBoxStyle.SystemModal);
 				return true;
 			}
 			bool result;
 			try
 			{
 				num = 0;
-				IEnumerator enumerator2 = pd.PDElements.GetEnumerator();
+				IEnumerator enumerator2 = Pd.PDElements.GetEnumerator();
 				try
 				{
 					while (enumerator2.MoveNext())
@@ -431,7 +431,7 @@ namespace Zenrara.NSSpecSearch
 			int num = 0;
 			try
 			{
-				int intfield = Convert.ToInt32(NumericHelper.Val(pd.GetTextBox(StringTable.Get(117974), StringTable.Get(8285)).Text));
+				int intfield = Convert.ToInt32(NumericHelper.Val(Pd.GetTextBox(StringTable.Get(117974), StringTable.Get(8285)).Text));
 				num = intfield;
 			}
 			catch
@@ -444,9 +444,9 @@ namespace Zenrara.NSSpecSearch
 			}
 			if (num == 0)
 			{
-				rr.xrMsgBox(StringTable.Get(126914), MsgBoxStyle.SystemModal);
+				Rr.XrMsgBox(StringTable.Get(126914), MsgBoxStyle.SystemModal);
 			}
-			else if (num > 100 && Interaction.MsgBox(rr.xrMacro(StringTable.Get(127312), num.ToString().Trim()), MsgBoxStyle.YesNo | MsgBoxStyle.SystemModal, null) == MsgBoxResult.No)
+			else if (num > 100 && Interaction.MsgBox(Rr.XrMacro(StringTable.Get(127312), num.ToString().Trim()), MsgBoxStyle.YesNo | MsgBoxStyle.SystemModal, null) == MsgBoxResult.No)
 			{
 				num = 0;
 			}

@@ -22,7 +22,7 @@ using static Zenrara.NSMultipleGroups.CMultipleGroupDiagramEventHandlers;
 
 namespace Zenrara.NSSpecSearch
 {
-    public partial class frmSpecSearch : Form, ClassLibrary1.rr.ZenraraForm
+    public partial class frmSpecSearch : Form, ClassLibrary1.Rr.IZenraraForm
     {
         /// <summary>
         /// Returns 0 for an unknown mode, and also for mode 2 with more than 30 optional arrows.
@@ -49,7 +49,7 @@ namespace Zenrara.NSSpecSearch
                         return 0;
                     }
 
-                    if (pd.PDElements.Count == 0)
+                    if (Pd.PDElements.Count == 0)
                     {
                         numRecs = 0;
                     }
@@ -157,9 +157,9 @@ namespace Zenrara.NSSpecSearch
         {
             int resultRet = 0;
             int nonNuisCovs = 0;
-            pd.GroupSelect( UserDefinedModel );
+            Pd.GroupSelect( UserDefinedModel );
 
-            foreach ( PDElement pdel in pd.PDElements )
+            foreach ( PDElement pdel in Pd.PDElements )
             {
                 if ( pdel.IsObservedVariable() )
                 {
@@ -206,7 +206,7 @@ namespace Zenrara.NSSpecSearch
             CPLCalcSampleESS = 0;
             // Loops over the diagram's groups while the total above loops over the engine's
             // groups; the two counts are expected to match.
-            for ( tmpIter = 1; tmpIter <= pd.NGroups; tmpIter++ )
+            for ( tmpIter = 1; tmpIter <= Pd.NGroups; tmpIter++ )
             {
                 tmpNcase = eng.DataFileNCases(tmpIter);
                 // Each group's share of the adjusted total is in proportion to its case count,
@@ -267,7 +267,7 @@ namespace Zenrara.NSSpecSearch
             {
                 {
                     bCnt = 0;
-                    foreach (PDElement pdel in pd.PDElements)
+                    foreach (PDElement pdel in Pd.PDElements)
                     {
                         // Only paths and covariances tagged BetaNuisance are affected; other
                         // elements are left as they are.
@@ -296,7 +296,7 @@ namespace Zenrara.NSSpecSearch
                 }
                 // Redraw after all changes so the diagram is repainted once rather than per
                 // element.
-                pd.DiagramRedrawDiagram();
+                Pd.DiagramRedrawDiagram();
             }
             catch (Exception exc)
             {
@@ -327,9 +327,9 @@ namespace Zenrara.NSSpecSearch
                 // in-memory diagram is restored.
                 if ( pd.IsDirtyAmw() < 2 )
                 {
-                    if ( !String.IsNullOrWhiteSpace(pd.AmwFileName()) )
+                    if ( !String.IsNullOrWhiteSpace(Pd.AmwFileName()) )
                     {
-                        SSearchAPI.AmwFileRead(pd.AmwFileName());
+                        SSearchAPI.AmwFileRead(Pd.AmwFileName());
                     }
                 }
                 else
@@ -350,7 +350,7 @@ namespace Zenrara.NSSpecSearch
 
         private bool SaveTheDiagram()
         {
-            bool resultRet = pd.FileSaveAs();
+            bool resultRet = Pd.FileSaveAs();
             return resultRet;
         }
         private void Form_Load( object eventSender, EventArgs eventArgs )
@@ -382,7 +382,7 @@ namespace Zenrara.NSSpecSearch
                 CreateStatusStrip();
                 ToolbarSettings(UBar1);
                 RunStop(false);
-                rr.LocalizeControls(this);
+                Rr.LocalizeControls(this);
                 SetupOverallGridFonts();
                 // Starts at a small height, showing only the toolbar area, after being hidden
                 // while controls are built.

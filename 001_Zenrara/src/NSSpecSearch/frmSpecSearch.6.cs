@@ -9,14 +9,14 @@ using Microsoft.VisualBasic;
 
 using Infragistics.Win.UltraWinToolbars;
 
-using Zenrara.ClassLibrary1;
+using ClassLibrary1;
 
 using static System.Math;
 using static System.String;
 
 namespace Zenrara.NSSpecSearch
 {
-	public partial class frmSpecSearch : Form, rr.ZenraraForm
+	public partial class frmSpecSearch : Form, Rr.IZenraraForm
 	{
 		private void frmSpecSearch_FormClosing(object sender, CancelEventArgs e)
 		{
@@ -41,7 +41,7 @@ namespace Zenrara.NSSpecSearch
 
 					foreColor = Grid1.BackColor;
 					settings.SaveSetting_Renamed("SpecificationSearch", "GridBackColor", foreColor.ToArgb().ToString());
-					rr.LastOpenForm.Dispose();
+					Rr.LastOpenForm.Dispose();
 					e.Cancel = false;
 				}
 			}
@@ -54,7 +54,7 @@ namespace Zenrara.NSSpecSearch
 			UltraToolbarsManager Bar = UBar1;
 
 			ToolBase button = Bar.Tools[ToolToRepair];
-			Bar.Tools[ToolToRepair].SharedProps.Caption = rr.xr(BitWid);
+			Bar.Tools[ToolToRepair].SharedProps.Caption = Rr.Xr(BitWid);
 			// The tag is the text before the first underscore, so every button here gets "Nonlin."
 			// as its tag. The caption is looked up with the full key, e.g. "Nonlin._200_4".
 			Bar.Tools[ToolToRepair].SharedProps.Tag = BitWid.Split('_')[0];
@@ -101,10 +101,10 @@ namespace Zenrara.NSSpecSearch
 				AV[i] = new AV_66();
 			}
 
-			MakeFitChoice(ModelSpecificOrStandard.colModel, rr.xr("Model"), rr.xr("SCALED ERROR"), 11500);
-			MakeFitChoice(ModelSpecificOrStandard.colParams, rr.xr("Parameters"), rr.xr("SECONDS"), 11502);
-			MakeFitChoice(ModelSpecificOrStandard.colDF, rr.xr("DF Remaining"), rr.xr("Params"), 11504);
-			MakeFitChoice(ModelSpecificOrStandard.colGofit, "G" + rr.xr("ofit"), "G" + Options.xr("ofit"), 11506);
+			MakeFitChoice(ModelSpecificOrStandard.colModel, Rr.Xr("Model"), Rr.Xr("SCALED ERROR"), 11500);
+			MakeFitChoice(ModelSpecificOrStandard.colParams, Rr.Xr("Parameters"), Rr.Xr("SECONDS"), 11502);
+			MakeFitChoice(ModelSpecificOrStandard.colDF, Rr.Xr("DF Remaining"), Rr.Xr("Params"), 11504);
+			MakeFitChoice(ModelSpecificOrStandard.colGofit, "G" + Rr.Xr("ofit"), "G" + Options.xr("ofit"), 11506);
 			MakeFitChoice(ModelSpecificOrStandard.colAIC, Zenrara.Measure.Model.AIC_S.Name, "AIC", 11508);
 			MakeFitChoice(ModelSpecificOrStandard.colBIC, "BIC", "BIC", 11510);
 			MakeFitChoice(ModelSpecificOrStandard.colAIC_C, "AIC_C", "AIC_C", 11512);
@@ -152,12 +152,12 @@ namespace Zenrara.NSSpecSearch
 			bool bIsChanged = false;
 			// Row 0 is the header row (ListInit leaves Count at 1), so more than one row means at
 			// least one result exists.
-			if (rr.LastOpenForm.ResultsAreChangedOrInvalid() && Grid1.Rows.Count > 1)
+			if (Rr.LastOpenForm.ResultsAreChangedOrInvalid() && Grid1.Rows.Count > 1)
 			{
 				switch (DefInstance.AskSaveOrNot_YesNo_or_Cancel)
 				{
 					case AskSave_YesNo_Cancel.modePromptToSave:
-						response = rr.xrMsgBox("Save current results changes first?",
+						response = Rr.XrMsgBox("Save current results changes first?",
 							MsgBoxStyle.OkCancel | MsgBoxStyle.AbortRetryIgnore | MsgBoxStyle.SystemModal);
 						break;
 					case AskSave_YesNo_Cancel.modePromptToSave_promptYes:
@@ -180,11 +180,11 @@ namespace Zenrara.NSSpecSearch
 					{
 						// In the auto-yes mode the results are saved under their current file
 						// name.
-						bIsChanged = pd.FileSaveAs(DefInstance.CurrentResultsFileIsWhat);
+						bIsChanged = Pd.FileSaveAs(DefInstance.CurrentResultsFileIsWhat);
 					}
 					else
 					{
-						bIsChanged = pd.FileSaveAs();
+						bIsChanged = Pd.FileSaveAs();
 					}
 					Show();
 					TopMost = Options.cmbTopmost.CheckState == CheckState.Checked;

@@ -9,7 +9,7 @@ using System.ComponentModel;
 namespace Zenrara.NSSpecSearch
 {
 	[EditorBrowsable(EditorBrowsableState.Advanced)]
-	public partial class frmSpecSearch : System.Windows.Forms.Form, ClassLibrary1.rr.ZenraraForm
+	public partial class frmSpecSearch : System.Windows.Forms.Form, ClassLibrary1.Rr.IZenraraForm
 	{
 
 		//Listbox LongList or ShortList
@@ -467,7 +467,7 @@ namespace Zenrara.NSSpecSearch
 		public void SetDefaultCaption()
 		{
             string defName = MyT.cTheMainProgram + " model search";
-			string translated = ClassLibrary1.rr.xr(defName);
+			string translated = ClassLibrary1.Rr.Xr(defName);
 			string captionName = Text;
 			// The caption is assigned only when it differs, ignoring case, from the translated
 			// default.

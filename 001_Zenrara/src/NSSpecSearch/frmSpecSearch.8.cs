@@ -147,7 +147,7 @@ namespace Zenrara.NSSpecSearch
             if (DoingSearch)
             {
                 string x = X.Texts.STabUnableToBringToFront;
-                var ans = ClassLibrary1.rr.xrMsgBox(x, Constants.vbSystemModal);
+                var ans = ClassLibrary1.Rr.XrMsgBox(x, Constants.vbSystemModal);
             }
             else if (Grid1.Row > 0 && Grid1.Row < Grid1.Rows.Count)
                 ShowTrimmedModel1(TrickyModelIndex(Grid1.Row));
@@ -245,7 +245,7 @@ namespace Zenrara.NSSpecSearch
             // only a message is shown.
             if (ModelCode < 1)
             {
-                string x = ClassLibrary1.rr.xrMacro(X.Texts.SUnknowSModelName, X.GArr.GetModelName(ModelCode));
+                string x = ClassLibrary1.Rr.XrMacro(X.Texts.SUnknowSModelName, X.GArr.GetModelName(ModelCode));
                 var ans = Interaction.MsgBox(x, Constants.vbSystemModal);
             }
             else

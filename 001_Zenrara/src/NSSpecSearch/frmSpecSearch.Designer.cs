@@ -8,7 +8,7 @@ namespace Zenrara.NSSpecSearch
     using Infragistics.Win.UltraWinToolbars;
     using ClassLibrary1;
     using Zenrara;
-    public partial class frmSpecSearch : System.Windows.Forms.Form, ClassLibrary1.rr.ZenraraForm
+    public partial class frmSpecSearch : System.Windows.Forms.Form, ClassLibrary1.Rr.IZenraraForm
     {
         internal enum GridColumn
         {

@@ -9,7 +9,7 @@ namespace Zenrara.NSSpecSearch
 {
 
     [EditorBrowsable(EditorBrowsableState.Advanced)]
-    public partial class frmSpecSearch : Form, ClassLibrary1.rr.ZenraraForm
+    public partial class frmSpecSearch : Form, ClassLibrary1.Rr.IZenraraForm
     {
         private IContainer components;
         public ToolTip ToolTip1;

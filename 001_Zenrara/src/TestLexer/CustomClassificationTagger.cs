@@ -6,7 +6,6 @@ using ActiproSoftware.Text.Utility;
 using ActiproSoftware.Windows.Controls.SyntaxEditor.Highlighting.Implementation;
 using System;
 using System.Collections.Generic;
-using Wpf_Mform;
 using ADRAW;
 namespace Zenrara.TestLexer
 {
