@@ -81,13 +81,13 @@ namespace Zenrara
                 // Make sure Canvas1 is consistent with this new Orientation, in Wpf.
                 if (m_Orientation == PageOrientation.Portrait)
                 {
-                    ADRAW.mf_wpf.Canvas1.Width = ADRAW.TargetPageWidthWithDefault();
-                    ADRAW.mf_wpf.Canvas1.Height = ADRAW.TargetPageHeightWithDefault();
+                    ADRAW.mf_wpf.Canvas1.Width = MODULE2.PixelsFromInches(ADRAW.TargetPageWidthWithDefault());
+                    ADRAW.mf_wpf.Canvas1.Height = MODULE2.PixelsFromInches(ADRAW.TargetPageHeightWithDefault());
                 }
                 else
                 {
-                    ADRAW.mf_wpf.Canvas1.Width = ADRAW.TargetPageHeightWithDefault();
-                    ADRAW.mf_wpf.Canvas1.Height = ADRAW.TargetPageWidthWithDefault();
+                    ADRAW.mf_wpf.Canvas1.Width = MODULE2.PixelsFromInches(ADRAW.TargetPageHeightWithDefault());
+                    ADRAW.mf_wpf.Canvas1.Height = MODULE2.PixelsFromInches(ADRAW.TargetPageWidthWithDefault());
                 }
             }
         }

@@ -486,7 +486,7 @@ namespace Zenrara
         /// <param name="show_message"></param>
         /// <param name="SaveChanges"></param>
         /// <returns></returns>
-        public static Module1b.ResultOkCancelError Oldfile_NewfileIfError(string oldfilename, string AmwAmtBk, bool show_message, Pd.PDSaveChangesEnum SaveChanges)
+        public static Module1b.ResultOkCancelError Oldfile_NewfileIfError(string oldfilename, string AmwAmtBk, bool show_message = true, Pd.PDSaveChangesEnum SaveChanges = Pd.PDSaveChangesEnum.pdPromptToSaveChanges)
         {
             // On BOC_ERROR the editor is reset and Normal.amt is opened. The result returned then
             // comes from that template read, not from the failed file.

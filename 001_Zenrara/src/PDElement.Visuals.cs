@@ -200,7 +200,7 @@ namespace Zenrara
 
         private void AppearanceChanged()
         {
-            if (UIUpdateSuppressor.SuppressUpdates)
+            if (UIUpdateSuppressor.SuppressUpdates || uiPicture == null)
             {
                 return;
             }

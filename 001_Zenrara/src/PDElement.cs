@@ -762,6 +762,10 @@ namespace Zenrara
             {
                 ADRAW.highlighted_object = 0;
             }
+            else if (ADRAW.highlighted_object > index)
+            {
+                ADRAW.highlighted_object--;
+            }
             ADRAW.Objects.Remove(index);
             foreach (PDElement pde in ADRAW.Objects)
             {

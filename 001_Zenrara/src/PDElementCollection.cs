@@ -27,6 +27,15 @@ namespace Zenrara {
             }
         }
 
+        /// <summary>Typed, so that foreach with var yields PDElement.</summary>
+        public new IEnumerator<PDElement> GetEnumerator()
+        {
+            foreach (PDElement pde in List)
+            {
+                yield return pde;
+            }
+        }
+
         // Serializable on the Clipboard between programs: may need more work to serialize attached objects
         // too, esp. if this is a group, e.g. Latent Variable with an attached path diagram.
         // i.e. may need to add [NonSerialized()] to certain Properties, at least

@@ -221,6 +221,11 @@ namespace Zenrara
             return ADRAW.Objects[objectNumber];
         }
 
+        public static PDElement GetPDElement(PDElement theElement)
+        {
+            return theElement;
+        }
+
         /// <summary>The variable of that name (case ignored), or null.</summary>
         public static PDElement GetPDElement(string variableName)
         {

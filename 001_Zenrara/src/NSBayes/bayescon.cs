@@ -14,6 +14,7 @@ using Bayes2;
 using ClassLibrary1;
 using MathNet.Numerics.Statistics;
 using Microsoft.VisualBasic.CompilerServices;
+using Conversions = Microsoft.VisualBasic.CompilerServices.Conversions;
 using MiscTypes;
 
 namespace Zenrara.NSBayes
