@@ -273,7 +273,15 @@ namespace Zenrara
 			// Interop must be enabled before any Windows Forms content is hosted in this window.
 			System.Windows.Forms.Integration.WindowsFormsHost.EnableWindowsFormsInterop();
 
-			RemarkCallbackInitialize(ZenraraEngine.NewShowTextInDefaultViewer);
+			// The native remark module (UnmanagedProject) is not part of this build; without it
+			// there is nothing to hand the callback to.
+			try
+			{
+				RemarkCallbackInitialize(ZenraraEngine.NewShowTextInDefaultViewer);
+			}
+			catch (DllNotFoundException)
+			{
+			}
 
 			if (ClassLibrary1.Rr.UseToolTips())
 			{
