@@ -361,7 +361,7 @@ namespace Zenrara
 
 			// Unknown text is offered for adding only when it is a valid identifier. Otherwise
 			// both buttons stay disabled.
-			if (CyveTia.FrmScript.IsValidIdentifier(ComboThemes.Text))
+			if (CyveTia.frmScript.IsValidIdentifier(ComboThemes.Text))
 			{
 				ButtonAddTheme.Enabled = true;
 				ButtonDeleteTheme.Enabled = false;

@@ -32,7 +32,7 @@ namespace Zenrara
         {
             if (CyveTia.ScriptTest.TheScriptEditor == null) return;
 
-            CyveTia.FrmScript TheForm = CyveTia.ScriptTest.TheScriptEditor.TheForm;
+            CyveTia.frmScript TheForm = CyveTia.ScriptTest.TheScriptEditor.TheForm;
             TheForm.LogAMessage(message);
         } //LogAMessage()
 
@@ -75,7 +75,7 @@ namespace Zenrara
                 // {"Zenrara", "Outer", "Inner"}.
                 string[] ClassNameAndMemberName = apiType.FullName.Split('+', '.');
 
-                CyveTia.FrmScript TheForm = CyveTia.ScriptTest.TheScriptEditor.TheForm;
+                CyveTia.frmScript TheForm = CyveTia.ScriptTest.TheScriptEditor.TheForm;
                 // With no control, the member is logged as a call with the argument in
                 // parentheses, e.g. argument "2" gives "(2)".
                 if (theControl == null)

@@ -455,7 +455,7 @@ namespace Zenrara
             PDElement th = Module1d.NewXObject(kind);
             th.Obj1 = from.MyIndex;
             th.Obj2 = to.MyIndex;
-            th.Position1 = from.Coordinates_to_vposition(from.GetCenterX() + (to.GetCenterX() - from.GetCenterX()), from.GetCenterY() + (to.GetCenterY() - from.GetCenterY()));
+            th.Position1 = from.Coordinates_to_vposition(to.GetCenterX(), to.GetCenterY());
             th.Position2 = to.Coordinates_to_vposition(from.GetCenterX(), from.GetCenterY());
             if (kind == PDElementType.o_type_covar)
             {

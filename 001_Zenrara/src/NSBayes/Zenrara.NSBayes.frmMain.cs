@@ -130,7 +130,7 @@ namespace Zenrara.NSBayes
 			{
 				try
 				{
-					CyveTia.FrmScript.CheckIfInstanceAlreadyExists ();
+					CyveTia.frmScript.CheckIfInstanceAlreadyExists ();
 				}
 				catch (Exception ex)
 				{

@@ -27,7 +27,7 @@ namespace Zenrara.NSBayes
 						Form form = frmMain.FindForm("frmSQLQuery");
 						if (form != null)
 						{
-							((CyveTia.FrmScript)form).ForceClose();
+							((CyveTia.frmScript)form).ForceClose();
 						}
 						Form form2 = frmMain.FindForm("frmScriptingWindow");
 						if (form2 != null)
