@@ -363,6 +363,7 @@ namespace Zenrara
                 caption.Text = CaptionText();
                 SetFont(caption, CTypefaces.FontFamilyCaption, NameFontSizeField, NameFontBoldField, NameFontItalicField);
                 PlaceCaption(caption);
+                UpdateUIHighlightedOrSelected();
             }
         }
 

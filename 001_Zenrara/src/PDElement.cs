@@ -665,8 +665,7 @@ namespace Zenrara
 
         /// <summary>
         /// Puts values that an older or hand-edited file may hold into range: a variable's Term to
-        /// the lower right of its centre, font sizes of at least MODULE1.Ttfloor, empty colours to
-        /// the defaults.
+        /// the lower right of its centre, font sizes of at least MODULE1.Ttfloor.
         /// </summary>
         public void MakeCorrections()
         {
@@ -683,12 +682,6 @@ namespace Zenrara
             }
             NameFontSizeField = MODULE1.Ttfloor(NameFontSizeField);
             ParameterFontSizeField = MODULE1.Ttfloor(ParameterFontSizeField);
-            if (string.IsNullOrEmpty(FillColorField)) FillColorField = Module1_wpf.StringFromWindowsMediaColor(Module1_wpf.DefaultFillColor());
-            if (string.IsNullOrEmpty(FillColor2Field)) FillColor2Field = Module1_wpf.StringFromWindowsMediaColor(Module1_wpf.DefaultFillColor2());
-            if (string.IsNullOrEmpty(BorderColorField)) BorderColorField = Module1_wpf.StringFromWindowsMediaColor(Module1_wpf.DefaultBorderColor());
-            if (string.IsNullOrEmpty(BorderColor2Field)) BorderColor2Field = Module1_wpf.StringFromWindowsMediaColor(Module1_wpf.DefaultBorderColor2());
-            if (string.IsNullOrEmpty(NameColorField)) NameColorField = Module1_wpf.StringFromWindowsMediaColor(Module1_wpf.DefaultNameColor());
-            if (string.IsNullOrEmpty(ParameterColorField)) ParameterColorField = Module1_wpf.StringFromWindowsMediaColor(Module1_wpf.DefaultParameterColor());
         }
 
         #endregion
