@@ -82,7 +82,13 @@ namespace ActiproSoftware.Text.Implementation
         public bool ReplaceText(TextChangeTypes type, int offset, int length, string text)
         {
             string current = CurrentSnapshot.Text;
-            return SetText(current.Substring(0, offset) + text + current.Substring(offset + length));
+            var previous = (TextSnapshot)CurrentSnapshot;
+            bool result = SetText(current.Substring(0, offset) + text + current.Substring(offset + length));
+            previous.Next = (TextSnapshot)CurrentSnapshot;
+            previous.ChangeOffset = offset;
+            previous.RemovedLength = length;
+            previous.InsertedLength = (text ?? "").Length;
+            return result;
         }
 
         /// <summary>Replaces the whole text (null empties it) and parses it with the language's parser.</summary>

@@ -104,6 +104,31 @@ namespace ActiproSoftware.Text
 
         public ITextSnapshot Snapshot { get; }
         public int Offset { get; }
+
+        /// <summary>
+        /// The same position in a later snapshot of the document, following each replacement made since:
+        /// text inserted at the position stays after it when the mode is Inclusive, a removed span holding it
+        /// moves it to the span's start.
+        /// </summary>
+        public TextSnapshotOffset TranslateTo(ITextSnapshot target, TextOffsetTrackingMode mode)
+        {
+            int offset = Offset;
+            for (var s = Snapshot as Implementation.TextSnapshot; s != null && s != target; s = s.Next)
+            {
+                if (s.Next == null) break;
+                if (offset > s.ChangeOffset + s.RemovedLength || (offset == s.ChangeOffset + s.RemovedLength && (s.RemovedLength > 0 || mode == TextOffsetTrackingMode.Exclusive)))
+                    offset += s.InsertedLength - s.RemovedLength;
+                else if (offset > s.ChangeOffset)
+                    offset = s.ChangeOffset;
+            }
+            return new TextSnapshotOffset(target, offset);
+        }
+    }
+
+    public enum TextOffsetTrackingMode
+    {
+        Inclusive,
+        Exclusive
     }
 
     public struct TextSnapshotRange
@@ -236,6 +261,9 @@ namespace ActiproSoftware.Text.Implementation
 
         public ICodeDocument Document { get; }
         public string Text { get; }
+        // The replacement that made the next snapshot of the document, for offset tracking.
+        internal TextSnapshot Next;
+        internal int ChangeOffset, RemovedLength, InsertedLength;
         public int Length => Text.Length;
         public bool HasContent => Text.Length > 0;
         public TextRange TextRange => new TextRange(0, Text.Length);
