@@ -99,6 +99,8 @@ internal partial class Module1
 			Bootstrap(theta_L, BootUserCallBack_Initialize, BootUserCallBack_CalculateEstimand, BootUserCallBack_EstimandLabel, ce);
 			ce.TimeAtBootstrapEnd = second();
 		}
+		// A request to stop this minimisation is used up; one to abandon the run stays.
+		if (bhe == 1) bhe = 0;
 		if (ce.glo_ModelIsIdentified != 0 && ce.GotFlags[30] == 0) return 6;
 		return ind;
 	}
