@@ -1885,6 +1885,7 @@ internal partial class Module1
 		free(ce.FwWork3);
 		free(ce.FwWork2);
 		free(ce.FwWork1);
+		free(ce.FwHessian);
 		free(ce.FwGradient);
 	}
 
