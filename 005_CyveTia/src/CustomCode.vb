@@ -109,8 +109,9 @@ Public Class CustomCode
     End Function
 
     ''' <summary>
-    ''' Compiles VB or C# source into an assembly in memory. Compiler errors go to Errors with their
-    ''' 1-based line; warnings are left out, so Errors.Count = 0 means the script compiled.
+    ''' Compiles VB or C# source into an assembly in memory, with DEBUG and TRACE defined so that a
+    ''' script's Debug and Trace lines reach the editor's output. Compiler errors go to Errors with
+    ''' their 1-based line; warnings are left out, so Errors.Count = 0 means the script compiled.
     ''' </summary>
     Public Shared Function CompileScriptWithReferences(script As String, language As Languages) As CompilerResults
         Dim results As New CompilerResults(New TempFileCollection())
@@ -118,11 +119,12 @@ Public Class CustomCode
         Dim assemblyName = "Script" & Guid.NewGuid().ToString("N")
         If language = Languages.CSharp Then
             compilation = CSharp.CSharpCompilation.Create(assemblyName,
-                {CSharp.CSharpSyntaxTree.ParseText(script)}, References(),
+                {CSharp.CSharpSyntaxTree.ParseText(script, New CSharp.CSharpParseOptions(preprocessorSymbols:={"DEBUG", "TRACE"}))}, References(),
                 New CSharp.CSharpCompilationOptions(OutputKind.DynamicallyLinkedLibrary))
         Else
             compilation = VisualBasic.VisualBasicCompilation.Create(assemblyName,
-                {VisualBasic.VisualBasicSyntaxTree.ParseText(script)}, References(),
+                {VisualBasic.VisualBasicSyntaxTree.ParseText(script, New VisualBasic.VisualBasicParseOptions(preprocessorSymbols:=
+                    {New KeyValuePair(Of String, Object)("DEBUG", True), New KeyValuePair(Of String, Object)("TRACE", True)}))}, References(),
                 New VisualBasic.VisualBasicCompilationOptions(OutputKind.DynamicallyLinkedLibrary))
         End If
         Using image As New MemoryStream()

@@ -223,6 +223,9 @@ Partial Public Class FrmScript
             ' thrown, so the editor languages are never set up.
             For i As Integer = 0 To CustomCode.ZenraraAssemblies.Length - 1
                 Dim fileName = CustomCode.PrependExecutingAssemblyPath(CustomCode.ZenraraAssemblies(i))
+                ' Plug-ins that are not installed, and framework assemblies (added above), are not in
+                ' the program folder.
+                If Not File.Exists(fileName) Then Continue For
                 Try
                     Dim result = (_csc.AddExternalReference(fileName))
                 Catch ex As Exception

@@ -304,7 +304,7 @@ Partial Public Class FrmScript
         Syntax1.Document.AutoCaseCorrectEnabled = True
         Syntax1.Document.Outlining.Mode = OutliningMode.Automatic
         Syntax1.WordWrap = WordWrapType.Token
-        InitLanguage()
+        SetupSyntaxLanguage()
         ClassLibrary1.rr.LocalizeControls(Me)
         LocalizeMenuItems()
         ' Tooltips are built after localization so they use the translated menu texts.

@@ -40,7 +40,7 @@ Partial Public Class FrmScript
         Select Case parts.Extension.ToLower
             Case C_PSP, ".pspb", C_PSS.ToLower
                 If CustomCode.defaultLanguage <> CustomCode.Languages.VB Then set_current_simple_language(CustomCode.Languages.VB)
-            Case C_SPPS, C_SPSB.ToLower
+            Case C_SPPS, C_SPSB.ToLower, C_CS
                 If CustomCode.defaultLanguage <> CustomCode.Languages.CSharp Then set_current_simple_language(CustomCode.Languages.CSharp)
             Case Else
                 If CustomCode.defaultLanguage <> CustomCode.Languages.VB Then set_current_simple_language(CustomCode.Languages.VB)

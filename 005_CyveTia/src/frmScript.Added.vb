@@ -19,11 +19,13 @@ Partial Public Class FrmScript
     Private Const pCodeRunnerClassNameSpaceDotClassName As String = "MainModule"
     Private Const pCodeRunnerMethodInScriptName As String = "Main"
 
-    ' File extensions of the older script layouts.
-    Private Const C_PSS As String = ".pss"
-    Private Const C_PSP As String = ".psp"
-    Private Const C_SPPS As String = ".spps"
-    Private Const C_SPSB As String = ".spsb"
+
+    ' Extensions (as CPathDivide gives them, without the dot) of the older script layouts.
+    Private Const C_PSS As String = "pss"
+    Private Const C_PSP As String = "psp"
+    Private Const C_SPPS As String = "spps"
+    Private Const C_SPSB As String = "spsb"
+    Private Const C_CS As String = "cs"
     Private Const NEWFILEUNSAVEDDOCUMENT As String = "<plugin>"
     Private Const EditorConfigFileName As String = "CyveTia.ZenraraConfig2"
 
@@ -128,7 +130,19 @@ Partial Public Class FrmScript
         m_RegistrySection = _sectionName
         NameListsEnabled = _nameLists IsNot Nothing
         _showCompileErrorBox = showCompileErrors
-        Initialize(language, theInterfaceTypeName, oldFileName, showCompileErrors)
+        ' The languages exist before a file is loaded, which picks one of them.
+        cSharpLanguage = New ActiproSoftware.SyntaxEditor.Addons.CSharp.CSharpSyntaxLanguage
+        vbLanguage = New ActiproSoftware.SyntaxEditor.Addons.VB.VBSyntaxLanguage
+        ' A file named by the caller only lists its errors; the last file or a new one reports them.
+        Initialize(language, theInterfaceTypeName, oldFileName, oldFileName = "" OrElse oldFileName = rs.cs("XXXX"))
+        ' What was just loaded is not an edit.
+        Syntax1.Document.Modified = False
+    End Sub
+
+    ''' <summary>Sets the languages up, then gives the editor the language of its script again.</summary>
+    Private Sub SetupSyntaxLanguage()
+        InitLanguage()
+        set_current_simple_language()
     End Sub
 
     Private Function ShouldShowCompileErrorBox() As Boolean

@@ -1,5 +1,5 @@
 Imports System.Drawing.Printing
-Imports Zenrara.ClassLibrary1
+Imports ClassLibrary1
 Imports ActiproSoftware.SyntaxEditor
 
 Namespace CyveTia

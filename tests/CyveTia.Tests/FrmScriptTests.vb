@@ -1,0 +1,68 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports CyveTia
+Imports Xunit
+
+''' <summary>The editor window as the program editor (ProgramEditorCLI) opens it, under a virtual display.</summary>
+Public Class FrmScriptTests
+
+    Private Shared Function OpenEditor(fileName As String) As FrmScript
+        CustomCode.SetDefaultLanguage(fileName)
+        Dim form = New FrmScript(CustomCode.defaultLanguage, FrmScript.InterfaceTypeName_GenericProgram, fileName, True, True, Nothing, "")
+        ScriptTest.TheScriptEditor = New ScriptTest With {.TheForm = form}
+        form.PrepareToClose()
+        form.Show()
+        Return form
+    End Function
+
+    Private Shared Function Child(Of T As Control)(form As Form, name As String) As T
+        Return CType(form.Controls.Find(name, True)(0), T)
+    End Function
+
+    Private Shared Function TempFile(extension As String, text As String) As String
+        Dim fileName = Path.Combine(Path.GetTempPath(), "cyvetia" & Guid.NewGuid().ToString("N") & extension)
+        File.WriteAllText(fileName, text)
+        Return fileName
+    End Function
+
+    <Fact>
+    Public Sub ProgramRunsAndItsDebugOutputShows()
+        Dim form = OpenEditor(TempFile(".vb", "Imports System.Diagnostics" & vbCrLf & "Module MainModule" & vbCrLf &
+            "    Public Sub Main()" & vbCrLf & "        Debug.WriteLine(""estimate = "" & (6 * 7))" & vbCrLf &
+            "    End Sub" & vbCrLf & "End Module" & vbCrLf))
+        form.DoCompileRun(True, FrmScript.WhichPartOfEditorTextToRun.EntireEditorcontents)
+        Assert.Contains("estimate = 42", Child(Of TextBox)(form, "TextBoxDebugOutput").Text)
+        form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub CompileErrorIsListedWithItsLine()
+        Dim form = OpenEditor(TempFile(".cs", "class C" & vbCrLf & "{" & vbCrLf & "    int x = y;" & vbCrLf & "}" & vbCrLf))
+        Dim errors = Child(Of ListView)(form, "lvwErrors")
+        Assert.Equal(1, errors.Items.Count)
+        Assert.Equal("3", errors.Items(0).SubItems(1).Text)
+        form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub PssFileOpensItsProgramSection()
+        Dim program = "Module MainModule" & vbLf & "End Module" & vbLf
+        Dim form = OpenEditor(TempFile(".pss", "RemBINARY" & vbCrLf & "SCRIPTSOURCE" & vbCrLf & "COMPILEDDEPENDENCIES" & vbCrLf &
+            "a.dll b.dll" & vbCrLf & "ENDDEPENDENCIES" & vbCrLf & "SCRIPT" & vbCrLf & "PROGRAM" & vbCrLf & program.Replace(vbLf, vbCrLf) & "ENDPROGRAM" & vbCrLf))
+        Assert.Equal(program, form.ScriptSource.Item2)
+        form.Close()
+        ' Without its markers the file is refused, and the editor holds the program template instead.
+        form = OpenEditor(TempFile(".pss", "SCRIPTSOURCE" & vbCrLf & "SCRIPT" & vbCrLf & "PROGRAM" & vbCrLf & program & "ENDPROGRAM" & vbCrLf))
+        Assert.Equal(form.TemplateForProgramVB().Item2.Replace(vbCrLf, vbLf), form.ScriptSource.Item2)
+        form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ActionIsLoggedAsAScriptLine()
+        Dim form = OpenEditor(TempFile(".vb", ""))
+        form.LogAnAction({"Zenrara", "Formclass_frmAbout"}, "Open()", "", "")
+        Assert.Equal("Formclass_frmAbout.Open()" & vbCrLf, Child(Of TextBox)(form, "TextBoxLogging").Text)
+        form.Close()
+    End Sub
+
+End Class
