@@ -358,7 +358,7 @@ Partial Public Class FrmScript
         ToolStripComboBoxLanguage.Items.Add(ClassLibrary1.rr.xr(GetLoggingLanguageString(frmScript.LoggingLanguages.Python)))
         ' The current language is added as its own final entry and selected, so the selection is
         ' always the last item.
-        Dim selectedIndex As Integer = ToolStripComboBoxLanguage.Items.Add(ClassLibrary1.rr.xr(GetLoggingLanguageString(m_LoggingLanguage)))
+        Dim selectedIndex As Integer = ToolStripComboBoxLanguage.Items.Add(ClassLibrary1.rr.xr(GetLoggingLanguageString(_loggingLanguage)))
         ToolStripComboBoxLanguage.SelectedIndex = selectedIndex
     End Sub
 

@@ -130,6 +130,9 @@ Partial Public Class FrmScript
         m_RegistrySection = _sectionName
         NameListsEnabled = _nameLists IsNot Nothing
         _showCompileErrorBox = showCompileErrors
+        ' The caption of save errors: its text is not in the source, so only the file name shows.
+        mSaveCaptionFormat = "%1"
+        m_SaveErrorPreamble = mSaveCaptionFormat
         ' The languages exist before a file is loaded, which picks one of them.
         cSharpLanguage = New ActiproSoftware.SyntaxEditor.Addons.CSharp.CSharpSyntaxLanguage
         vbLanguage = New ActiproSoftware.SyntaxEditor.Addons.VB.VBSyntaxLanguage
