@@ -3,6 +3,9 @@ Imports System.Windows.Forms
 Imports CyveTia
 Imports Xunit
 
+' The editor tests make windows and share the compiler's last result: one test at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>The editor window as the program editor (ProgramEditorCLI) opens it, under a virtual display.</summary>
 Public Class FrmScriptTests
 
