@@ -306,8 +306,8 @@ Partial Public Class FrmScript
             TabPageDebugOutput.Text = rr.xr(OpenedCodeRegion2)
             TabPageLogging.Text = rr.xr(OpenedCodeRegion3)
 
-            ' An empty path leaves the remembered setting as it is.
-            If newScriptFilePath <> "" Then
+            ' An empty path, or the one that asks for a new script, leaves the remembered setting.
+            If newScriptFilePath <> "" AndAlso newScriptFilePath <> rs.cs("XXXX") Then
                 SetUserFunctionEditorFilePath(newScriptFilePath)
             End If
         End If

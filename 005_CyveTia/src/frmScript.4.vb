@@ -137,6 +137,8 @@ Partial Public Class FrmScript
             Me.Text = FormCaption()
          Else
             Me.Text = msPluginFilename
+            ' The file the editor now holds is the one the main window takes up when it closes.
+            SetUserFunctionEditorFilePath(msPluginFilename)
          End If
       End Set
    End Property
