@@ -132,6 +132,10 @@ namespace LD
         public double GroupingValueNumeric;
         public string GroupingValueChar = "";
 
+        /// <summary>The main program's own per-group state: the number of diagram objects and the group's syntax text.</summary>
+        public int NObjects;
+        public string SyntaxText = "";
+
         /// <summary>Makes this group a copy of another one.</summary>
         public void OpEquals(CAg other)
         {

@@ -127,4 +127,24 @@ public class ImputerTests
             CGibbsGroup.NGroups = 0;
         }
     }
+
+    [Fact]
+    public void PosteriorPredictiveWindowShowsMissingAndBoundedCellsAsMarked()
+    {
+        CDataView view = new CDataView();
+        view.AddGenericVariable("x");
+        CDataView.CVariableGroup y = view.AddGenericVariable("y");
+        y.translationFamily = CDataView.EnumTranslationFamily.Custom;
+        y.NumberOfTranslations = 1;
+        y.translations[0].untranslated = "7";
+        y.translations[0].translated = "0<<1";
+        CImputerMC imputer = Imputer("x,y\n1.5,\n2.5,7\n", view);
+        imputer.ShowPlots(null);
+        Assert.Equal("y", imputer.TestGetPosteriorPredictiveGridEntry(0, 2));
+        Assert.Equal("2", imputer.TestGetPosteriorPredictiveGridEntry(2, 0));
+        Assert.Equal("1.5", imputer.TestGetPosteriorPredictiveGridEntry(1, 1));
+        Assert.Equal("*", imputer.TestGetPosteriorPredictiveGridEntry(1, 2));
+        Assert.Equal("<<", imputer.TestGetPosteriorPredictiveGridEntry(2, 2));
+        imputer.Dispose();
+    }
 }
