@@ -462,12 +462,12 @@ namespace LD
 
         /// <summary>
         /// True when the current case belongs to group g: always when g picks no cases by a
-        /// grouping variable, otherwise when its value equals the group's value (character values
-        /// ignoring case).
+        /// grouping variable or the file holds moments (a group's own), otherwise when its value
+        /// equals the group's value (character values ignoring case).
         /// </summary>
         public bool CaseRecordIsInGroup(CAg g)
         {
-            if (!g.GroupingIsActive())
+            if (!g.GroupingIsActive() || m_Table.IsMoments)
             {
                 return true;
             }

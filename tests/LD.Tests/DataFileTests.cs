@@ -99,8 +99,11 @@ public class DataFileTests
 
         CDbfile db = new CDbfile(null, "test");
         db.DbNeed(1);
-        db.X99_GetTableConnectInfoNoPrompt(connect, file, "", db.ag[1]);
         CAg moments = db.ag[1];
+        moments.GroupingVariableName = "sex";
+        moments.GroupingValueIndex = 1;
+        moments.GroupingValueChar = "boy";
+        db.X99_GetTableConnectInfoNoPrompt(connect, file, "", moments);
         Assert.False(moments.FileHasRawData);
         Assert.Equal(2, moments.DataFileNCases);
         Assert.Equal("rowtype_", moments.ObservedVariablesB1[1].Name);
@@ -111,6 +114,7 @@ public class DataFileTests
         double[] first = new double[5];
         for (int r = 0; db.AdbReadCaseRecord() == 0; r++)
         {
+            Assert.True(db.CaseRecordIsInGroup(moments));
             db.AdbGetValuecharByIndex(1, ref rowtypes[r]);
             db.AdbGetValueNumericByIndexM(3, ref first[r]);
         }
