@@ -433,6 +433,7 @@ Public Class Form1
                     Node = NodeParent.Nodes.Add()
                     Node.Text = variableGroup.variableNames(j)
                     Node.Override.NodeAppearance.Image = 0
+                    Node.Tag = variableGroup
 
                     colMeasuredVariables.Remove(variableGroup.variableNames(j).ToLower)
                 Next
@@ -598,6 +599,39 @@ Public Class Form1
         gDataView.AddGenericVariable(variableName)
         CopyObjectToWindow()
         NodeFromText(variableName).BeginEdit()
+    End Sub
+    ''' <summary>
+    ''' Opens a saved recode file in place of the current one, saving the current one first as a
+    ''' change of group does, and shows the raw data file that it recodes.
+    ''' </summary>
+    Private Sub MenuFileOpen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuFileOpen.Click
+        EndAllEdits()
+        gridTranslation.FinishEditing(False)
+        If BackupOrCancel() Then Exit Sub
+        OpenFileDialog1.Filter = FileDialogFilter
+        If OpenFileDialog1.ShowDialog(Me) = DialogResult.Cancel Then Exit Sub
+        GetOldDataView(OpenFileDialog1.FileName)
+    End Sub
+    Private Sub MenuOrdinal_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuOrdinal.Click
+        CreateVariableGroup(CDataView.EnumVariableGroupType.Ordinal, CDataView.STR_ORDINAL)
+    End Sub
+    Private Sub MenuOrderedCategorical_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuOrderedCategorical.Click
+        CreateVariableGroup(CDataView.EnumVariableGroupType.kOrderedCategorical, CDataView.STR_ORDEREDCATEGORICAL)
+    End Sub
+    Private Sub MenuGenericVariable_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuGenericVariable.Click
+        CreateVariableGroup(CDataView.EnumVariableGroupType.kGenericVariable, CDataView.STR_GENERIC)
+    End Sub
+    ''' <summary>
+    ''' Like CreateVariable, but the new variable gets a group of the given type and name, shown as a
+    ''' group node with the variable under it.
+    ''' </summary>
+    Private Sub CreateVariableGroup(ByVal groupType As CDataView.EnumVariableGroupType, ByVal groupName As String)
+        Dim variableGroup As CDataView.CVariableGroup = gDataView.AddGenericVariable(UniqueVariableName())
+        variableGroup.variableGroupType = groupType
+        variableGroup.Name = groupName
+        variableGroup.mustDisplayGroupNode = True
+        CopyObjectToWindow()
+        UltraTree1.ExpandAll()
     End Sub
     Private Sub MenuFileSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuFileSave.Click
         EndAllEdits()
@@ -1986,6 +2020,8 @@ Public Class Form1
         RecodeFamilies.Add(New CRecodeFamily(CDataView.EnumTranslationFamily.kNumericContinuous, Rr.Xr("12044_Numeric, continuous"), True))
         RecodeFamilies.Add(New CRecodeFamily(CDataView.EnumTranslationFamily.kRounded, Rr.Xr("12045_Numeric, rounded"), True))
         RecodeFamilies.Add(New CRecodeFamily(CDataView.EnumTranslationFamily.kTruncated, Rr.Xr("12046_Numeric, truncated"), True))
+        RecodeFamilies.Add(New CRecodeFamily(CDataView.EnumTranslationFamily.kCensored, Rr.Xr("12048_Censored"), True))
+        RecodeFamilies.Add(New CRecodeFamily(CDataView.EnumTranslationFamily.kFrequency, Rr.Xr("11872_Frequency"), True))
         RecodeFamilies.Add(New CRecodeFamily(CDataView.EnumTranslationFamily.kExperimental, Rr.Xr("12047_Experimental"), False))
     End Sub
 
