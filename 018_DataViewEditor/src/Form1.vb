@@ -405,11 +405,11 @@ Public Class Form1
                 'This is a generic variable group consisting of a single variable
                 'is not to be shown as a group node.
                 Node = NodeParent
-                Node.Text = variableGroup.variableNames(j)
+                Node.Text = variableGroup.variableNames(0)
                 Node.Tag = variableGroup
                 Node.Override.NodeAppearance.Image = ImageIndexNumeric
                 Try
-                    colMeasuredVariables.Remove(variableGroup.variableNames(j).ToLower)
+                    colMeasuredVariables.Remove(variableGroup.variableNames(0).ToLower)
                 Catch
                     MessageBox.Show("Error: colMeasuredVariables.Remove")
                 End Try
