@@ -17,7 +17,7 @@ namespace Zenrara
     /// <summary>
     /// DSeparation.xaml を使用する対話ロジック
     /// </summary>
-    public partial class DSeparation : Window
+    public partial class DSeparation : System.Windows.Window
     {
 
         private static List<SubsetThatHasSeparatedPairs> ZSubsetsWithSeparatedPairs;
@@ -322,7 +322,7 @@ namespace Zenrara
         public static void ShowDSeparationDiagnostic(string message, int groupNumber, ZenraraEngine sem)
         {
             PXMLPackager3.CXMLPackager3 local_packager = sem.XMLPackager();
-            XmlOutputter xo = sem.ce.xo;
+            XmlOutputter xo = sem.ce.XmlOutput;
             // groupNumber is 1-based; the output group index is 0-based.
             xo.Xml_SetCurrentGroup(groupNumber - 1);
             var rtnR = local_packager.StartSection(xo.Xml_CurrentGroupNode(), "", Rr.Xr("11980_D-separation"), "same", 11980);
@@ -338,7 +338,7 @@ namespace Zenrara
         {
             //called from engine: calculates sample partial correlations to format as text
             PXMLPackager3.CXMLPackager3 local_packager = sem.XMLPackager();
-            XmlOutputter xo = sem.ce.xo;
+            XmlOutputter xo = sem.ce.XmlOutput;
             int sampleSize = sem.DataFileNCases(groupNumber);
             xo.Xml_SetCurrentGroup(groupNumber - 1);
             // A non-empty message is written to the group's section. Only the "no d-separated
@@ -1098,8 +1098,8 @@ namespace Zenrara
             }
             string dSeparationPreview = GetDSeparationPreview();
             System.Diagnostics.Trace.WriteLine(Su.TimeStamp());
-            System.Diagnostics.Trace.WriteLine("D-separated variables according to the DAG" + Constants.vbCrLf + Constants.vbCrLf + dSeparationPreview);
-            System.Diagnostics.Trace.WriteLine("Implied correlations and partial correlations that are nearly zero" + Constants.vbCrLf + Constants.vbCrLf + sb.ToString());
+            System.Diagnostics.Trace.WriteLine("D-separated variables according to the DAG" + Microsoft.VisualBasic.Constants.vbCrLf + Microsoft.VisualBasic.Constants.vbCrLf + dSeparationPreview);
+            System.Diagnostics.Trace.WriteLine("Implied correlations and partial correlations that are nearly zero" + Microsoft.VisualBasic.Constants.vbCrLf + Microsoft.VisualBasic.Constants.vbCrLf + sb.ToString());
             StringBuilder info = new StringBuilder();
             // Text equality stands for set equality because both lists go through subsets in
             // NextSubset order and list pairs with the later not-Z node first.
@@ -1795,6 +1795,30 @@ namespace Zenrara
             Rr.LocalizeControlsOnWindow(this);
             // Set after localizing the controls, so this title is the one shown.
             Title =  Rr. Xr("4110_D-separation Preview");
+        }
+    }
+
+    /// <summary>
+    /// The progress window of the d-separation search: a progress bar and a Cancel button that
+    /// sets CancelClicked, which the search reads between subsets.
+    /// </summary>
+    public class CProgress : System.Windows.Window
+    {
+        public ProgressBar TheProgressBar = new ProgressBar { Height = 20, Margin = new Thickness(10) };
+        public bool CancelClicked;
+
+        public CProgress()
+        {
+            Title = Rr.Xr("11980_D-separation");
+            Width = 320;
+            SizeToContent = SizeToContent.Height;
+            WindowStartupLocation = WindowStartupLocation.CenterOwner;
+            Button cancel = new Button { Content = Rr.NoTranslate("Cancel"), Width = 80, Margin = new Thickness(10), IsCancel = true };
+            cancel.Click += (sender, e) => CancelClicked = true;
+            StackPanel panel = new StackPanel();
+            panel.Children.Add(TheProgressBar);
+            panel.Children.Add(cancel);
+            Content = panel;
         }
     }
 }

@@ -2,7 +2,6 @@ using System;
 using System.IO;
 using System.Text.Json;
 using ClassLibrary1;
-using ZenraraAddinLib;
 
 namespace NS_ExportStan
 {

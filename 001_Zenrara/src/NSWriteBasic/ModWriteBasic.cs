@@ -98,7 +98,7 @@ namespace Zenrara.NSWriteBasic {
             var FileName = ADRAW.theFormWriteProgram.txtFileName.Text;
             if (ClassLibrary1.Su.File_exists(FileName))
             {
-                System.Windows.Forms.DialogResult result = System.Windows.Forms.MessageBox.Show(Zenrara.ClassLibrary1.Rr.XrMacro("11558_%1 already exists. Do you want to replace it?", FileName), "Zenrara", MessageBoxButtons.YesNo);
+                System.Windows.Forms.DialogResult result = System.Windows.Forms.MessageBox.Show(ClassLibrary1.Rr.XrMacro("11558_%1 already exists. Do you want to replace it?", FileName), "Zenrara", MessageBoxButtons.YesNo);
                 if (result == System.Windows.Forms.DialogResult.Yes)
                 {
                     // do nothing
@@ -615,7 +615,7 @@ namespace Zenrara.NSWriteBasic {
                         elem.O_type == PXMLPersist.CMultigroupModel.EnumElementType.OBS_VAR)
                     {
                         // Means and intercepts equal to zero are left out.
-                        if (!Zenrara.ClassLibrary1.Su.IsZero(Convert.ToString((object)elem.GetValue2AsVariant())))
+                        if (!ClassLibrary1.Su.IsZero(Convert.ToString((object)elem.GetValue2AsVariant())))
                         {
                             // In equation syntax the intercept is already inside the AStructure
                             // equation, so it is not written a second time here.

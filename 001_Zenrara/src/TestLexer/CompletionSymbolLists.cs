@@ -1,4 +1,4 @@
-using Mmmm;
+using static Zenrara.TestLexer.Mmmm;
 using System;
 using System.Collections.Generic;
 

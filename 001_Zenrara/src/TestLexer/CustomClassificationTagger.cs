@@ -6,8 +6,8 @@ using ActiproSoftware.Text.Utility;
 using ActiproSoftware.Windows.Controls.SyntaxEditor.Highlighting.Implementation;
 using System;
 using System.Collections.Generic;
-using Wpf_Mform;
-using ADRAW;
+using static Zenrara.Wpf_Mform;
+using static Zenrara.ADRAW;
 namespace Zenrara.TestLexer
 {
 	/// <summary>

@@ -108,7 +108,7 @@ namespace Zenrara.TestLexer
 
         private static void WarnIfThereIsNoDataFile()
         {
-            List<CompletionItem> theData = CPublicVariables.dbGraphics.ag[ADRAW.gCurrentGroup].DataVariableCompletionItems;
+            List<CompletionItem> theData = DataVariableCompletionItems(CPublicVariables.dbGraphics.ag[ADRAW.gCurrentGroup]);
             // The name is the reverse of what it holds: it is true when data variables exist, and
             // the warning shows only when the list is empty.
             bool TheresNoDataFile = theData.Count > 0;
@@ -405,7 +405,7 @@ namespace Zenrara.TestLexer
         }
         static void AddNonModelDataVariablesToCompletionList(ICompletionItemCollection sessionItems, SortedDictionary<string, string> modelVariables)
         {
-            List<CompletionItem> theData = CPublicVariables.dbGraphics.ag[ADRAW.gCurrentGroup].DataVariableCompletionItems;
+            List<CompletionItem> theData = DataVariableCompletionItems(CPublicVariables.dbGraphics.ag[ADRAW.gCurrentGroup]);
             foreach (CompletionItem item in theData)
             {
                 // Model variable keys are compared in lower case, which is why the item text is
@@ -413,6 +413,18 @@ namespace Zenrara.TestLexer
                 if (!modelVariables.ContainsKey(item.Text.ToLower()))
                     sessionItems.Add(item);
             }
+        }
+        /// <summary>
+        /// One completion item for each variable of the group's data file, with the name as the file spells it.
+        /// </summary>
+        static List<CompletionItem> DataVariableCompletionItems(LD.CAg ag)
+        {
+            List<CompletionItem> items = new List<CompletionItem>();
+            for (int i = 1; i <= ag.ObservedVariablesB1.Count; i++)
+            {
+                items.Add(new CompletionItem(ag.ObservedVariablesB1[i].Name, null));
+            }
+            return items;
         }
         static void AddListToCompletionList(SortedDictionary<string, string> aDictionary, ICompletionItemCollection sessionItems)
         {
