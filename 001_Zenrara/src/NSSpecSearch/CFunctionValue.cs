@@ -135,7 +135,7 @@ namespace Zenrara.NSSpecSearch
 			string Result = new string('\0', N);
 			for (var I = 1; I <= N; I++)
 			{
-				ConversionHelper.MidStatement(ref Result, I, Strings.Chr(SubsetList[I]).ToString(), 1);
+				Microsoft.VisualBasic.CompilerServices.StringType.MidStmtStr(ref Result, I, 1, Strings.Chr(SubsetList[I]).ToString());
 			}
 			return Result;
 		}

@@ -16,6 +16,13 @@ namespace Zenrara.NSSpecSearch
 
         #region General
 
+        /// <summary>Positions in ColumnVisibility (and List1) of the columns it is read for.</summary>
+        public enum EnumColumnVisibility
+        {
+            colModelName = 1,
+            colRMSEA = 12,
+        }
+
         private bool MeIsLoaded = false;
 
         // DefInstance is a singleton.

@@ -8,6 +8,7 @@ using C1.Win.C1FlexGrid;
 using ClassLibrary1;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
+using Conversions = Microsoft.VisualBasic.CompilerServices.Conversions;
 
 namespace Zenrara.NSSpecSearch;
 

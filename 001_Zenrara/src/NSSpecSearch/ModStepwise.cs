@@ -593,3 +593,9 @@ internal static class ModStepwise
         b[bestIndex] = !b[bestIndex];
     }
 }
+
+/// <summary>Status of a fit: FitModel gives 0 when the estimation converged.</summary>
+internal static class EDerivStatus
+{
+    public const int kConverged = 0;
+}

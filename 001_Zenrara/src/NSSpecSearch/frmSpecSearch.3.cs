@@ -5,19 +5,14 @@ using System.Windows.Forms;
 using Infragistics.Win.UltraWinToolbars;
 using System.Xml.Serialization;
 using ClassLibrary1;
-using XmlPersistence;
 using Microsoft.VisualBasic;
-using Zenrara.EngineU;
-using Zenrara.RandomU;
-using Zenrara.BayesU.Plot;
 using Zenrara;
-using Zenrara.AppViewer;
 
 namespace Zenrara.NSSpecSearch
 {
-	public partial class frmSpecSearch : System.Windows.Forms.Form, ClassLibrary1.rr.ZenraraForm
+	public partial class FrmSpecSearch : System.Windows.Forms.Form, ClassLibrary1.Rr.IZenraraForm
 	{
-		public static frmSpecSearch DefInstance
+		public static FrmSpecSearch DefInstance
 		{
 			get
 			{
@@ -26,7 +21,7 @@ namespace Zenrara.NSSpecSearch
 				if (c5d2b18d057af4ff5933a5ec0ecc17bab == null || c5d2b18d057af4ff5933a5ec0ecc17bab.IsDisposed)
 				{
 					cb5fdf2575d4c028cd83f87c3dcd132b8 = true;
-					c5d2b18d057af4ff5933a5ec0ecc17bab = new frmSpecSearch();
+					c5d2b18d057af4ff5933a5ec0ecc17bab = new FrmSpecSearch();
 					cb5fdf2575d4c028cd83f87c3dcd132b8 = false;
 				}
 				return c5d2b18d057af4ff5933a5ec0ecc17bab;
@@ -90,9 +85,9 @@ namespace Zenrara.NSSpecSearch
 		
 		private void OptionOff()
 		{
-			StateButtonTool value = (StateButtonTool)UBar1.Tools["TBAR_SPECIALIZED_HELP"];
+			StateButtonTool value = (StateButtonTool)UBar1.Tools["toolDrawRequired"];
 			value.Checked = false;
-			StateButtonTool value2 = (StateButtonTool)UBar1.Tools["TBAR_SPECIALIZED_SEARCH"];
+			StateButtonTool value2 = (StateButtonTool)UBar1.Tools["toolDrawOptional"];
 			value2.Checked = false;
 			HighlightOrNot();
 		}
@@ -118,81 +113,77 @@ namespace Zenrara.NSSpecSearch
 					string ToolKey = Arrow;
 					switch (ToolKey)
 					{
-						case "TBAR_SPECIALIZED_SEARCH": 
-							// The path diagram is saved to its file before the view changes, so
-							// edits are on disk first.
-							pd.PDElements.SaveToFile(pd.pathNameForPD);
+						case "toolDrawOptional": 
 							ShowOrHideAll(true);
-							// The two specialized buttons act as a pair; turning one on turns the
+							// The two drawing buttons act as a pair; turning one on turns the
 							// other off before highlighting is recomputed.
-							StateButtonTool specalized_search = (StateButtonTool)UBar1.Tools["TBAR_SPECIALIZED_HELP"];
+							StateButtonTool specalized_search = (StateButtonTool)UBar1.Tools["toolDrawRequired"];
 							specalized_search.Checked = false;
 							HighlightOrNot();
 							break;
-						case "TBAR_SPECIALIZED_HELP": 
-							pd.PDElements.SaveToFile(pd.pathNameForPD);
+						case "toolDrawRequired": 
 							ShowOrHideAll(true);
-							StateButtonTool SpecAlizedHelp = (StateButtonTool)UBar1.Tools["TBAR_SPECIALIZED_SEARCH"];
+							StateButtonTool SpecAlizedHelp = (StateButtonTool)UBar1.Tools["toolDrawOptional"];
 							SpecAlizedHelp.Checked = false;
 							HighlightOrNot();
 							break;
-						case "tbar_perform_search": 
+						case "toolRun": 
 							// Action buttons are state buttons too, so they are unchecked at once
 							// to behave like push buttons.
 							localToggle.Checked = false;
 							OptionOff();
 							CountTheOptionalArrows();
 							DefInstance.DisplayInputDisableOutput();
-							if (pd.PDElements.Count == 0)
+							if (Pd.PDElements.Count == 0)
 							{
-								ClassLibrary1.rr.xrMsgBox("There is no path diagram to search.", MsgBoxStyle.SystemModal);
+								ClassLibrary1.Rr.XrMsgBox("There is no path diagram to search.", MsgBoxStyle.SystemModal);
 							}
-							else if ((g.NumberOfOptionalArrows != 0 || g.SearchMode == 2) && !DefInstance.AnyConstrainedOptionalArrows())
+							else if ((ModSpecSearch.NOptional != 0 || ModSpecSearch.Default_Algorithm == ModSpecSearch.ALG_ALLSUBSETS) && !DefInstance.AnyConstrainedOptionalArrows())
 							{
-								pd.InvalidateResults();
+								ModSpecSearch.SpecSearch.InvalidateResults();
 								// The toolbar is disabled for the search so no other tool can
 								// start while it runs, then re-enabled afterwards.
 								UBar1.Enabled = false;
-								SpecSearchModule.DoSpecificationSearch();
+								BranchBound.DoBranchBound();
 								UBar1.Enabled = true;
-								// With constraints present, or any estimation mode other than 2,
+								// With a best-N limit, or any algorithm other than all subsets,
 								// the AIC sum option is disabled and a checked sum choice falls
 								// back to raw.
-								if (g.NumberOfConstraints > 0 || g.EstimationMode != 2)
+								if (ModSpecSearch.Current_NBest > 0 || ModSpecSearch.Current_Algorithm != ModSpecSearch.ALG_ALLSUBSETS)
 								{
-									frmOptions.DefInstance._optionAIC_sum1.Enabled = false;
-									if (frmOptions.DefInstance._optionAIC_sum1.Checked)
+									FrmOptions.DefInstance._optionAIC_sum1.Enabled = false;
+									if (FrmOptions.DefInstance._optionAIC_sum1.Checked)
 									{
-										frmOptions.DefInstance._optionAIC_raw.Checked = true;
+										FrmOptions.DefInstance._optionAIC_raw.Checked = true;
 									}
 								}
 								else
 								{
-									frmOptions.DefInstance._optionAIC_sum1.Enabled = true;
+									FrmOptions.DefInstance._optionAIC_sum1.Enabled = true;
 								}
 							}
 							break;
-						case "tbar_showall": 
+						case "toolShowAll": 
 							localToggle.Checked = false;
 							ShowOrHideAll(true);
 							break;
-						case "tbar_hideall": 
+						case "toolHideAll": 
 							localToggle.Checked = false;
 							OptionOff();
 							ShowOrHideAll(false);
 							break;
-						case "tbar_summary": 
+						case "toolSummary": 
 							DoToolSummaryClick(localToggle.Checked);
 							break;
-						case "tbar_decimals_down": 
+						case "toolDecrease": 
 							localToggle.Checked = false;
 							IncrementDecimalPlaces(-1);
 							break;
-						case "tbar_decimals_up": 
+						case "toolIncrease": 
 							localToggle.Checked = false;
 							IncrementDecimalPlaces(1);
 							break;
-						case "tbar_shortlist": 
+						case "toolShortList": 
 							if (localToggle.Checked)
 							{
 								ShortOrLongList(1);
@@ -202,86 +193,70 @@ namespace Zenrara.NSSpecSearch
 								ShortOrLongList(2);
 							}
 							break;
-						case "tbar_plot": 
+						case "toolPlot": 
 							if (localToggle.Checked)
 							{
 								OptionOff();
-								frmPlot.DefInstance.MakeVisible();
+								FrmPlot.DefInstance.MakeVisible();
 							}
 							else
 							{
-								frmPlot.DefInstance.MakeInvisible();
+								FrmPlot.DefInstance.MakeInvisible();
 							}
 							break;
-						case "tbar_run": 
+						case "toolOptions": 
+							if (localToggle.Checked)
+							{
+								OptionOff();
+								FrmOptions.DefInstance.FireTimer();
+								FrmOptions.DefInstance.Show(this);
+								TopMost = CConfigSpecSearch.ConfigSpecSearch.KeepOnTop;
+							}
+							else
+							{
+								FrmOptions.DefInstance.Hide();
+							}
+							break;
+						case "toolDisplay": 
 							localToggle.Checked = false;
-							c5212c8098eeeb2fc984d15b527760c1e();
+							HandleGridCellDoubleClick();
 							break;
-						case "tbar_options": 
-							if (localToggle.Checked)
-							{
-								OptionOff();
-								frmOptions.DefInstance.FireTimer();
-								frmOptions.DefInstance.Show(this);
-								TopMost = AlwaysOnTop.CheckState == CheckState.Checked;
-								SpecSearchModule.PositionForm(frmOptions.DefInstance);
-							}
-							else
-							{
-								frmOptions.DefInstance.Hide();
-							}
-							break;
-						case "tbar_copy": 
+						case "toolCopy": 
 							CopyGridToClipboard();
 							localToggle.Checked = false;
 							break;
-						case "tbar_info": 
+						case "toolPreview": 
 							// TopMost is dropped while a dialog or print preview is open so it is
-							// not hidden behind this window, then restored from the AlwaysOnTop
-							// box.
+							// not hidden behind this window, then restored from the keep-on-top
+							// setting.
 							TopMost = false;
 							if (cc757e91b5a50362186eaecd085548fb1)
 							{
-								bool localPrintGrid = Grid1.PrintGrid(ClassLibrary1.rr.xr("/ss /F"), C1.Win.C1FlexGrid.PrintGridFlags.ShowPreviewDialog);
+								bool localPrintGrid = Grid1.PrintGrid(ClassLibrary1.Rr.Xr("/ss /F"), C1.Win.C1FlexGrid.PrintGridFlags.ShowPreviewDialog);
 							}
 							else
 							{
-								bool localPrintGrid1 = Grid1.PrintGrid(ClassLibrary1.rr.xr("/ss /F"), C1.Win.C1FlexGrid.PrintGridFlags.None);
+								bool localPrintGrid1 = Grid1.PrintGrid(ClassLibrary1.Rr.Xr("/ss /F"), C1.Win.C1FlexGrid.PrintGridFlags.None);
 							}
-							TopMost = AlwaysOnTop.CheckState == CheckState.Checked;
+							TopMost = CConfigSpecSearch.ConfigSpecSearch.KeepOnTop;
 							localToggle.Checked = false;
 							break;
-						case "tbar_tabular": 
+						case "toolPrint": 
 							TopMost = false;
-							bool localPrintGrid100 = Grid1.PrintGrid(ClassLibrary1.rr.xr("/ss /F"), C1.Win.C1FlexGrid.PrintGridFlags.ShowPrintDialog);
-							TopMost = AlwaysOnTop.CheckState == CheckState.Checked;
+							bool localPrintGrid100 = Grid1.PrintGrid(ClassLibrary1.Rr.Xr("/ss /F"), PrintShowDialog ? C1.Win.C1FlexGrid.PrintGridFlags.ShowPrintDialog : C1.Win.C1FlexGrid.PrintGridFlags.None);
+							TopMost = CConfigSpecSearch.ConfigSpecSearch.KeepOnTop;
 							localToggle.Checked = false;
 							break;
-						case "tbar_about": 
+						case "toolHelpAbout": 
 							TopMost = false;
-							ClassLibrary1.formclass_frmAbout FrmAbout = new ClassLibrary1.formclass_frmAbout();
+							ClassLibrary1.Formclass_frmAbout FrmAbout = new ClassLibrary1.Formclass_frmAbout();
 							FrmAbout.ShowDialog(this);
-							TopMost = AlwaysOnTop.CheckState == CheckState.Checked;
+							TopMost = CConfigSpecSearch.ConfigSpecSearch.KeepOnTop;
 							localToggle.Checked = false;
 							break;
-						case "tbar_helppath": 
-						case "tbar_contents": 
+						case "toolHelpContents": 
 							SetUpToolbarForHelp();
 							localToggle.Checked = false;
-							break;
-						case "tbar_object_editor": 
-							ContextHelper.ShowByContextID(c26076b97aa95afe24abad6b642efdcdf.ToString());
-							break;
-						case "tbar_highlight": 
-						case "Highlight": 
-							ToggleHighlightingOnAndOff();
-							HighlightOrNot();
-							break;
-						case "Color": 
-							ShowColorDialog();
-							break;
-						case "Save": 
-							pd.FileSave();
 							break;
 					}
 				}
@@ -296,18 +271,13 @@ namespace Zenrara.NSSpecSearch
 			}
 		}
 		
-		private void ToggleHighlightingOnAndOff()
-		{
-			
-		}
-		
 		/// <summary>
 		/// Shows or hides the grid and enables printing only while the summary is shown.
 		/// </summary>
 		public void DoToolSummaryClick(bool TF)
 		{
 			MakeFormRespectRegistry(TF);
-			StateButtonTool value = (StateButtonTool)UBar1.Tools["tbar_info"];
+			StateButtonTool value = (StateButtonTool)UBar1.Tools["toolPreview"];
 			value.SharedProps.Enabled = TF;
 		}
 		
@@ -323,15 +293,10 @@ namespace Zenrara.NSSpecSearch
 		/// </summary>
 		public void HighlightOrNot()
 		{
-			bool localChecked = ((StateButtonTool)UBar1.Tools["TBAR_SPECIALIZED_SEARCH"]).Checked;
-			if (localChecked || ((StateButtonTool)UBar1.Tools["TBAR_SPECIALIZED_HELP"]).Checked)
+			bool localChecked = ((StateButtonTool)UBar1.Tools["toolDrawOptional"]).Checked;
+			if (localChecked || ((StateButtonTool)UBar1.Tools["toolDrawRequired"]).Checked)
 			{
-				pd.PopAllButtons();
-				pd.HighlightArrows();
-			}
-			else
-			{
-				pd.HighlightNothing();
+				Pd.PopAllButtons();
 			}
 		}
 		
@@ -340,15 +305,17 @@ namespace Zenrara.NSSpecSearch
 			// checked arithmetic throws on overflow instead of wrapping. Only results from 0 to 12
 			// are stored, so stepping from 12 up or 0 down is ignored; for example 3 + 1 = 4 is
 			// saved as "4".
-			int N = checked(g.ZenraraDecPlacesFromRegistry + K);
+			int N = checked(CConfigSpecSearch.ConfigSpecSearch.DecimalPlaces + K);
 			if (N >= 0 && N <= 12)
 			{
-				WaitCursor waitCursor = new WaitCursor();
-				g.ZenraraDecPlacesFromRegistry = N;
-				ClassLibrary1.rr.RegSettings.SaveSetting_Renamed("Unchangeable", "dp", System.Convert.ToString(g.ZenraraDecPlacesFromRegistry));
-				// Dispose is not in a finally block, so an exception while saving leaves the wait
-				// cursor in place.
-				waitCursor.Dispose();
+				CHourGlass waitCursor = new CHourGlass();
+				CConfigSpecSearch.ConfigSpecSearch.DecimalPlaces = N;
+				using (new CReformatter())
+				{
+				}
+				// Restore is not in a finally block, so an exception while reformatting leaves the
+				// wait cursor in place.
+				waitCursor.Restore();
 			}
 		}
 		
@@ -382,14 +349,14 @@ namespace Zenrara.NSSpecSearch
 			{
 				try
 				{
-					Width = Convert.ToInt32(ClassLibrary1.rr.RegSettings.GetSettingD("Unchangeable", "WW", Width));
+					Width = Convert.ToInt32(ClassLibrary1.Rr.RegSettings.GetSettingD("Unchangeable", "WW", Width));
 				}
 				catch
 				{
 				}
 				try
 				{
-					Height = Convert.ToInt32(ClassLibrary1.rr.RegSettings.GetSettingD("Unchangeable", "WH", Height));
+					Height = Convert.ToInt32(ClassLibrary1.Rr.RegSettings.GetSettingD("Unchangeable", "WH", Height));
 				}
 				catch
 				{
@@ -410,19 +377,19 @@ namespace Zenrara.NSSpecSearch
 				// written.
 				NotTooSmall();
 				
-				ClassLibrary1.rr.RegSettings.SaveSettingD("Unchangeable", "WW", (double)Width);
-				ClassLibrary1.rr.RegSettings.SaveSettingD("Unchangeable", "WH", (double)Height);
+				ClassLibrary1.Rr.RegSettings.SaveSettingD("Unchangeable", "WW", (double)Width);
+				ClassLibrary1.Rr.RegSettings.SaveSettingD("Unchangeable", "WH", (double)Height);
 				Grid1.Visible = false;
 			}
 		}
 		
 		public void ShowColorDialog()
 		{
-			c4bb8cd8b3806c51263849ce396e9fee8.Color = ClassLibrary1.rr.MagicColor_STR_TO_COL(ClassLibrary1.rr.MagicColor);
+			c4bb8cd8b3806c51263849ce396e9fee8.Color = ModSpecSearch.DrawingColorFromHex(ModSpecSearch.MagicDrawingColorHexString);
 			DialogResult localShowDialog = c4bb8cd8b3806c51263849ce396e9fee8.ShowDialog();
 			// The colour is saved whatever button closed the dialog; on Cancel it keeps the colour
 			// loaded at the start, so the stored value does not change.
-			SetMagicColor(ClassLibrary1.rr.COLOR_TO_B(c4bb8cd8b3806c51263849ce396e9fee8.Color));
+			SetMagicColor(ModSpecSearch.HexFromDrawingColor(c4bb8cd8b3806c51263849ce396e9fee8.Color));
 		}
 		
 		/// <summary>
@@ -431,9 +398,10 @@ namespace Zenrara.NSSpecSearch
 		/// </summary>
 		public void SetMagicColor(string color)
 		{
-			ClassLibrary1.rr.MagicColor = color;
-			pd.RedrawOptional();
-			ClassLibrary1.rr.RegSettings.SaveSetting_Renamed("Unchangeable", "mc", ClassLibrary1.rr.MagicColor);
+			ModSpecSearch.MagicDrawingColorHexString = color;
+			ModSpecSearch.SpecSearch.RedrawOptional();
+			Pd.DiagramRedrawDiagram();
+			CConfigSpecSearch.ConfigSpecSearch.OptionalColor = color;
 		}
 	}
 }

@@ -7,9 +7,8 @@ namespace Zenrara.NSSpecSearch
 	using ClassLibrary1;
 	using Infragistics.Win.UltraWinToolbars;
 	using Microsoft.VisualBasic;
-	using MiscTypeLib;
 
-	public partial class frmSpecSearch : Form, rr.ZenraraForm
+	public partial class FrmSpecSearch : Form, Rr.IZenraraForm
 	{
 		/// <summary>
 		/// Returns true, after showing one message, for the first visible optional path or
@@ -20,7 +19,7 @@ namespace Zenrara.NSSpecSearch
 		{
 			string value = null;
 			string value2 = null;
-			IEnumerator enumerator = pd.PDElements.GetEnumerator();
+			IEnumerator enumerator = Pd.PDElements.GetEnumerator();
 			try
 			{
 				while (enumerator.MoveNext())
@@ -44,11 +43,11 @@ namespace Zenrara.NSSpecSearch
 								bool flag2 = pDElement.IsPath();
 								if (flag2)
 								{
-									Interaction.MsgBox(rr.xrMacro2(StringTable.Get(125562), value, value2), MsgBoxStyle.SystemModal, null);
+									Interaction.MsgBox(Rr.XrMacro2(StringTable.Get(125562), value, value2), MsgBoxStyle.SystemModal, null);
 								}
 								else
 								{
-									Interaction.MsgBox(rr.xrMacro2(StringTable.Get(125928), value, value2), MsgBoxStyle.SystemModal, null);
+									Interaction.MsgBox(Rr.XrMacro2(StringTable.Get(125928), value, value2), MsgBoxStyle.SystemModal, null);
 								}
 								return true;
 							}
@@ -103,7 +102,7 @@ namespace Zenrara.NSSpecSearch
 			}
 			// These two tools stay disabled whenever the checkbox is cleared, and this runs after
 			// the loop so it overrides the enabling done there.
-			if (!pd.GetCheckBox(StringTable.Get(126314), StringTable.Get(60506)).Checked)
+			if (!Pd.GetCheckBox(StringTable.Get(126314), StringTable.Get(60506)).Checked)
 			{
 				UBar1.Tools[StringTable.Get(121924)].SharedProps.Enabled = false;
 				UBar1.Tools[StringTable.Get(121947)].SharedProps.Enabled = false;
@@ -118,8 +117,8 @@ namespace Zenrara.NSSpecSearch
 				FrmProgress.DefInstance.cmdCancel.Enabled = true;
 				FrmProgress.DefInstance.lblInfo.Text = "";
 				FrmProgress.DefInstance.Show(this);
-				TopMost = SpecSearchModule.TopMostState == CheckState.Checked;
-				MainModule.UpdateWindow(FrmProgress.DefInstance);
+				TopMost = CConfigSpecSearch.ConfigSpecSearch.KeepOnTop;
+				FrmProgress.DefInstance.Update();
 			}
 			else
 			{
@@ -146,8 +145,8 @@ namespace Zenrara.NSSpecSearch
 		public bool CountTheOptionalArrows()
 		{
 			bool result = false;
-			SpecSearchModule.NOptionalResponses = 0;
-			IEnumerator enumerator = pd.PDElements.GetEnumerator();
+			ModSpecSearch.NOptional = 0;
+			IEnumerator enumerator = Pd.PDElements.GetEnumerator();
 			try
 			{
 				while (enumerator.MoveNext())
@@ -155,7 +154,7 @@ namespace Zenrara.NSSpecSearch
 					PDElement pDElement = (PDElement)enumerator.Current;
 					if ((pDElement.IsPath() || pDElement.IsCovariance()) && string.Equals(pDElement.PropertyGet(StringTable.Get(118462), ""), StringTable.Get(90542), StringComparison.OrdinalIgnoreCase))
 					{
-						SpecSearchModule.NOptionalResponses = checked(SpecSearchModule.NOptionalResponses + 1);
+						ModSpecSearch.NOptional = checked(ModSpecSearch.NOptional + 1);
 					}
 				}
 			}
@@ -166,19 +165,19 @@ namespace Zenrara.NSSpecSearch
 					disposable.Dispose();
 				}
 			}
-			MainModule.DeleteEstimationConvergenceCriteria();
-			frmOptions.DefInstance.ShowProjectedNModels();
-			if (SpecSearchModule.InputType == 2 && SpecSearchModule.NOptionalResponses > 30)
+			BranchBound.GetNGraphicsModels();
+			FrmOptions.DefInstance.ShowProjectedNModels();
+			if (ModSpecSearch.Default_Algorithm == ModSpecSearch.ALG_ALLSUBSETS && ModSpecSearch.NOptional > 30)
 			{
 				result = true;
 			}
 			else
 			{
-				CheckBox checkBox = pd.GetCheckBox(StringTable.Get(117974), StringTable.Get(6595));
+				CheckBox checkBox = Pd.GetCheckBox(StringTable.Get(117974), StringTable.Get(6595));
 				CheckState checkState = checkBox.CheckState;
 				bool flag = checkState == CheckState.Checked;
-				frmOptions.DefInstance.chkNull3.Enabled = flag;
-				frmOptions.DefInstance.chkNull4.Enabled = flag;
+				FrmOptions.DefInstance.chkNull3.Enabled = flag;
+				FrmOptions.DefInstance.chkNull4.Enabled = flag;
 			}
 			return result;
 		}
@@ -222,7 +221,7 @@ namespace Zenrara.NSSpecSearch
 		{
 			bool result = false;
 			bool flag = false;
-			CheckBox checkBox = pd.GetCheckBox(StringTable.Get(117974), StringTable.Get(10892));
+			CheckBox checkBox = Pd.GetCheckBox(StringTable.Get(117974), StringTable.Get(10892));
 			CheckBox checkBox2 = checkBox;
 			CheckState checkState = checkBox2.CheckState;
 			bool flag2 = checkState == CheckState.Checked;
@@ -242,9 +241,9 @@ namespace Zenrara.NSSpecSearch
 		public bool ApplyAnalysisProperties0(ZenraraEngine Sem)
 		{
 			bool result;
-			if (pd.ApplyAnalysisProperties(Sem) != 0)
+			if (Pd.ApplyAnalysisProperties(Sem) != 0)
 			{
-				Interaction.MsgBox(rr.xr(StringTable.Get(126355)), MsgBoxStyle.SystemModal, null);
+				Interaction.MsgBox(Rr.Xr(StringTable.Get(126355)), MsgBoxStyle.SystemModal, null);
 				result = true;
 			}
 			else
@@ -270,22 +269,22 @@ namespace Zenrara.NSSpecSearch
 			}
 			try
 			{
-				PDElementCollection pDElements = pd.PDElements;
+				PDElementCollection pDElements = Pd.PDElements;
 				if (pDElements.Count == 0)
 				{
-					rr.xrMsgBox(StringTable.Get(126501), MsgBoxStyle.SystemModal);
+					Rr.XrMsgBox(StringTable.Get(126501), MsgBoxStyle.SystemModal);
 					return true;
 				}
 				// The array is indexed from 1 to NOptionalResponses, so it holds one slot more
 				// than the count; index 0 stays unused. If NOptionalResponses is stale or zero
 				// while optional arrows exist, the store below fails and the outer catch reports
 				// it.
-				if (SpecSearchModule.NOptionalResponses > 0)
+				if (ModSpecSearch.NOptional > 0)
 				{
-					c5e590c0405a5204340fb5dd2920e9447 = new string[checked(SpecSearchModule.NOptionalResponses + 1)];
+					c5e590c0405a5204340fb5dd2920e9447 = new string[checked(ModSpecSearch.NOptional + 1)];
 				}
 				num = 0;
-				IEnumerator enumerator = pd.PDElements.GetEnumerator();
+				IEnumerator enumerator = Pd.PDElements.GetEnumerator();
 				try
 				{
 					while (enumerator.MoveNext())
@@ -302,7 +301,7 @@ namespace Zenrara.NSSpecSearch
 							// parameter name, so each optional arrow enters the model as a
 							// distinct free parameter.
 							c5e590c0405a5204340fb5dd2920e9447[num] = pDElement.Value1;
-							pDElement.Value1 = SpecSearchModule.OptionalParameterName(num);
+							pDElement.Value1 = ModSpecSearch.PseudoValue1(num);
 						}
 					}
 				}
@@ -313,35 +312,35 @@ namespace Zenrara.NSSpecSearch
 						disposable.Dispose();
 					}
 				}
-				MainModule.Sem = new ZenraraEngine();
-				MainModule.Sem.Initialize(StringTable.Get(88107));
-				MainModule.Sem.NewMethod(StringTable.Get(89650));
-				MainModule.Sem.EnableDisplay(Enable: false);
-				MainModule.Sem.GenerateDefaultCovariances(Generate: false);
-				bool num3 = ApplyAnalysisProperties(MainModule.Sem);
+				BranchBound.gSem = new ZenraraEngine();
+				BranchBound.gSem.Initialize(StringTable.Get(88107));
+				BranchBound.gSem.NewMethod(StringTable.Get(89650));
+				BranchBound.gSem.EnableDisplay(Enable: false);
+				BranchBound.gSem.GenerateDefaultCovariances(Generate: false);
+				bool num3 = ApplyAnalysisProperties(BranchBound.gSem);
 				if (num3)
 				{
 					return true;
 				}
-				if (pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(6926)).Checked)
+				if (Pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(6926)).Checked)
 				{
-					SpecSearchModule.HasChiSquare = true;
+					ModSpecSearch.gPValueAvailable = true;
 				}
-				else if (pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(7025)).Checked)
+				else if (Pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(7025)).Checked)
 				{
-					SpecSearchModule.HasChiSquare = true;
+					ModSpecSearch.gPValueAvailable = true;
 				}
-				else if (pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(7140)).Checked)
+				else if (Pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(7140)).Checked)
 				{
-					SpecSearchModule.HasChiSquare = false;
+					ModSpecSearch.gPValueAvailable = false;
 				}
-				else if (pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(7253)).Checked)
+				else if (Pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(7253)).Checked)
 				{
-					SpecSearchModule.HasChiSquare = false;
+					ModSpecSearch.gPValueAvailable = false;
 				}
-				else if (pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(7366)).Checked)
+				else if (Pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(7366)).Checked)
 				{
-					SpecSearchModule.HasChiSquare = true;
+					ModSpecSearch.gPValueAvailable = true;
 				}
 			}
 			catch (Exception ex2)
@@ -351,18 +350,18 @@ namespace Zenrara.NSSpecSearch
 			}
 			try
 			{
-				pd.SpecifyModel(MainModule.Sem);
+				Pd.SpecifyModel(BranchBound.gSem);
 			}
 			catch
 			{
-				rr.xrMsgBox(StringTable.Get(126590), MsgBoxStyle.SystemModal);
+				Rr.XrMsgBox(StringTable.Get(126590), MsgBoxStyle.SystemModal);
 				return true;
 			}
 			bool result;
 			try
 			{
 				num = 0;
-				IEnumerator enumerator2 = pd.PDElements.GetEnumerator();
+				IEnumerator enumerator2 = Pd.PDElements.GetEnumerator();
 				try
 				{
 					while (enumerator2.MoveNext())
@@ -389,29 +388,29 @@ namespace Zenrara.NSSpecSearch
 				// separator, and then a closing piece; it stays empty when there are no optional
 				// arrows.
 				string text = "";
-				if (SpecSearchModule.NOptionalResponses > 0)
+				if (ModSpecSearch.NOptional > 0)
 				{
 					num = 1;
-					while (num <= SpecSearchModule.NOptionalResponses)
+					while (num <= ModSpecSearch.NOptional)
 					{
-						text = text + SpecSearchModule.OptionalParameterName(num) + StringTable.Get(1174);
+						text = text + ModSpecSearch.PseudoValue1(num) + StringTable.Get(1174);
 						num = checked(num + 1);
 					}
 					text += StringTable.Get(1967);
 				}
 				num = 1;
-				// Groups are indexed from 1 to NGroups, and each group's model text gets the
-				// parameter fragment through SwapForModel.
-				while (num <= MainModule.NGroups)
+				// Models are indexed from 1 to gNGraphicsModels, and each model's constraints get
+				// the parameter fragment through PooledConstraints.
+				while (num <= BranchBound.gNGraphicsModels)
 				{
-					MainModule.Sem.Model(MainModule.Groups[num].Name, new string[1] { MainModule.Groups[num].SwapForModel(text) });
+					BranchBound.gSem.Model(BranchBound.gGraphicsModels[num].Name, new string[1] { BranchBound.gGraphicsModels[num].PooledConstraints(text) });
 					num = checked(num + 1);
 				}
 				// The model is tested with the iteration count set to 0, and only after that is
 				// the user's limit restored for the search itself.
-				MainModule.Sem.Iterations(0);
-				TestModel(MainModule.Sem);
-				MainModule.Sem.Iterations(num2);
+				BranchBound.gSem.Iterations(0);
+				MultiSampleForStandardizedStructureCoefs(BranchBound.gSem);
+				BranchBound.gSem.Iterations(num2);
 				result = false;
 			}
 			catch (Exception ex)
@@ -431,7 +430,7 @@ namespace Zenrara.NSSpecSearch
 			int num = 0;
 			try
 			{
-				int intfield = Convert.ToInt32(NumericHelper.Val(pd.GetTextBox(StringTable.Get(117974), StringTable.Get(8285)).Text));
+				int intfield = Convert.ToInt32(NumericHelper.Val(Pd.GetTextBox(StringTable.Get(117974), StringTable.Get(8285)).Text));
 				num = intfield;
 			}
 			catch
@@ -444,9 +443,9 @@ namespace Zenrara.NSSpecSearch
 			}
 			if (num == 0)
 			{
-				rr.xrMsgBox(StringTable.Get(126914), MsgBoxStyle.SystemModal);
+				Rr.XrMsgBox(StringTable.Get(126914), MsgBoxStyle.SystemModal);
 			}
-			else if (num > 100 && Interaction.MsgBox(rr.xrMacro(StringTable.Get(127312), num.ToString().Trim()), MsgBoxStyle.YesNo | MsgBoxStyle.SystemModal, null) == MsgBoxResult.No)
+			else if (num > 100 && Interaction.MsgBox(Rr.XrMacro(StringTable.Get(127312), num.ToString().Trim()), MsgBoxStyle.YesNo | MsgBoxStyle.SystemModal, null) == MsgBoxResult.No)
 			{
 				num = 0;
 			}

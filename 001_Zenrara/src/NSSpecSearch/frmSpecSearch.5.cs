@@ -2,7 +2,6 @@ using System;
 using System.ComponentModel;
 using System.Diagnostics;
 using System.Drawing;
-using System.Windows.Controls;
 using System.Windows.Forms;
 using C1.Win.C1FlexGrid;
 using C1.Win.C1FlexGrid.Util;
@@ -11,18 +10,12 @@ using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
 using static ClassLibrary1.GEHandlerModule;
 using ClassLibrary1;
-using static TalviVio;
 using SyleLia;
-using static Zenrara.NSMultipleGroups.CMultipleGroupControls;
-using static System.Convert;
-using static Zenrara.NSSpecSearch.CSpecSearch;
-using static Zenrara.NSSpecSearch.SpecSearchModule;
-using static ActiproSoftware.Text.Utility.StringUtility;
-using static Zenrara.NSMultipleGroups.CMultipleGroupDiagramEventHandlers;
+using static Zenrara.NSSpecSearch.ModSpecSearch;
 
 namespace Zenrara.NSSpecSearch
 {
-    public partial class frmSpecSearch : Form, ClassLibrary1.rr.ZenraraForm
+    public partial class FrmSpecSearch : Form, ClassLibrary1.Rr.IZenraraForm
     {
         /// <summary>
         /// Returns 0 for an unknown mode, and also for mode 2 with more than 30 optional arrows.
@@ -33,23 +26,23 @@ namespace Zenrara.NSSpecSearch
             int numRecs = 0;
             int rCnt = 0;
             int actual_Max = 0;
-            switch (SpecSearchMode)
+            switch (Default_Algorithm)
             {
                 case 0:
                 case 1:
                     // One model for each single arrow or pair of arrows plus one base model, e.g.
                     // 3 arrows give 3*4/2+1=7 per user model.
-                    resultRet = NOptionalArrows * (NOptionalArrows + 1) / 2 + 1;
-                    return resultRet * ModelInfo.NModels;
+                    resultRet = NOptional * (NOptional + 1) / 2 + 1;
+                    return resultRet * BranchBound.gNGraphicsModels;
                 case 2:
                     // Above 30 optional arrows, 2^N no longer fits in an int, so 0 is returned
                     // instead of a count; the mode test repeats the case label.
-                    if (SpecSearchMode == 2 && NOptionalArrows > 30)
+                    if (Default_Algorithm == 2 && NOptional > 30)
                     {
                         return 0;
                     }
 
-                    if (pd.PDElements.Count == 0)
+                    if (Pd.PDElements.Count == 0)
                     {
                         numRecs = 0;
                     }
@@ -61,27 +54,27 @@ namespace Zenrara.NSSpecSearch
                         numRecs = 0;
                         for ( rCnt = 0; rCnt <= actual_Max; rCnt++ )
                         {
-                            numRecs += NCombinations(NOptionalArrows, rCnt);
+                            numRecs += NCombinations(NOptional, rCnt);
                         }
                     }
                     else
                     {
                         // With no limit, every subset of the optional arrows is a candidate, e.g.
                         // 3 arrows give 8 models.
-                        numRecs = Convert.ToInt32(Math.Pow(2.0, NOptionalArrows));
+                        numRecs = Convert.ToInt32(Math.Pow(2.0, NOptional));
                     }
                     // Each candidate subset is fitted once per user-defined model, so the count
                     // scales by NModels.
-                    numRecs *= ModelInfo.NModels;
+                    numRecs *= BranchBound.gNGraphicsModels;
                     break;
                 case 3:
                     // Same pair count as modes 0 and 1 but one fewer instead of one more, e.g. 3
                     // arrows give 5.
-                    resultRet = NOptionalArrows * ( NOptionalArrows + 1 ) / 2 - 1;
-                    return resultRet * ModelInfo.NModels;
+                    resultRet = NOptional * ( NOptional + 1 ) / 2 - 1;
+                    return resultRet * BranchBound.gNGraphicsModels;
                 case 4:
-                    resultRet = 1 + NOptionalArrows * ( NOptionalArrows + 1 ) / 2;
-                    return resultRet * ModelInfo.NModels;
+                    resultRet = 1 + NOptional * ( NOptional + 1 ) / 2;
+                    return resultRet * BranchBound.gNGraphicsModels;
             }
             return numRecs;
         }
@@ -116,35 +109,35 @@ namespace Zenrara.NSSpecSearch
             rCntRows = Grid1.Rows.Count - 1;
             for ( rCnt = 1; rCnt <= rCntRows; rCnt++ )
             {
-                string strTmp = Convert.ToString(Grid1[rCnt, Convert.ToInt32(GridColumn.colCMin)]);
+                string strTmp = Convert.ToString(Grid1[rCnt, Convert.ToInt32(EnumFitMeasure.colCMin)]);
                 // Rows with an empty discrepancy cell are skipped, so their information criteria
                 // keep their old values instead of failing to convert.
                 if ( !string.IsNullOrEmpty(strTmp) )
                 {
-                    maxLogLikelihood = Convert.ToDouble(Grid1[rCnt, Convert.ToInt32(GridColumn.colCMin)]);
-                    efParameters = Convert.ToDouble(Grid1[rCnt, Convert.ToInt32(GridColumn.colParams)]);
-                    Grid1[rCnt, Convert.ToInt32(GridColumn.colAIC)] = AIC(maxLogLikelihood, efParameters);
-                    Grid1[rCnt, Convert.ToInt32(GridColumn.colBCC)] = BCC(maxLogLikelihood, efParameters);
-                    Grid1[rCnt, Convert.ToInt32(GridColumn.colBIC)] = BIC(maxLogLikelihood, efParameters);
+                    maxLogLikelihood = Convert.ToDouble(Grid1[rCnt, Convert.ToInt32(EnumFitMeasure.colCMin)]);
+                    efParameters = Convert.ToDouble(Grid1[rCnt, Convert.ToInt32(EnumFitMeasure.colParams)]);
+                    Grid1[rCnt, Convert.ToInt32(EnumFitMeasure.colAIC)] = F_AIC(maxLogLikelihood, efParameters);
+                    Grid1[rCnt, Convert.ToInt32(EnumFitMeasure.colBCC)] = F_BCC(maxLogLikelihood, efParameters);
+                    Grid1[rCnt, Convert.ToInt32(EnumFitMeasure.colBIC)] = F_BIC(maxLogLikelihood, efParameters);
                 }
             }
         }
         /// <summary>
-        /// Clamps the limit into 0..NOptionalArrows, where 0 means no limit; a negative limit
+        /// Clamps the limit into 0..NOptional, where 0 means no limit; a negative limit
         /// passes through unchanged.
         /// </summary>
         public void GetActualMinAndMax( int LMaxOptional, ref int ActualMax )
         {
             if ( LMaxOptional == 0 )
             {
-                ActualMax = NOptionalArrows;
+                ActualMax = NOptional;
             }
             else
             {
                 ActualMax = LMaxOptional;
-                if ( ActualMax > NOptionalArrows )
+                if ( ActualMax > NOptional )
                 {
-                    ActualMax = NOptionalArrows;
+                    ActualMax = NOptional;
                 }
             }
         }
@@ -157,9 +150,9 @@ namespace Zenrara.NSSpecSearch
         {
             int resultRet = 0;
             int nonNuisCovs = 0;
-            pd.GroupSelect( UserDefinedModel );
+            Pd.GroupSelect( UserDefinedModel );
 
-            foreach ( PDElement pdel in pd.PDElements )
+            foreach ( PDElement pdel in Pd.PDElements )
             {
                 if ( pdel.IsObservedVariable() )
                 {
@@ -173,21 +166,21 @@ namespace Zenrara.NSSpecSearch
         {
             // Runs only once per form lifetime; the flag is set before fitting, so an exception
             // part way leaves it set.
-            if ( StandardizedCoefsDone )
+            if ( ProblemConstantsEvaluated )
                 return;
-            StandardizedCoefsDone = true;
+            ProblemConstantsEvaluated = true;
             int cntr = 0;
 
-            for ( cntr = 1; cntr <= ModelInfo.NModels; cntr++ )
+            for ( cntr = 1; cntr <= BranchBound.gNGraphicsModels; cntr++ )
             {
                 // Fitting each model in turn lets NumberOfParameters report that model's count;
                 // models are numbered from 1.
                 int unused = eng.FitModel(cntr);
-                ModelInfo.mModel[cntr].cOptionalParameters = eng.NumberOfParameters();
+                BranchBound.gGraphicsModels[cntr].NonOptionalParameters = eng.NumberOfParameters();
             }
-            NcaseMinusIforFit = eng.AnyMissingValues();
-            l_nCaseMinusIforESS_NCAP = Math.Log(eng.DataFileNCases());
-            lnNcaseMuliOne = Math.Log(eng.DataFileNCases()) + 1.0;
+            gAnyMissingValues = eng.AnyMissingValues();
+            BicFactor = Math.Log(eng.DataFileNCases());
+            CaicFactor = Math.Log(eng.DataFileNCases()) + 1.0;
 
             double prodPartial = 0;
             double prodDenom = 0;
@@ -201,24 +194,24 @@ namespace Zenrara.NSSpecSearch
                 totalNcase = totalNcase + eng.DataFileNCases(tmpIter);
             }
             // Total cases minus the number of groups, e.g. two groups of 100 and 150 give 248.
-            BesselNMinusOne = totalNcase - eng.NumberOfGroups();
+            GrandNMinusR = totalNcase - eng.NumberOfGroups();
 
-            CPLCalcSampleESS = 0;
+            gNSampleMoments = 0;
             // Loops over the diagram's groups while the total above loops over the engine's
             // groups; the two counts are expected to match.
-            for ( tmpIter = 1; tmpIter <= pd.NGroups; tmpIter++ )
+            for ( tmpIter = 1; tmpIter <= Pd.NGroups; tmpIter++ )
             {
                 tmpNcase = eng.DataFileNCases(tmpIter);
                 // Each group's share of the adjusted total is in proportion to its case count,
                 // e.g. 248*100/250=99.2.
-                thetaTmp = BesselNMinusOne * tmpNcase / totalNcase;
+                thetaTmp = GrandNMinusR * tmpNcase / totalNcase;
                 yTmp = CountTheObservedVariables(tmpIter);
                 // Counts distinct variances and covariances, p(p+1)/2, e.g. 4 observed variables
                 // give 10; means add p more.
-                CPLCalcSampleESS += Convert.ToInt32(yTmp * (yTmp + 1.0) / 2.0);
+                gNSampleMoments += Convert.ToInt32(yTmp * (yTmp + 1.0) / 2.0);
                 if ( eng.IsModelingMeansAndIntercepts() )
                 {
-                    CPLCalcSampleESS += Convert.ToInt32(yTmp);
+                    gNSampleMoments += Convert.ToInt32(yTmp);
                 }
                 // Goes negative or divides by zero when a group's cases are no more than its
                 // observed variable count plus 2.
@@ -226,38 +219,9 @@ namespace Zenrara.NSSpecSearch
                 prodDenom = prodDenom + yTmp * (yTmp + 3.0);
             }
             // Divides by zero if no group has observed variables.
-            ESSmsi2CV = 2.0 * prodPartial / prodDenom;
-            RscalarMultiple = 2.0;
-            RMassesMultiple = totalNcase;
-        }
-        private string GetModelColumnWithWith( bool[] rsltModelColumn )
-        {
-            int iCol = 0;
-            string s1 = "";
-            // Index 0 of the array is ignored; entries from 1 up are encoded.
-            int iCk = rsltModelColumn.GetUpperBound(0);
-            for ( iCol = 1; iCol <= iCk; iCol++ )
-            {
-                if ( rsltModelColumn[iCol] )
-                {
-                    s1 += "ResultYes";
-                }
-                else
-                {
-                    s1 += "ResultNo";
-                }
-            }
-            return s1;
-        }
-        /// <summary>
-        /// For set-finding reg
-        /// </summary>
-        /// <param name="rsltModelColumn"></param>
-        /// <returns></returns>
-        private bool IsModel( bool[] rsltModelColumn )
-        {
-            bool resultRet = c2086f69772027edddf0aca69dd073df2.IsModelForVB(rsltModelColumn);
-            return resultRet;
+            BccFactor = 2.0 * prodPartial / prodDenom;
+            AicFactor = 2.0;
+            GrandN = totalNcase;
         }
         public void ShowOrHideAll( bool Show_Renamed )
         {
@@ -267,13 +231,13 @@ namespace Zenrara.NSSpecSearch
             {
                 {
                     bCnt = 0;
-                    foreach (PDElement pdel in pd.PDElements)
+                    foreach (PDElement pdel in Pd.PDElements)
                     {
-                        // Only paths and covariances tagged BetaNuisance are affected; other
-                        // elements are left as they are.
+                        // Only optional paths and covariances are affected; other elements are
+                        // left as they are.
                         if (pdel.IsPath() || pdel.IsCovariance())
                         {
-                            if (String.Equals(pdel.PropertyGet("ParameterType", ""), "BetaNuisance", StringComparison.OrdinalIgnoreCase))
+                            if (SpecSearch.IsOptionalTrueOrFalse(pdel))
                             {
                                 bCnt += 1;
                                 if (Show_Renamed)
@@ -284,7 +248,7 @@ namespace Zenrara.NSSpecSearch
                                 }
                                 else
                                 {
-                                    // Hiding a nuisance path also fixes its value to 0, and
+                                    // Hiding an optional arrow also fixes its value to 0, and
                                     // showing clears the value again, so it becomes free.
                                     pdel.Value1 = 0.ToString();
                                     pdel.InvisiblePicture = true;
@@ -296,7 +260,7 @@ namespace Zenrara.NSSpecSearch
                 }
                 // Redraw after all changes so the diagram is repainted once rather than per
                 // element.
-                pd.DiagramRedrawDiagram();
+                Pd.DiagramRedrawDiagram();
             }
             catch (Exception exc)
             {
@@ -304,85 +268,36 @@ namespace Zenrara.NSSpecSearch
                 MsgBoxResult bOut = Microsoft.VisualBasic.Interaction.MsgBox(msg, MsgBoxStyle.SystemModal, null);
             }
         }
-        private void Submit_Click( object eventSender, EventArgs eventArgs )
-        {
-            infShowZenraraAdministration( false );
-            try
-            {
-                // Guards against re-entry; the flag is never reset here, so later clicks return at
-                // once.
-                if ( cbad3606285b85de3c3484b0f3e9d5f81 )
-                    return;
-                cbad3606285b85de3c3484b0f3e9d5f81 = true;
-                var x = new usingHelper();
-                this.Visible = false;
-                WindowState = FormWindowState.Normal;
-                Grid1.Styles.EmptyArea.BackColor = Grid1.BackColor;
-                var argS_1 = "ShowMinusShow";
-                StateButtonTool argTmr1 = GetStateButton(argS_1);
-                argTmr1.Checked = true;
-                Visible = true;
-                TopMost = (TopMostState == CheckState.Checked);
-                // A dirty level below 2 reloads the saved file when one exists, otherwise the
-                // in-memory diagram is restored.
-                if ( pd.IsDirtyAmw() < 2 )
-                {
-                    if ( !String.IsNullOrWhiteSpace(pd.AmwFileName()) )
-                    {
-                        SSearchAPI.AmwFileRead(pd.AmwFileName());
-                    }
-                }
-                else
-                {
-                    RestoreDiagram();
-                }
-
-                bool unused = CountTheOptionalArrows();
-                // Not reached if an exception is thrown above, so the helper is then left
-                // undisposed.
-                x.Dispose();
-            }
-            catch ( Exception exc )
-            {
-                GEHandler(exc);
-            }
-        }
-
         private bool SaveTheDiagram()
         {
-            bool resultRet = pd.FileSaveAs();
+            bool resultRet = Pd.FileSaveAs();
             return resultRet;
         }
         private void Form_Load( object eventSender, EventArgs eventArgs )
         {
             try
             {
-                cfde64d54a8365346779b375c2f0a8db0 = SearchState.GetModelsOnFile;
                 cc757e91b5a50362186eaecd085548fb1 = true;
 
-                Zenrara.NSMultipleGroups.CMultipleGroupUserInteractionEnabler.Disable();
-                SSearchAPI = new CSpecSearch();
-                c1065a57fca2c6afea7191dfd91be95c6 = pd.IsDirtyAmw();
-                savedIsDirtyCache = false;
-                SpecGrid = Grid1;
+                SpecSearch = new CSpecSearch();
+                gVS = Grid1;
                 Microsoft.VisualBasic.VBMath.Randomize();
-                CLHelper = new ClassLibrary1.CContextHelper();
-                CLHelper.SetParentWindow(Handle.ToInt32(), this);
-                CLHelper.GetContextIDs("Machine_Help_File");
-                commonForeColor = ColorToRGB(Color.Black);
-                mRegKeyGUID = gReg.GetSetting_Renamed("MyCurrentForm", "RegistryGUID", DefaultRegKeyGUID);
-                CreateTheGUIDKeyForTheRegistry();
-                FormSizeToRegSettingsAndSetStatusStrip();
+                ContextHelper = new ClassLibrary1.CContextHelper();
+                ContextHelper.SetParentWindow(Handle.ToInt32(), this);
+                ContextHelper.GetContextIDs("Machine_Help_File");
+                DefaultDrawingColorHexString = HexFromDrawingColor(Color.Black);
+                MagicDrawingColorHexString = CConfigSpecSearch.ConfigSpecSearch.OptionalColor;
+                InitStrings();
                 FitMeasuresInit();
                 this.Left = 0;
+                ResizeArrays();
+                SetupTheGrid();
                 ListInit();
-                SetMembersOfDisplayOrSupportClassBySearchMode();
 
                 this.Hide();
-                CreateStatusStrip();
                 ToolbarSettings(UBar1);
                 RunStop(false);
-                rr.LocalizeControls(this);
+                Rr.LocalizeControls(this);
                 SetupOverallGridFonts();
                 // Starts at a small height, showing only the toolbar area, after being hidden
                 // while controls are built.
@@ -398,15 +313,15 @@ namespace Zenrara.NSSpecSearch
         {
             // The saved font string must be in the format TypeConverter for Font accepts; a bad
             // string throws into the Form_Load handler.
-            string fontFromSettings = gReg.GetSetting_Renamed("MyCurrentForm", "SpecSearch_Font", "Microsoft Sans Serif, 8.25pt");
+            string fontFromSettings = CConfigSpecSearch.ConfigSpecSearch.Font;
             string fontStr = fontFromSettings;
             Grid1.Font = StringToFont(fontStr);
             this.Font = Grid1.Font;
             // Bad saved colour values are ignored, leaving the grid's default colours.
             try
             {
-                Grid1.ForeColor = Color.FromArgb(gReg.GetSettingI("MyCurrentForm", "SpecSearch_ForeColor", Color.FromKnownColor(KnownColor.WindowText).ToArgb()));
-                Grid1.BackColor = Color.FromArgb(gReg.GetSettingI("MyCurrentForm", "SpecSearch_BackColor", Color.FromKnownColor(KnownColor.Window).ToArgb()));
+                Grid1.ForeColor = Color.FromArgb(CConfigSpecSearch.ConfigSpecSearch.ForeColor);
+                Grid1.BackColor = Color.FromArgb(CConfigSpecSearch.ConfigSpecSearch.BackColor);
             }
             catch ( Exception )
             {
@@ -417,14 +332,14 @@ namespace Zenrara.NSSpecSearch
             Grid1.ShowSortPosition = ShowSortPositionEnum.None;
             Grid1.AutoClipboard = true;
 
-            Grid1.Styles.Add("bothaddrowsandcols");
-            Grid1.Styles["bothaddrowsandcols"].TextAlign = TextAlignEnum.RightCenter;
+            Grid1.Styles.Add("rightalign");
+            Grid1.Styles["rightalign"].TextAlign = TextAlignEnum.RightCenter;
 
             var argmyCellStyle1 = Grid1.Styles.Add("estimates");
             Grid1.Styles["estimates"].TextAlign = TextAlignEnum.CenterCenter;
 
-            var argmyCellStyle = Grid1.Styles.Add("raw_headers");
-            var argmyCellStyle3 = Grid1.Styles.Add("Here");
+            var argmyCellStyle = Grid1.Styles.Add("Header");
+            var argmyCellStyle3 = Grid1.Styles.Add("bestincolumn");
             // The styles added just above must exist before this runs, since it looks them up by
             // name.
             SetupAgainForStylesAndClasses();
@@ -435,17 +350,17 @@ namespace Zenrara.NSSpecSearch
             {
                 // Font creation failures leave the style's default font rather than stopping
                 // setup.
-                Grid1.Styles["raw_headers"].Font = new Font(Grid1.Font, FontStyle.Bold);
+                Grid1.Styles["Header"].Font = new Font(Grid1.Font, FontStyle.Bold);
             }
             catch ( Exception )
             {
                 // Error accepted
             }
 
-            Grid1.Styles["raw_headers"].TextAlign = TextAlignEnum.CenterCenter;
+            Grid1.Styles["Header"].TextAlign = TextAlignEnum.CenterCenter;
             try
             {
-                Grid1.Styles["Here"].Font = new Font(Grid1.Font, FontStyle.Bold | FontStyle.Italic | FontStyle.Underline);
+                Grid1.Styles["bestincolumn"].Font = new Font(Grid1.Font, FontStyle.Bold | FontStyle.Italic | FontStyle.Underline);
             }
             catch ( Exception )
             {

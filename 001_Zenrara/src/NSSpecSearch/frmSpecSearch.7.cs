@@ -8,8 +8,7 @@ using System.ComponentModel;
 
 namespace Zenrara.NSSpecSearch
 {
-	[EditorBrowsable(EditorBrowsableState.Advanced)]
-	public partial class frmSpecSearch : System.Windows.Forms.Form, ClassLibrary1.rr.ZenraraForm
+	public partial class FrmSpecSearch : System.Windows.Forms.Form, ClassLibrary1.Rr.IZenraraForm
 	{
 
 		//Listbox LongList or ShortList
@@ -19,7 +18,7 @@ namespace Zenrara.NSSpecSearch
 			// rows as they are.
 			if (ShortList != c9aac8b66c388194033ad7b54f5f085c4)
 			{
-				modFlexHelper0.cSuspendHelper TheSuspender = new modFlexHelper0.cSuspendHelper();
+				CRedrawSuppress TheSuspender = new CRedrawSuppress();
 				c9aac8b66c388194033ad7b54f5f085c4 = ShortList;
 				// Mode 0 is stored but shows no rows and does not touch the menu check.
 				if (ShortList == 0)
@@ -37,7 +36,7 @@ namespace Zenrara.NSSpecSearch
 			}
 			if (ShortList != 0)
 			{
-				MyModule.FindMenuItem("mnuRstrctShort").Checked = ShortList == 1;
+				ModSpecSearch.StateButton("toolShortList").Checked = ShortList == 1;
 			}
 		}
 
@@ -46,31 +45,14 @@ namespace Zenrara.NSSpecSearch
 			int i = 0;
 			int j = 0;
 
-			i = LatestSortCol;
-			// The stored cutoff is applied only when the sort column is not 1, 3 or 4. For those
-			// columns, or when there is no cutoff, all rows are shown and the last sort is
-			// repeated.
-			if (MyModule.cLastVisibleRowInLongList > 0 && i != 1 && i != 3 && i != 4)
+			// All rows are shown and the last sort is repeated.
+			j = checked(Grid1.Rows.Count - 1);
+			while (j >= 1)
 			{
-				j = 1;
-				while (j < Grid1.Rows.Count)
-				{
-					// Rows after the stored last visible row are hidden, so rows at or above the
-					// cutoff stay visible.
-					Grid1.Rows[j].Visible = j <= MyModule.cLastVisibleRowInLongList;
-					j = checked(j + 1);
-				}
+				Grid1.Rows[j].Visible = true;
+				j = checked(j - 1);
 			}
-			else
-			{
-				j = checked(Grid1.Rows.Count - 1);
-				while (j >= 1)
-				{
-					Grid1.Rows[j].Visible = true;
-					j = checked(j - 1);
-				}
-				SortByColumn(LatestSortCol);
-			}
+			SortByColumn(LatestSortCol);
 		}
 
 		//' Shorten the longlist as follows:
@@ -81,7 +63,7 @@ namespace Zenrara.NSSpecSearch
 		//'       that has been left, which immediately sorted ahead of them.
 		public void ShowShortList()
 		{
-			modFlexHelper0.cFlexHelper TheHelper = new modFlexHelper0.cFlexHelper();
+			CReformatter TheHelper = new CReformatter();
 
 			int NumLines = 0;
 			int RowNum = 0;
@@ -93,9 +75,9 @@ namespace Zenrara.NSSpecSearch
 			// as well.
 			if (NumLines < 2)
 			{
-				frmPlot.DefInstance.C1Chart1.Visible = false;
-				frmPlot.DefInstance.C1Chart2.Visible = false;
-				frmPlot.DefInstance.C1Chart3.Visible = false;
+				FrmPlot.DefInstance.chart1Scatter.Visible = false;
+				FrmPlot.DefInstance.chart1BestFit.Visible = false;
+				FrmPlot.DefInstance.chart1Scree.Visible = false;
 				return;
 			}
 
@@ -112,7 +94,7 @@ namespace Zenrara.NSSpecSearch
 			RowNum = 1;
 			while (RowNum < NumLines)
 			{
-				ParamNumbers[RowNum] = Convert.ToInt32(Grid1[RowNum, ColIndex(frmSpecSearchData.colParams)]);
+				ParamNumbers[RowNum] = Convert.ToInt32(Grid1[RowNum, ColIndex(EnumFitMeasure.colParams)]);
 				RowNum = checked(RowNum + 1);
 			}
 
@@ -137,7 +119,7 @@ namespace Zenrara.NSSpecSearch
 				if (ParamNumbers[RowNum] != ParamNumbers[checked(RowNum - 1)])
 				{
 					Grid1.Rows[RowNum].Visible = true;
-					if (!string.IsNullOrWhiteSpace(Convert.ToString(Grid1[RowNum, ColIndex(frmSpecSearchData.colCMin)])))
+					if (!string.IsNullOrWhiteSpace(Convert.ToString(Grid1[RowNum, ColIndex(EnumFitMeasure.colCMin)])))
 					{
 						// Reveal the rows that directly follow a group leader while their CMIN
 						// stays within 0.001 of the leader's. For example, a leader with CMIN
@@ -147,7 +129,7 @@ namespace Zenrara.NSSpecSearch
 						LastInSeries = checked(RowNum + 1);
 						while (LastInSeries < NumLines)
 						{
-							if (Math.Abs(Convert.ToDouble(Grid1[LastInSeries, ColIndex(frmSpecSearchData.colCMin)]) - Convert.ToDouble(Grid1[RowNum, ColIndex(frmSpecSearchData.colCMin)])) < 0.001)
+							if (Math.Abs(Convert.ToDouble(Grid1[LastInSeries, ColIndex(EnumFitMeasure.colCMin)]) - Convert.ToDouble(Grid1[RowNum, ColIndex(EnumFitMeasure.colCMin)])) < 0.001)
 							{
 								Grid1.Rows[LastInSeries].Visible = true;
 							}
@@ -169,8 +151,8 @@ namespace Zenrara.NSSpecSearch
 		//Re-set according to the Model Specification
 		public void MakeSortingColumn()
 		{
-			modFlexHelper0.cSuspendHelper TheSuspender = new modFlexHelper0.cSuspendHelper();
-			modFlexHelper0.cFlexHelper TheHelper = new modFlexHelper0.cFlexHelper();
+			CRedrawSuppress TheSuspender = new CRedrawSuppress();
+			CReformatter TheHelper = new CReformatter();
 
 			int i = 0;
 			int j = 0;
@@ -186,50 +168,50 @@ namespace Zenrara.NSSpecSearch
 			j = 1;
 			while (j <= NumLines)
 			{
-				S = Grid1[j, ColIndex(frmSpecSearchData.colNote)] != null
-					? Convert.ToString(Grid1[j, ColIndex(frmSpecSearchData.colNote)])
+				S = Grid1[j, ColIndex(EnumFitMeasure.colNote)] != null
+					? Convert.ToString(Grid1[j, ColIndex(EnumFitMeasure.colNote)])
 					: null;
-				// Blank notes and the omitted, tested and failed-test notes are copied unchanged.
-				// Only the estimation-failed and failed-and-nonstationary notes are cleared or
-				// reduced, depending on the two ignore options. colSorting sorts ascending after
+				// Blank notes and the iteration-limit, unidentified and minimization-failed notes are
+				// copied unchanged. Only the inadmissible and unstable notes are cleared or reduced,
+				// depending on the two ignore options. colSorting sorts ascending after
 				// the primary key, so a cleared note moves the row ahead of rows that still carry
 				// a note.
 				if (!string.IsNullOrEmpty(S))
 				{
-					if (!string.Equals(S, MyT.cOmitted, StringComparison.OrdinalIgnoreCase))
+					if (!string.Equals(S, BranchBound.S_ITERATIONLIMIT, StringComparison.OrdinalIgnoreCase))
 					{
-						if (!string.Equals(S, MyT.cTested, StringComparison.OrdinalIgnoreCase))
+						if (!string.Equals(S, BranchBound.S_UNIDENTIFIED, StringComparison.OrdinalIgnoreCase))
 						{
-							if (!string.Equals(S, MyT.cFailedTest, StringComparison.OrdinalIgnoreCase))
+							if (!string.Equals(S, BranchBound.S_MINIMIZATIONFAILED, StringComparison.OrdinalIgnoreCase))
 							{
-								if (string.Equals(S, MyT.cEstimationFailed, StringComparison.OrdinalIgnoreCase)
-									 && MyModule.IgnoreFailuresCheckState == CheckState.Checked)
+								if (string.Equals(S, BranchBound.S_INADMISSIBLE, StringComparison.OrdinalIgnoreCase)
+									 && ModSpecSearch.DefaultIgnoreAdmiss == CheckState.Checked)
 								{
 									S = "";
 								}
-								else if (string.Equals(S, "Failed test", StringComparison.OrdinalIgnoreCase)
-									 && MyModule.IgnoreNonstationaryCheckState == CheckState.Checked)
+								else if (string.Equals(S, BranchBound.S_UNSTABLE, StringComparison.OrdinalIgnoreCase)
+									 && ModSpecSearch.DefaultIgnoreStable == CheckState.Checked)
 								{
 									S = "";
 								}
-								else if (string.Equals(S, MyT.cFailedAndNonstationary, StringComparison.OrdinalIgnoreCase))
+								else if (string.Equals(S, BranchBound.S_INADMISSIBLE + " " + BranchBound.S_UNSTABLE, StringComparison.OrdinalIgnoreCase))
 								{
-									if (MyModule.IgnoreFailuresCheckState == CheckState.Checked
-										 && MyModule.IgnoreNonstationaryCheckState == CheckState.Checked)
+									if (ModSpecSearch.DefaultIgnoreAdmiss == CheckState.Checked
+										 && ModSpecSearch.DefaultIgnoreStable == CheckState.Checked)
 									{
 										S = "";
 									}
-									else if (MyModule.IgnoreFailuresCheckState == CheckState.Checked)
+									else if (ModSpecSearch.DefaultIgnoreAdmiss == CheckState.Checked)
 									{
-										// With failures ignored, only the nonstationary part of
+										// With inadmissibility ignored, only the unstable part of
 										// the combined note remains.
-										S = "Failed test";
+										S = BranchBound.S_UNSTABLE;
 									}
-									else if (MyModule.IgnoreNonstationaryCheckState == CheckState.Checked)
+									else if (ModSpecSearch.DefaultIgnoreStable == CheckState.Checked)
 									{
-										// With nonstationarity ignored, only the estimation
-										// failure remains.
-										S = MyT.cEstimationFailed;
+										// With instability ignored, only the inadmissible part
+										// remains.
+										S = BranchBound.S_INADMISSIBLE;
 									}
 								}
 							}
@@ -243,7 +225,7 @@ namespace Zenrara.NSSpecSearch
 			//Recalculate the Differences in AIC/BIC/BCC
 			i = LatestSortCol;
 			RecalculateRawAIC();
-			RecalculateICDifferences();
+			HighlightBestRawAIC();
 			RescaleAIC();
 
 			// -1 means no column has been sorted yet, so sorting falls back to column 1.
@@ -275,7 +257,7 @@ namespace Zenrara.NSSpecSearch
 				return;
 			}
 
-			modFlexHelper0.cSuspendHelper TheSuspender = new modFlexHelper0.cSuspendHelper();
+			CRedrawSuppress TheSuspender = new CRedrawSuppress();
 
 			// Columns 8, 7 and 9 follow the within-subject option: options 2 and 3 sort them
 			// descending. Column 11 always sorts descending. Any other column not listed sorts
@@ -288,8 +270,8 @@ namespace Zenrara.NSSpecSearch
 			}
 			else if (col == 8 || col == 7 || col == 9)
 			{
-				if (MyModule.WithinSubjectOption == 3
-					 || MyModule.WithinSubjectOption == 2)
+				if (ModSpecSearch.EffectiveOptionAIC() == ModSpecSearch.OPTIONAIC_WEIGHTSUM
+					 || ModSpecSearch.EffectiveOptionAIC() == ModSpecSearch.OPTIONAIC_WEIGHTMAX)
 				{
 					Grid1.Sort(SortFlags.Descending, col);
 				}
@@ -312,11 +294,11 @@ namespace Zenrara.NSSpecSearch
 			else if (col == 4 || col == 3)
 			{
 				// Columns 3 and 4 both sort by the parameter count.
-				Grid1.Sort(SortFlags.Ascending, Convert.ToInt32(frmSpecSearchData.colParams));
+				Grid1.Sort(SortFlags.Ascending, Convert.ToInt32(EnumFitMeasure.colParams));
 			}
 			else
 			{
-				if (Convert.ToString(Grid1[0, col]) == MyT.cBestFit)
+				if (Convert.ToString(Grid1[0, col]) == ModSpecSearch.NAME_RMSEA)
 				{
 					Grid1.Sort(SortFlags.Ascending, col);
 				}
@@ -341,16 +323,6 @@ namespace Zenrara.NSSpecSearch
 			LabelColumns(); //Make the column name (in row 0) appear bold
 		}
 
-		private void SetupTheHighestPriority()
-		{
-			ClassLibrary1.CRegSettings A = default(ClassLibrary1.CRegSettings);
-
-			A = MyModule.cSettings0;
-			// The default is 3 when no setting is stored.
-			MyModule.HighestPriority = Convert.ToInt16(A.GetSetting_Renamed("Search", "HighestPriority", Convert.ToString((short)3)));
-		}
-
-
 		private void ResizeArrays()
 		{
 			// The grid has 14 columns. Column 0 and the sorting column 13 are hidden.
@@ -363,7 +335,6 @@ namespace Zenrara.NSSpecSearch
 
 		private void SetupTheGrid()
 		{
-			SetupTheHighestPriority();
 			LabelColumns();
 			ShowColumns();
 			Grid1.SelectionMode = C1.Win.C1FlexGrid.SelectionModeEnum.Row;
@@ -373,16 +344,16 @@ namespace Zenrara.NSSpecSearch
 
 		public void LabelAICColumns()
 		{
-			modFlexHelper0.cFlexHelper TheHelper = new modFlexHelper0.cFlexHelper();
+			CReformatter TheHelper = new CReformatter();
 
-			string s = MyModule.GetICLabel();
+			string s = ModSpecSearch.AICSubscript();
 
-			MyModule.ColArr[7].Suffix = s;
-			MyModule.ColArr[8].Suffix = s;
-			MyModule.ColArr[9].Suffix = s;
-			MakePicture(ColIndex(frmSpecSearchData.colAIC));
-			MakePicture(ColIndex(frmSpecSearchData.colBCC));
-			MakePicture(ColIndex(frmSpecSearchData.colBIC));
+			ModSpecSearch.ColumnInfo[7].NameY = s;
+			ModSpecSearch.ColumnInfo[8].NameY = s;
+			ModSpecSearch.ColumnInfo[9].NameY = s;
+			MakePicture(ColIndex(EnumFitMeasure.colAIC));
+			MakePicture(ColIndex(EnumFitMeasure.colBCC));
+			MakePicture(ColIndex(EnumFitMeasure.colBIC));
 			TheHelper.Dispose();
 		}
 
@@ -399,8 +370,8 @@ namespace Zenrara.NSSpecSearch
 			string s = null;
 			string S = null;
 
-			s = MyModule.ColArr[col].Label;
-			S = MyModule.ColArr[col].Suffix;
+			s = ModSpecSearch.ColumnInfo[col].NameX;
+			S = ModSpecSearch.ColumnInfo[col].NameY;
 
 			Bold = col == LatestSortCol;
 
@@ -422,21 +393,20 @@ namespace Zenrara.NSSpecSearch
 
 		public void LabelColumns()
 		{
-			Grid1[0, colSorting] = MyT.cSortingColumn;
 			// Reset every header to the Fixed style first, so only the current sort column ends up
 			// bold.
 			Grid1.GetCellRange(0, 1, 0, checked(Grid1.Cols.Count - 1)).Style = Grid1.Styles["Fixed"];
 
-            MakePicture(ColIndex(frmSpecSearchData.colModel));
-            MakePicture(ColIndex(frmSpecSearchData.colModelName));
-            MakePicture(ColIndex(frmSpecSearchData.colParams));
-            MakePicture(ColIndex(frmSpecSearchData.colCMin));
-            MakePicture(ColIndex(frmSpecSearchData.colDF));
-            MakePicture(ColIndex(frmSpecSearchData.colP));
+            MakePicture(ColIndex(EnumFitMeasure.colModel));
+            MakePicture(ColIndex(EnumFitMeasure.colModelName));
+            MakePicture(ColIndex(EnumFitMeasure.colParams));
+            MakePicture(ColIndex(EnumFitMeasure.colCMin));
+            MakePicture(ColIndex(EnumFitMeasure.colDF));
+            MakePicture(ColIndex(EnumFitMeasure.colP));
 			LabelAICColumns();
-            MakePicture(ColIndex(frmSpecSearchData.colDifference));
-            MakePicture(ColIndex(frmSpecSearchData.colRatio));
-            MakePicture(ColIndex(frmSpecSearchData.colNote));
+            MakePicture(ColIndex(EnumFitMeasure.colDifference));
+            MakePicture(ColIndex(EnumFitMeasure.colRatio));
+            MakePicture(ColIndex(EnumFitMeasure.colNote));
 			int j = 0;
 			// Extra columns from 13 onward, including colSorting, are labelled by position.
 			j = 13;
@@ -447,7 +417,7 @@ namespace Zenrara.NSSpecSearch
 			}
 		}
 
-		internal int ColIndex(frmSpecSearchData col)
+		internal int ColIndex(EnumFitMeasure col)
 		{
 			int i = (int)col;
 			return i;
@@ -459,22 +429,9 @@ namespace Zenrara.NSSpecSearch
 
 			// Columns 0 and 13 are skipped because they stay hidden.
 			for (i = 1; i < 13; i++)
-				Grid1.Cols[i].Visible = MyModule.ColVisArr[i].IsVisible;
-			MyModule.RefreshColumnMenu();
-			MyModule.RefreshColumnToolbar();
+				Grid1.Cols[i].Visible = CConfigSpecSearch.ConfigSpecSearch.ColumnVisibility[i - 1];
+			ModSpecSearch.HideModelNameWhenOneGroup();
 		}
 
-		public void SetDefaultCaption()
-		{
-            string defName = MyT.cTheMainProgram + " model search";
-			string translated = ClassLibrary1.rr.xr(defName);
-			string captionName = Text;
-			// The caption is assigned only when it differs, ignoring case, from the translated
-			// default.
-			if (!string.Equals(captionName, translated, StringComparison.OrdinalIgnoreCase))
-			{
-				Text = translated;
-			}
-		}
 	}
 }

@@ -1,6 +1,3 @@
-using Zenrara.NSMultipleGroups;
-using Zenrara.NSOutputReader;
-using Zenrara.NSSpecSearch;
 using C1.Win.C1FlexGrid;
 using Infragistics.Win.UltraWinToolbars;
 using Microsoft.VisualBasic;
@@ -11,61 +8,8 @@ using System.Windows.Forms;
 
 namespace Zenrara.NSSpecSearch
 {
-    public partial class frmSpecSearch
+    public partial class FrmSpecSearch
     {
-
-        private void frmSpecSearch_VisibleChanged(object sender, EventArgs e)
-        {
-
-            try
-            {
-                X.GArr.ShowOrHideAll(true);
-                if (X.GArr.frmSpecSearch_IsVisible)
-                    X.GArr.pd.SetDirtyAmw(this.c1065a57fca2c6afea7191dfd91be95c6);
-
-                var specialSearchButton = X.GArr.GetStateButtonTool(X.Texts.SSpecialSearch);
-                // When the special search toolbar button is unchecked, the form hides itself and
-                // takes its height and width from the stored settings, with the current size as
-                // the default. Each step is guarded on its own so that one failure does not skip
-                // the rest.
-                if (!specialSearchButton.Checked)
-                {
-                    try
-                    {
-                        this.Hide();
-                    }
-                    catch
-                    {
-                    }
-                    try
-                    {
-                        this.Height = System.Convert.ToInt32(X.GArr.RegSettings.GetSettingD(X.Texts.SSpecSearch, X.Texts.HeightKey, this.Height));
-                    }
-                    catch
-                    {
-                    }
-                    try
-                    {
-                        this.Width = System.Convert.ToInt32(X.GArr.RegSettings.GetSettingD(X.Texts.SSpecSearch, X.Texts.WidthKey, this.Width));
-                    }
-                    catch
-                    {
-                    }
-                }
-            }
-            catch (Exception ex)
-            {
-                ClassLibrary1.GEHandlerModule.GEHandler(ex);
-            }
-            finally
-            {
-                // Runs even after an error, so the multiple-group controls are never left disabled
-                // when visibility changes.
-                CMultipleGroupUserInteractionEnabler.Enable(); // enable multiple group controls
-                X.GArr.lastClickedWindowText = null;
-            }
-
-        }
 
         public void RestoreFocus()
         {
@@ -92,7 +36,7 @@ namespace Zenrara.NSSpecSearch
             Grid1.Font = DefInstance.cd1aca882f885558628ca970e55aac06f.Font;
 
             // Column widths are refit because the new font changes text widths.
-            AdjustColumnWidths();
+            Grid1.AutoSizeCols();
             UpdateLabelFont();
 
         }
@@ -102,8 +46,7 @@ namespace Zenrara.NSSpecSearch
 
             try
             {
-                var unSer = new UnSer();
-                var z = new X.CColPosToSearchColNr();
+                var unSer = new CRedrawSuppress();
                 var rowCount = Grid1.Rows.Count - 1;
                 var colCount = Grid1.Cols.Count - 1;
                 var ff1 = Picture1.Font;
@@ -112,7 +55,6 @@ namespace Zenrara.NSSpecSearch
                 // the grid, so the labels match the font the user picked.
                 Picture1.Font = new Font(this.Grid1.Font.Name, this.Grid1.Font.SizeInPoints, ClassLibrary1.Su.GetFontStyle(ff.Bold, ff.Italic, ff.Strikeout, ff.Underline), GraphicsUnit.Point, ff.GdiCharSet);
                 LabelColumns();
-                z.Dispose();
                 unSer.Dispose();
             }
             catch (Exception ex)
@@ -142,12 +84,9 @@ namespace Zenrara.NSSpecSearch
         private void HandleGridCellDoubleClick()
         {
 
-            DiagramModelRepresentationOptions();
             // The diagram cannot be switched to another model while a search is running.
             if (DoingSearch)
             {
-                string x = X.Texts.STabUnableToBringToFront;
-                var ans = ClassLibrary1.rr.xrMsgBox(x, Constants.vbSystemModal);
             }
             else if (Grid1.Row > 0 && Grid1.Row < Grid1.Rows.Count)
                 ShowTrimmedModel1(TrickyModelIndex(Grid1.Row));
@@ -155,63 +94,7 @@ namespace Zenrara.NSSpecSearch
 
         public void ShowTrimmedModel1(int ModelCode)
         {
-
-            bool valuesVisible = false, coverVisible = false, pathsVisible = false;
-            CheckBox cb;
-            // In one-time mode the values, covariances and paths check boxes are cleared before
-            // the model is shown. Checked ones are restored afterwards, so the diagram is drawn
-            // with the new model before they take effect.
-            if (X.GArr.GetStateButtonTool(X.Texts.SOneTimeOnly).Checked)
-            {
-                cb = X.GArr.pd.GetCheckBox(X.Texts.FormSpecSearch, X.Texts.CheckBoxNameValues);
-                if (cb.CheckState == CheckState.Checked)
-                {
-                    cb.CheckState = CheckState.Unchecked;
-                    valuesVisible = true;
-                }
-
-                cb = X.GArr.pd.GetCheckBox(X.Texts.FormSpecSearch, X.Texts.CheckBoxNameCovariances);
-                if (cb.CheckState == CheckState.Checked)
-                {
-                    cb.CheckState = CheckState.Unchecked;
-                    coverVisible = true;
-                }
-
-                cb = X.GArr.pd.GetCheckBox(X.Texts.FormSpecSearch, X.Texts.CheckBoxNamePaths);
-                if (cb.CheckState == CheckState.Checked)
-                {
-                    cb.CheckState = CheckState.Unchecked;
-                    pathsVisible = true;
-                }
-            }
-
-
             ShowTrimmedModel0(ModelCode);
-
-            if (valuesVisible)
-            {
-                // Values and paths are re-checked with responses suppressed. Covariances are
-                // re-checked without suppression, so that box's response runs.
-                using (var suppress = new ResponseSuppressor())
-                {
-                    X.GArr.pd.GetCheckBox(X.Texts.FormSpecSearch, X.Texts.CheckBoxNameValues).CheckState = CheckState.Checked;
-                }
-            }
-
-            if (coverVisible)
-            {
-                cb = X.GArr.pd.GetCheckBox(X.Texts.FormSpecSearch, X.Texts.CheckBoxNameCovariances);
-                cb.CheckState = CheckState.Checked;
-            }
-            if (pathsVisible)
-            {
-                using (var suppress = new ResponseSuppressor())
-                {
-                    cb = X.GArr.pd.GetCheckBox(X.Texts.FormSpecSearch, X.Texts.CheckBoxNamePaths);
-                    cb.CheckState = CheckState.Checked;
-                }
-            }
-
         }
 
         private void SelectModel(int ModelCode)
@@ -221,7 +104,7 @@ namespace Zenrara.NSSpecSearch
             string key;
             // Model code 0 is listed under the base model's name rather than "0".
             if (ModelCode == 0)
-                key = X.GArr.BaseModelName;
+                key = ModSpecSearch.NAME_SATURATED;
             else
                 key = ModelCode.ToString();
 
@@ -229,7 +112,7 @@ namespace Zenrara.NSSpecSearch
             // unchanged.
             for (nr = 0; nr < Grid1.Rows.Count; nr++)
             {
-                if (System.Convert.ToString(Grid1[nr, (int)SearchGridColumn.colModel] != null ? Grid1[nr, (int)SearchGridColumn.colModel] : null) == key)
+                if (System.Convert.ToString(Grid1[nr, (int)EnumFitMeasure.colModel] != null ? Grid1[nr, (int)EnumFitMeasure.colModel] : null) == key)
                 {
                     Grid1.Row = nr;
                     break;
@@ -245,26 +128,26 @@ namespace Zenrara.NSSpecSearch
             // only a message is shown.
             if (ModelCode < 1)
             {
-                string x = ClassLibrary1.rr.xrMacro(X.Texts.SUnknowSModelName, X.GArr.GetModelName(ModelCode));
+                string x = ClassLibrary1.Rr.XrMacro("11531_The path diagram for the %1 model can't be displayed.", ModSpecSearch.MacroIDFromTrickyModelIndex(ModelCode));
                 var ans = Interaction.MsgBox(x, Constants.vbSystemModal);
             }
             else
             {
-                X.GArr.MskCode3(X.GArr.MyModelName, ref mask, X.GArr.MyModel[ModelCode].MaskInfo);
+                ModSpecSearch.UnpackPackedSubsetToBoolean(ModSpecSearch.NOptional, ref mask, BranchBound.Exhaustive[ModelCode].y_PackedSubset);
                 int ii = 0;
                 DisplayInputDisableOutput();
 
                 ii = 0;
-                var myEnumerator = X.GArr.pd.PDElements.GetEnumerator();
+                var myEnumerator = Pd.PDElements.GetEnumerator();
                 while (myEnumerator.MoveNext())
                 {
                     var myObj = (PDElement)myEnumerator.Current;
-                    // Only fixed paths and covariances are counted, in diagram element order.
+                    // Only optional paths and covariances are counted, in diagram element order.
                     // Their running count ii starts at 1 and indexes the mask, so this order must
-                    // match the one MskCode3 used to build it.
+                    // match the one that numbered the optional parameters.
                     if (myObj.IsPath() | myObj.IsCovariance())
                     {
-                        if (string.Equals(myObj.PropertyGet(X.Texts.FixedValue, ""), X.Texts.TrueString, StringComparison.OrdinalIgnoreCase))
+                        if (ModSpecSearch.SpecSearch.IsOptionalTrueOrFalse(myObj))
                         {
                             ii += 1;
                             // A set mask bit shows the element with a free value. Otherwise it is
@@ -288,16 +171,16 @@ namespace Zenrara.NSSpecSearch
                 // In one-time mode the chosen model is estimated and its output shown at once,
                 // selecting it by name first when there are several groups. Otherwise the old
                 // output is invalidated and the diagram is only redrawn.
-                if (X.GArr.GetStateButtonTool(X.Texts.SOneTimeOnly).Checked)
+                if (ModSpecSearch.StateButton("toolShowEstimates").Checked)
                 {
-                    if (X.GArr.MyGroupCount > 1) X.GArr.pd.ModelSelect(X.GArr.MyModel[ModelCode].ModelName);
-                    X.GArr.pd.AnalyzeCalculateEstimates();
-                    X.GArr.pd.DisplayOutputPD();
+                    if (BranchBound.gNGraphicsModels > 1) Pd.ModelSelect(BranchBound.gGraphicsModels[BranchBound.Exhaustive[ModelCode].GraphicsModelNumber].Name);
+                    Pd.AnalyzeCalculateEstimates();
+                    Pd.DisplayOutputPD();
                 }
                 else
                 {
-                    X.GArr.pd.InvalidateOutput();
-                    X.GArr.pd.DiagramRedrawDiagram();
+                    Pd.InvalidateOutput();
+                    Pd.DiagramRedrawDiagram();
                 }
             }
         }
@@ -313,7 +196,7 @@ namespace Zenrara.NSSpecSearch
 
             for (iRow = 1; iRow <= nRows; iRow++)
             {
-                if (string.Equals(Information.TypeName(Grid1[iRow, colNr]), X.Texts.DoubleString, StringComparison.OrdinalIgnoreCase))
+                if (Grid1[iRow, colNr] is double)
                 {
                     tmpBestAIC = System.Convert.ToDouble(Grid1[iRow, colNr]);
                     // Stores the column minimum; RescaleRawAIC later subtracts it from every
@@ -328,9 +211,9 @@ namespace Zenrara.NSSpecSearch
             for (iRow = iRow; iRow <= nRows; iRow++)
             {
                 iAIC = System.Convert.ToDouble(Grid1[iRow, colNr]);
-                if (X.GArr.DoublesEqual(iAIC, tmpBestAIC))
+                if (ModSpecSearch.AboutEqual(iAIC, tmpBestAIC))
                 {
-                    Grid1.SetCellStyle(iRow, colNr, Grid1.Styles[X.Texts.BestAIC]);
+                    Grid1.SetCellStyle(iRow, colNr, Grid1.Styles["bestincolumn"]);
                 }
                 else
                     break;
@@ -385,7 +268,7 @@ namespace Zenrara.NSSpecSearch
                             // With a group count of 2, weights are divided by the largest weight,
                             // so the best model reads 1. Otherwise they are divided by the sum, so
                             // the weights add up to 1.
-                            if (X.GArr.GetNewGroupCount() == 2)
+                            if (ModSpecSearch.EffectiveOptionAIC() == ModSpecSearch.OPTIONAIC_WEIGHTMAX)
                             {
                                 if (newWeight > sumWeights)
                                     sumWeights = newWeight;
@@ -445,14 +328,14 @@ namespace Zenrara.NSSpecSearch
             // Mode 1 only shifts the raw criteria, and modes 2 and 3 turn them into weights. Any
             // other value leaves the columns untouched. Columns 7, 8 and 9 hold the criteria that
             // are rescaled.
-            if (X.GArr.new_group_Multiple == 1)
+            if (ModSpecSearch.EffectiveOptionAIC() == ModSpecSearch.OPTIONAIC_ZEROBASED)
             {
                 RescaleRawAIC(7); //AIC
                 RescaleRawAIC(9); //BIC
                 RescaleRawAIC(8); //SBC
             }
-            else if (X.GArr.new_group_Multiple == 3 ||
-                      X.GArr.new_group_Multiple == 2)
+            else if (ModSpecSearch.EffectiveOptionAIC() == ModSpecSearch.OPTIONAIC_WEIGHTSUM ||
+                      ModSpecSearch.EffectiveOptionAIC() == ModSpecSearch.OPTIONAIC_WEIGHTMAX)
             {
                 dRescale(7); //AIC
                 dRescale(8); //SBC
@@ -460,35 +343,17 @@ namespace Zenrara.NSSpecSearch
             }
         }
 
-        private void HighlightBestRowAICs()
-        {
-            // A grid with only the header row has no models to highlight.
-            if (Grid1.Rows.Count < 2) { }
-            else
-            {
-                var unSer = new UnSer();
-                HighlightBestRawAIC();
-                HighlightBestInColumnAIC(5, true, false);  // weighted AIC
-                HighlightBestInColumnAIC(3, true, false);  // AIC
-                HighlightBestInColumnAIC(4, false, false); // weighted BIC
-                HighlightBestInColumnAIC(11, false, false); // weighted SBC
-                HighlightBestInColumnAIC(6, true, false);  // BIC
-                HighlightBestInColumnAIC(10, true, false); // SBC
-                unSer.Dispose();
-            }
-        }
-
         public void HighlightBestRawAIC()
         {
-            var unSer = new UnSer();
-            short oldMultMethod = X.GArr.new_group_Multiple;
-            // The mode is forced to 0 while the raw columns are highlighted and restored
-            // afterwards, so other code reading it during highlighting sees 0.
-            X.GArr.new_group_Multiple = 0;
-            HighlightBestInColumnAIC(8, true, true); //BayesianSBC
+            var unSer = new CRedrawSuppress();
+            short oldMultMethod = ModSpecSearch.Default_OptionAIC;
+            // The option is forced to raw while the raw columns are highlighted and restored
+            // afterwards, so the sorts done while highlighting see raw values.
+            ModSpecSearch.Default_OptionAIC = ModSpecSearch.OPTIONAIC_RAW;
+            HighlightBestInColumnAIC(8, true, true); //BCC
             HighlightBestInColumnAIC(7, true, true); // AIC
-            HighlightBestInColumnAIC(9, true, true); //BayesianBIC
-            X.GArr.new_group_Multiple = oldMultMethod;
+            HighlightBestInColumnAIC(9, true, true); //BIC
+            ModSpecSearch.Default_OptionAIC = oldMultMethod;
             unSer.Dispose();
         }
     }

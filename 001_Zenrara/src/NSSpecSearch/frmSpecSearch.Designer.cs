@@ -8,9 +8,9 @@ namespace Zenrara.NSSpecSearch
     using Infragistics.Win.UltraWinToolbars;
     using ClassLibrary1;
     using Zenrara;
-    public partial class frmSpecSearch : System.Windows.Forms.Form, ClassLibrary1.rr.ZenraraForm
+    public partial class FrmSpecSearch : System.Windows.Forms.Form, ClassLibrary1.Rr.IZenraraForm
     {
-        internal enum GridColumn
+        internal enum EnumFitMeasure
         {
             
             colModel = 1,
@@ -61,11 +61,11 @@ namespace Zenrara.NSSpecSearch
                 {
                     switch (num)
                     {
-                        case (int)GridColumn.colModel:
-                        case (int)GridColumn.colModelName:
-                        case (int)GridColumn.colParams:
-                        case (int)GridColumn.colDF:
-                        case (int)GridColumn.colNote:
+                        case (int)EnumFitMeasure.colModel:
+                        case (int)EnumFitMeasure.colModelName:
+                        case (int)EnumFitMeasure.colParams:
+                        case (int)EnumFitMeasure.colDF:
+                        case (int)EnumFitMeasure.colNote:
                             break;
                         default:
                             if (num > 0)
@@ -123,14 +123,14 @@ namespace Zenrara.NSSpecSearch
                     int num5 = num;
                     C1FlexGrid flexGrid = Grid1;
                     string locText = LocPrtText.GetLocText(130064);
-                    string str = Convert.ToString(SpecSearchState.ColumnInfo[num].HelpID);
+                    string str = Convert.ToString(ModSpecSearch.ColumnInfo[num].HelpID);
                     flexGrid.Tag = locText + str;
                     switch (num5)
                     {
-                        case (int)GridColumn.colAIC:
-                        case (int)GridColumn.colBCC:
-                        case (int)GridColumn.colBIC:
-                            Grid1.Tag = LocPrtText.GetLocText(130064) + Convert.ToString(checked(SpecSearchState.ColumnInfo[num].HelpID + SpecSearchState.HelpIDShift));
+                        case (int)EnumFitMeasure.colAIC:
+                        case (int)EnumFitMeasure.colBCC:
+                        case (int)EnumFitMeasure.colBIC:
+                            Grid1.Tag = LocPrtText.GetLocText(130064) + Convert.ToString(checked(ModSpecSearch.ColumnInfo[num].HelpID + ModSpecSearch.EffectiveOptionAIC()));
                             break;
                     }
                 }
@@ -167,21 +167,21 @@ namespace Zenrara.NSSpecSearch
             int row = Grid1.MouseRow;
             if (row == 0)
             {
-                WaitCursor waitCursor = new WaitCursor();
-                RedrawSuspender redrawSuspender = new RedrawSuspender();
+                CHourGlass waitCursor = new CHourGlass();
+                CRedrawSuppress redrawSuspender = new CRedrawSuppress();
                 SortByColumn(num);
                 LatestSortCol = num;
                 ShortOrLongList(0);
                 CheckForBestOnly();
                 redrawSuspender.Dispose();
-                waitCursor.Dispose();
+                waitCursor.Restore();
             }
         }
         
         public void DisplayInputDisableOutput()
         {
-            pd.DisplayInputPD();
-            pd.InvalidateOutput();
+            Pd.DisplayInputPD();
+            Pd.InvalidateOutput();
         }
         
         private void Grid1_RowColChange(object sender, System.EventArgs e)
@@ -228,7 +228,7 @@ namespace Zenrara.NSSpecSearch
             int result;
             try
             {
-                result = Convert.ToInt32(this.Grid1[RowNumber, Convert.ToInt32(GridColumn.colModel)]);
+                result = Convert.ToInt32(this.Grid1[RowNumber, Convert.ToInt32(EnumFitMeasure.colModel)]);
             }
             catch
             {
@@ -236,22 +236,22 @@ namespace Zenrara.NSSpecSearch
             }
             if (result == 0)
             {
-                string text = this.Grid1[RowNumber, Convert.ToInt32(GridColumn.colModel)].ToString().ToLower();
-                if (text != SpecSearchState.ModelLabel0.ToLower())
+                string text = this.Grid1[RowNumber, Convert.ToInt32(EnumFitMeasure.colModel)].ToString().ToLower();
+                if (text != ModSpecSearch.NAME_SATURATED.ToLower())
                 {
-                    if (text == SpecSearchState.ModelLabel1.ToLower())
+                    if (text == ModSpecSearch.NAME_NULL1.ToLower())
                     {
                         result = -1;
                     }
-                    else if (text == SpecSearchState.ModelLabel2.ToLower())
+                    else if (text == ModSpecSearch.NAME_NULL2.ToLower())
                     {
                         result = -2;
                     }
-                    else if (text == SpecSearchState.ModelLabel3.ToLower())
+                    else if (text == ModSpecSearch.NAME_NULL3.ToLower())
                     {
                         result = -3;
                     }
-                    else if (text == SpecSearchState.ModelLabel4.ToLower())
+                    else if (text == ModSpecSearch.NAME_NULL4.ToLower())
                     {
                         result = -4;
                     }
@@ -263,14 +263,14 @@ namespace Zenrara.NSSpecSearch
         private void Grid1_BeforeSort(object sender, SortColEventArgs e)
         {
             e.Handled = true;
-            WaitCursor waitCursor = new WaitCursor();
-            RedrawSuspender redrawSuspender = new RedrawSuspender();
+            CHourGlass waitCursor = new CHourGlass();
+            CRedrawSuppress redrawSuspender = new CRedrawSuppress();
             SortByColumn(e.Col);
             LatestSortCol = e.Col;
             ShortOrLongList(0);
             CheckForBestOnly();
             redrawSuspender.Dispose();
-            waitCursor.Dispose();
+            waitCursor.Restore();
         }
         
         public System.Windows.Forms.ToolTip GetTooltipProvider()
