@@ -170,7 +170,7 @@ namespace Zenrara.NSSpecSearch
 			{
 				S = Grid1[j, ColIndex(EnumFitMeasure.colNote)] != null
 					? Convert.ToString(Grid1[j, ColIndex(EnumFitMeasure.colNote)])
-					: null;
+					: "";
 				// Blank notes and the iteration-limit, unidentified and minimization-failed notes are
 				// copied unchanged. Only the inadmissible and unstable notes are cleared or reduced,
 				// depending on the two ignore options. colSorting sorts ascending after
