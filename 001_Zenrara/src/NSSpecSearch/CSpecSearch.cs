@@ -422,6 +422,7 @@ namespace Zenrara.NSSpecSearch
         #endregion
         private void AddHandlers()
         {
+            Pd.AmwFileRead += AmwFileRead;
             Pd.AmwFileWritten += Pd_AmwFileWritten;
             Pd.MouseUp += Pd_MouseUp;
             Pd.ObjectEntered += Pd_ObjectEntered;
@@ -431,6 +432,7 @@ namespace Zenrara.NSSpecSearch
 
         private void RemoveHandlers()
         {
+            Pd.AmwFileRead -= AmwFileRead;
             Pd.AmwFileWritten -= Pd_AmwFileWritten;
             Pd.MouseUp -= Pd_MouseUp;
             Pd.ObjectEntered -= Pd_ObjectEntered;

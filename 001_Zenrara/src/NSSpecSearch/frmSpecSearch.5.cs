@@ -302,6 +302,11 @@ namespace Zenrara.NSSpecSearch
                 // Starts at a small height, showing only the toolbar area, after being hidden
                 // while controls are built.
                 this.Height = 44;
+                // Results saved with the diagram file are shown again.
+                if (!String.IsNullOrWhiteSpace(Pd.AmwFileName()))
+                {
+                    SpecSearch.AmwFileRead(Pd.AmwFileName());
+                }
                 this.Visible = true;
             }
             catch ( Exception exc )
