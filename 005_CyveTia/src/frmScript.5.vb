@@ -304,7 +304,7 @@ Partial Public Class FrmScript
         Syntax1.Document.AutoCaseCorrectEnabled = True
         Syntax1.Document.Outlining.Mode = OutliningMode.Automatic
         Syntax1.WordWrap = WordWrapType.Token
-        InitLanguage()
+        SetupSyntaxLanguage()
         ClassLibrary1.rr.LocalizeControls(Me)
         LocalizeMenuItems()
         ' Tooltips are built after localization so they use the translated menu texts.
@@ -358,7 +358,7 @@ Partial Public Class FrmScript
         ToolStripComboBoxLanguage.Items.Add(ClassLibrary1.rr.xr(GetLoggingLanguageString(frmScript.LoggingLanguages.Python)))
         ' The current language is added as its own final entry and selected, so the selection is
         ' always the last item.
-        Dim selectedIndex As Integer = ToolStripComboBoxLanguage.Items.Add(ClassLibrary1.rr.xr(GetLoggingLanguageString(m_LoggingLanguage)))
+        Dim selectedIndex As Integer = ToolStripComboBoxLanguage.Items.Add(ClassLibrary1.rr.xr(GetLoggingLanguageString(_loggingLanguage)))
         ToolStripComboBoxLanguage.SelectedIndex = selectedIndex
     End Sub
 
