@@ -1,4 +1,4 @@
-using Zenrara.ClassLibrary1;
+using ClassLibrary1;
 using System.Runtime.InteropServices;
 
 namespace Zenrara.NSBayes
@@ -32,7 +32,9 @@ namespace Zenrara.NSBayes
 				SuperLangevin,
 				Hamiltonian,
 				HamiltonianR,
-				RandomWalkRescaled
+				RandomWalkRescaled,
+				ShrinkFromMean,
+				ShrinkFromMLE
 		}
 
 		

@@ -3,7 +3,7 @@ using System;
 using System.IO;
 using System.Threading;
 using System.Windows.Forms;
-using ADRAW;
+using static Zenrara.ADRAW;
 using SyleLia;
 using ZenvoNix;
 using Bayes2;

@@ -7,12 +7,20 @@ namespace Zenrara.NSBayes
         public static System.Windows.Forms.Form theActiveForm = null;
         static public string gTestID = "";
 
-        [System.Runtime.InteropServices.DllImportAttribute("winmm.dll", EntryPoint = "timeGetTime")]
-        static public extern int TimeGetTime();
-        [System.Runtime.InteropServices.DllImportAttribute("user32", EntryPoint = "GetInputState")]
-        static public extern int GetInputState();
-        [System.Runtime.InteropServices.DllImportAttribute("user32", EntryPoint = "LockWindowUpdate")]
-        static public extern int LockWindowUpdate(int hwndLock);
+        static public int TimeGetTime()
+        {
+            return Environment.TickCount;
+        }
+        // Input is taken as always pending, so callers let the windows process their messages.
+        static public int GetInputState()
+        {
+            return 1;
+        }
+        // Window redrawing is not locked; callers lock it only to avoid flicker.
+        static public int LockWindowUpdate(int hwndLock)
+        {
+            return 0;
+        }
 
 
         public static FrmMain gMainForm = null;

@@ -9,12 +9,12 @@ using System.Windows.Controls;
 using System.Windows.Forms;
 using Zenrara.NSBayes;
 using SyleLia;
-using SyleLia.ZenraraEngine;
+using static SyleLia.ZenraraEngine;
 using Bayes2;
 using ClassLibrary1;
 using MathNet.Numerics.Statistics;
 using Microsoft.VisualBasic.CompilerServices;
-using MiscTypes;
+using Conversions = Microsoft.VisualBasic.CompilerServices.Conversions;
 
 namespace Zenrara.NSBayes
 {
@@ -743,7 +743,7 @@ namespace Zenrara.NSBayes
                         {
                             // The confidence level is configured as a percentage, for example 95,
                             // and the call takes a fraction, so it is scaled by 0.01.
-                            ModBayesDLL.CredibleInterval(array, CConfig.BayesConfiguration.ConfidenceLevel * 0.01, ref num7, ref num8, ref num9);
+                            ModBayesDLL.CredibleInterval(1, 0, this.NCases - 1, array, CConfig.BayesConfiguration.ConfidenceLevel * 0.01, ref num7, ref num8, ref num9);
                         }
 
                         if (CConfig.BayesConfiguration.CheckMedian)

@@ -5,7 +5,7 @@ using System.Windows.Forms;
 
 namespace Zenrara.NSBayes;
 
-public partial class frmOptions : Form
+public partial class FrmOptions : Form
 {
 	/// <summary>
 	/// Builds all tabs; event handlers are attached only after ResumeLayout, so setting Checked

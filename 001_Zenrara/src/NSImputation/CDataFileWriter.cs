@@ -159,14 +159,10 @@ namespace Zenrara.NSImputation
 			return @string;
 		}
 		
+		/// <summary>The user's list separator (12), from the current culture.</summary>
 		private string LocaleInfo(int lctype)
 		{
-			
-			string s = new string(' ', 100);
-			
-			int n = GetLocaleInfo(GetUserDefaultLCID(), lctype, s, s.Length);
-			
-			return s.Substring(0, (n - 1));
+			return System.Globalization.CultureInfo.CurrentCulture.TextInfo.ListSeparator;
 		}
 		
 		/// <summary>
@@ -751,10 +747,5 @@ namespace Zenrara.NSImputation
 			}
 		}
 		
-        [System.Runtime.InteropServices.DllImport("kernel32", CharSet = System.Runtime.InteropServices.CharSet.Ansi, ExactSpelling = true, SetLastError = true)]
-        private static extern int GetUserDefaultLCID();
-
-        [System.Runtime.InteropServices.DllImport("kernel32", EntryPoint = "GetLocaleInfoA", CharSet = System.Runtime.InteropServices.CharSet.Ansi, ExactSpelling = true, SetLastError = true)]
-        private static extern int GetLocaleInfo(int Locale, int lctype, string lpLCData, int cchData);
     }
 }

@@ -317,7 +317,7 @@ namespace Zenrara.NSImputation
 		
 		private void frmDataImputationOptions_Load(System.Object eventSender, System.EventArgs eventArgs)
 		{
-			rr.LocalizeControls(this);
+			Rr.LocalizeControls(this);
 			   isLoaded = true; 
 		 
 		}
@@ -340,7 +340,7 @@ namespace Zenrara.NSImputation
 		{
 			const int Min = 100;
 			const int Max = 30000;
-			string Parameters = rr.xrMacro2(A.c80f14bd64520be7fb411aebed9f37025.c5344a8267b66b1390bebb4c5b6d4ca07(143114), Min.ToString(), Max.ToString());
+			string Parameters = Rr.XrMacro2(A.c80f14bd64520be7fb411aebed9f37025.c5344a8267b66b1390bebb4c5b6d4ca07(143114), Min.ToString(), Max.ToString());
 			
 			// The error is cleared first, so a field that becomes valid loses its icon; every
 			// failure path below sets it again.
@@ -391,7 +391,7 @@ namespace Zenrara.NSImputation
 		{
 			const int Min = 0;
 			const int Max = 1;
-			string Parameters = rr.xrMacro2(A.c80f14bd64520be7fb411aebed9f37025.c5344a8267b66b1390bebb4c5b6d4ca07(146508), Min.ToString(), Max.ToString());
+			string Parameters = Rr.XrMacro2(A.c80f14bd64520be7fb411aebed9f37025.c5344a8267b66b1390bebb4c5b6d4ca07(146508), Min.ToString(), Max.ToString());
 			
 			ErrorProvider1.SetError(textBox, "");
 			double fValue;
@@ -415,7 +415,7 @@ namespace Zenrara.NSImputation
 		{
 			const int Min = 0;
 			const int Max = 10;
-			string Parameters = rr.xrMacro2(A.c80f14bd64520be7fb411aebed9f37025.c5344a8267b66b1390bebb4c5b6d4ca07(146508), Min.ToString(), Max.ToString());
+			string Parameters = Rr.XrMacro2(A.c80f14bd64520be7fb411aebed9f37025.c5344a8267b66b1390bebb4c5b6d4ca07(146508), Min.ToString(), Max.ToString());
 			
 			ErrorProvider1.SetError(textBox, "");
 			double fValue;

@@ -1,9 +1,6 @@
 using System;
-using Zenrara.FebU;
-using Zenrara.MiscTypes;
 using ClassLibrary1;
 using Microsoft.VisualBasic;
-using PathDiagrammer;
 
 namespace Zenrara.NSMultipleGroups;
 

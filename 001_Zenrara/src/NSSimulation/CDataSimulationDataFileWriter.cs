@@ -34,14 +34,6 @@ internal class CDataSimulationDataFileWriter : IDisposable {
     int[] uTypes;
 #pragma warning restore IDE0044 // Add readonly modifier
 
-    [System.Runtime.InteropServices.DllImport("kernel32", EntryPoint = "GetUserDefaultLCID", SetLastError = true,
-    ExactSpelling = true, CharSet = System.Runtime.InteropServices.CharSet.Ansi)]
-    static extern int GetUserDefaultLCID();
-
-    [System.Runtime.InteropServices.DllImport("kernel32", EntryPoint = "GetLocaleInfoA", SetLastError = true,
-    ExactSpelling = true, CharSet = System.Runtime.InteropServices.CharSet.Ansi)]
-    static extern int GetLocaleInfo(int Locale, int lctype, string lpLCData, int cchData);
-
     private void Class_Initialize_Renamed() {
         ListSeparator = LocaleListSeparator();           /// ,
         // This overwrites the locale value read on the line above, so the separator is always a
@@ -97,13 +89,9 @@ internal class CDataSimulationDataFileWriter : IDisposable {
         return ListSeparator;
 
     }
+    /// <summary>The user's list separator (12), from the current culture.</summary>
     private string LocaleInfo(int lctype) {
-
-        var lpLCData = new string(' ', 100);
-        int cchData = GetLocaleInfo(GetUserDefaultLCID(), lctype, lpLCData, lpLCData.Length);
-        // cchData counts the terminating null, so one is dropped. If the call fails and returns 0,
-        // Substring gets a length of -1 and throws.
-        return (lpLCData.Substring(0, cchData - 1));
+        return System.Globalization.CultureInfo.CurrentCulture.TextInfo.ListSeparator;
     }
 
 
@@ -206,7 +194,7 @@ internal class CDataSimulationDataFileWriter : IDisposable {
         }
 
         _ = Interaction.MsgBox("IBM SPSS Statistics error number = " + k.ToString(), MsgBoxStyle.SystemModal);
-        throw new Zenrara.ClassLibrary1.Su.ExceptionOldVB(1, "IBM SPSS Statistics error number = " + k.ToString());
+        throw new ClassLibrary1.Su.ExceptionOldVB(1, "IBM SPSS Statistics error number = " + k.ToString());
     }
 
     public void WriteHeaderText(string CompletedFileName, string[] Names) {

@@ -21,11 +21,6 @@ namespace Zenrara.NSSimulation
 		const short LOCALE_SLIST = 0xC;
 		
 		
-		[DllImport("kernel32", CharSet=CharSet.Ansi, ExactSpelling=true, SetLastError=true)]
-		public static extern int GetUserDefaultLCID();
-		
-		[DllImport("kernel32", EntryPoint="GetLocaleInfoA", CharSet=CharSet.Ansi, ExactSpelling=true, SetLastError=true)]
-		static  extern int GetLocaleInfo(int Locale, int lctype, string lpLCData, int cchData);
 		
 		
 		public static string Noxr(string S)
@@ -128,17 +123,12 @@ namespace Zenrara.NSSimulation
 		}
 		
 		/// <summary>
-		/// The buffer allows 100 characters. The API returns a count that includes the terminating
-		/// null, so one is subtracted. A return of 0 on failure makes Substring throw.
+		/// The user's list separator (12) or decimal separator (14), from the current culture.
 		/// </summary>
 		public static string LocaleInfo(int lctype)
 		{
-			
-			string s = new string(' ', 100);
-			
-			int n = GetLocaleInfo(GetUserDefaultLCID(), lctype, s, s.Length);
-			
-			return s.Substring(0, (n - 1));
+			var culture = System.Globalization.CultureInfo.CurrentCulture;
+			return lctype == LOCALE_SLIST ? culture.TextInfo.ListSeparator : culture.NumberFormat.NumberDecimalSeparator;
 		}
 	}
 }
