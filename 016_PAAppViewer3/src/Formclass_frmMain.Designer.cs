@@ -34,7 +34,7 @@ namespace PAAppViewer3
             Panel3 = new Panel();
             Panel4 = new Panel();
             Panel5 = new Panel();
-            wb1 = new WebBrowser();
+            wb1 = new SHDocVw.WebBrowser();
             ContextMenuStrip1 = new ContextMenuStrip(components);
             ToolStripContainer1 = new ToolStripContainer();
             ToolStrip1 = new ToolStrip();

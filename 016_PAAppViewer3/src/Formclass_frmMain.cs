@@ -22,7 +22,7 @@ namespace PAAppViewer3
         internal System.Windows.Forms.SplitContainer SplitContainer3;
         internal System.Windows.Forms.SplitContainer SplitContainer4;
         public System.Windows.Forms.TreeView TreeModels;
-        public System.Windows.Forms.WebBrowser wb1;
+        public SHDocVw.WebBrowser wb1;
         public System.Windows.Forms.TreeView TreeMatrix;
         public System.Windows.Forms.TreeView TreeBoot;
         public System.Windows.Forms.TreeView TreeGroups;

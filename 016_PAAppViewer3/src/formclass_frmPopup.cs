@@ -18,7 +18,7 @@ namespace PAAppViewer3
 
     private System.ComponentModel.IContainer components;
     public System.Windows.Forms.ToolTip ToolTip1;
-    public System.Windows.Forms.WebBrowser PopupWB1;
+    public SHDocVw.WebBrowser PopupWB1;
         
 	private const int TrimLeft = 0;
 	private const int TrimRight = 0;
@@ -55,7 +55,7 @@ namespace PAAppViewer3
 		this.components = new System.ComponentModel.Container();
 		System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(formclass_frmPopup));
 		this.ToolTip1 = new System.Windows.Forms.ToolTip(this.components);
-		this.PopupWB1 = new System.Windows.Forms.WebBrowser();
+		this.PopupWB1 = new SHDocVw.WebBrowser();
 		this.SuspendLayout();
 		//
 		//PopupWB1
@@ -227,7 +227,7 @@ namespace PAAppViewer3
 	}
       
       
-   private void TranslateScriptjElement2(HtmlElement e)
+   private void TranslateScriptjElement2(SHDocVw.HtmlElement e)
       {
           Console.WriteLine("here");
 
@@ -235,7 +235,7 @@ namespace PAAppViewer3
               e.InnerHtml = this.TranslationOfOneString(SubstituteStraightQuotes(e.InnerHtml));
           }
           else if (e.Children.Count > 0) {
-              foreach (HtmlElement child in e.Children) {
+              foreach (SHDocVw.HtmlElement child in e.Children) {
                   TranslateScriptjElement2(child);
               }
           }
