@@ -18,6 +18,9 @@ namespace ClassLibrary1
 			Generic = 0,
 			Ordinal = 1,
 			OrderedCategorical = 2,
+			kGenericVariable = Generic,
+			kGenericGroup = Ordinal,
+			kOrderedCategorical = OrderedCategorical,
 		}
 
 		[NonSerialized]
@@ -27,7 +30,11 @@ namespace ClassLibrary1
 
 		public enum EnumFormulaFamily {
 			Logarithmic = 0,
-			Power
+			Power,
+			kLog = Logarithmic,
+			eLogarithmic = Logarithmic,
+			kSquareRoot = Power,
+			ePositivePower = Power,
 		}
 
 		public enum EnumTranslationFamily : int {
@@ -39,7 +46,17 @@ namespace ClassLibrary1
 			NumericRounded,
 			NumericTruncated,
 			Frequency,
-			Experimental
+			Experimental,
+			kAsIs = AsIs,
+			kCustom = Custom,
+			kOrderedCategorical = OrderedCategorical,
+			kCensored = Censored,
+			eCensored = Censored,
+			kNumericContinuous = NumericContinuous,
+			kRounded = NumericRounded,
+			kTruncated = NumericTruncated,
+			kFrequency = Frequency,
+			kExperimental = Experimental,
 		}
 
 		[Serializable()] public struct StructTranslation {

@@ -219,6 +219,7 @@ namespace C1.Win.C1FlexGrid
                     grid.Columns.Add(c);
                 }
                 if (value == 0) grid.Rows.Remember();
+                if (value < grid.ColumnCount) grid.CurrentCell = null;
                 if (value < grid.ColumnCount)
                     foreach (DataGridViewRow r in grid.GridRows) Row.Of(grid, r).ClearCells(value);
                 while (grid.ColumnCount > value) grid.Columns.RemoveAt(grid.ColumnCount - 1);

@@ -104,6 +104,9 @@ namespace Infragistics.Win.UltraWinTree
         public List<object> RightImages { get; } = new List<object>();
         public bool IsRootLevelNode => Parent == null;
 
+        /// <summary>Ends the label edit; nothing to do when the node is not being edited.</summary>
+        public new void EndEdit(bool cancel) { if (IsEditing) base.EndEdit(cancel); }
+
         public bool Selected
         {
             get { return TreeView != null && TreeView.SelectedNode == this; }
