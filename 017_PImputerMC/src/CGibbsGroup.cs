@@ -444,11 +444,8 @@ namespace PImputerMC
                 {
                     continue;
                 }
+                // A variable made in the recode editor has no column: it is missing in every case.
                 int column = Array.FindIndex(rawNames, s => string.Equals(s, name, StringComparison.OrdinalIgnoreCase));
-                if (column < 0)
-                {
-                    throw new Exception(Su.Macro(Rr.NoTranslate("The variable %1 is not in the data file."), name));
-                }
                 names.Add(name);
                 columns.Add(column);
             }
@@ -482,7 +479,7 @@ namespace PImputerMC
                 int nConstant = 0;
                 for (int i = 0; i < d.NCases; i++)
                 {
-                    string translated = Translated(variableGroup, cases[i][columns[j]]);
+                    string translated = Translated(variableGroup, columns[j] < 0 ? "" : cases[i][columns[j]]);
                     shown[i, j] = Classify(translated, out d.Type[i, j], out d.X[i, j], out d.Lower[i, j], out d.Upper[i, j]);
                     if (d.Type[i, j] == ConstraintType.ConstantData)
                     {

@@ -138,7 +138,9 @@ public class ImputerTests
         y.NumberOfTranslations = 1;
         y.translations[0].untranslated = "7";
         y.translations[0].translated = "0<<1";
+        view.AddGenericVariable("v1");
         CImputerMC imputer = Imputer("x,y\n1.5,\n2.5,7\n", view);
+        Assert.Equal(new[] { "2\t3", "x\ty\tv1", "1.5\t*\t*", "2.5\t0<<1\t*" }, File.ReadAllLines(CDataView.TranslatedDataFileName));
         imputer.ShowPlots(null);
         Assert.Equal("y", imputer.TestGetPosteriorPredictiveGridEntry(0, 2));
         Assert.Equal("2", imputer.TestGetPosteriorPredictiveGridEntry(2, 0));
