@@ -4,7 +4,8 @@ namespace ClassLibrary1
 {
     /// <summary>
     /// Writes the output document's stylesheet (ZenraraOutput.css, embedded by the packager and edited by the
-    /// viewer: table, TD and the header classes .B1-.B3) and the viewer's start page into the app-data folder.
+    /// viewer: table, TD and the header classes .B1-.B3) when it is missing, and the viewer's start page with it,
+    /// into the app-data folder.
     /// </summary>
     public static class MOutputViewer
     {
@@ -31,7 +32,10 @@ namespace ClassLibrary1
                 ".PLAINTABLE TD { text-align: left; }",
                 ""
             });
-            File.WriteAllText(Path.Combine(folder, "ZenraraOutput.css"), css);
+            // The viewer saves the user's table styling in the stylesheet: an existing one is kept.
+            string cssFile = Path.Combine(folder, "ZenraraOutput.css");
+            if (File.Exists(cssFile)) css = File.ReadAllText(cssFile);
+            else File.WriteAllText(cssFile, css);
             string template = "<!DOCTYPE html>\n<html>\n<head>\n<meta charset=\"utf-8\" />\n<title></title>\n<style>\n" + css +
                 "</style>\n</head>\n<body>\n<div ntype=\"top\" nodecaption=\"Zenrara Applications\" helpfile=\"ZenraraApps\" version=\"" +
                 ViewerVersionNumber() + "\"></div>\n</body>\n</html>\n";

@@ -18,13 +18,19 @@ using System.Collections.Generic;
        {
            if (after != null)
            {
-               if (after is string) Insert(newObject, keys.IndexOf(after as string) + 1, key); else Insert(newObject, (int)after, key);
+               if (after is string) Insert(newObject, KeyIndex(after as string) + 1, key); else Insert(newObject, (int)after, key);
            }
            else if (before != null)
            {
-               if (before is string) Insert(newObject, keys.IndexOf(before as string), key); else Insert(newObject, (int)before - 1, key);
+               if (before is string) Insert(newObject, KeyIndex(before as string), key); else Insert(newObject, (int)before - 1, key);
            }
            else Insert(newObject, objects.Count, key);
+       }
+
+       // Keys are compared without regard to case, as in Visual Basic's Collection.
+       private int KeyIndex(string key)
+       {
+           return keys.FindIndex(k => string.Equals(k, key, System.StringComparison.OrdinalIgnoreCase));
        }
 
        private void Insert(object newObject, int index, string key)
@@ -41,7 +47,7 @@ using System.Collections.Generic;
 
        public bool Contains(string key)
        {
-           return keys.Contains(key);
+           return KeyIndex(key) >= 0;
        }
 
        public int Count
@@ -52,7 +58,7 @@ using System.Collections.Generic;
        public void Remove(string key)
        {
            // An unknown key gives IndexOf -1, so RemoveAt throws.
-           RemoveAt(keys.IndexOf(key));
+           RemoveAt(KeyIndex(key));
        }
 
        public void Remove(int positionOneBased)
@@ -73,7 +79,7 @@ using System.Collections.Generic;
 
        public object this[string key]
        {
-           get { return objects[keys.IndexOf(key)]; }
+           get { return objects[KeyIndex(key)]; }
        }
 
        public System.Collections.IEnumerator GetEnumerator()

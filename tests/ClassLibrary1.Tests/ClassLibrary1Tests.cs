@@ -73,4 +73,24 @@ public class ClassLibrary1Tests
         Assert.Equal("Could not read the working data file.", GEHandlerModule.NonTechnicalText(ex));
         Assert.Null(GEHandlerModule.TechnicalText(new Exception(Su.MarkAlreadyDisplayed("shown before"))));
     }
+
+    [Fact]
+    public void CollectionKeysIgnoreCaseAsInVisualBasic()
+    {
+        var labels = new VBCollection();
+        labels.Add("Income per year", "income");
+        Assert.True(labels.Contains("INCOME"));
+        Assert.Equal("Income per year", labels["Income"]);
+    }
+
+    [Fact]
+    public void OutputStylesheetKeepsTheStylingSavedByTheViewer()
+    {
+        string css = Path.Combine(Su.GetAppDataPath(), "ZenraraOutput.css");
+        MOutputViewer.CreateStylesheetAndTemplate();
+        File.WriteAllText(css, File.ReadAllText(css).Replace("padding-left: 5pt", "padding-left: 7pt"));
+        MOutputViewer.CreateStylesheetAndTemplate();
+        Assert.Contains("padding-left: 7pt", File.ReadAllText(css));
+        Assert.Contains("padding-left: 7pt", File.ReadAllText(Path.Combine(Su.GetAppDataPath(), "ZenraraOutputTemplate.html")));
+    }
 }
