@@ -53,6 +53,15 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor
 
     public class EditorDocument : CodeDocument
     {
+        public UndoHistory UndoHistory { get; } = new UndoHistory();
+    }
+
+    /// <summary>The document's undo steps: the stand-in keeps none, so clearing them has nothing to drop.</summary>
+    public class UndoHistory
+    {
+        public void Clear(bool clearRedo)
+        {
+        }
     }
 
     internal class EditorView : IEditorView

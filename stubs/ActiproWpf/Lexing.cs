@@ -313,5 +313,16 @@ namespace ActiproSoftware.Text.Utility
             }
             return (T)value;
         }
+
+        public bool TryGetValue<T>(object key, out T value)
+        {
+            if (TryGetValue(key, out object stored) && stored is T typed)
+            {
+                value = typed;
+                return true;
+            }
+            value = default(T);
+            return false;
+        }
     }
 }
