@@ -215,7 +215,7 @@ namespace Zenrara.NSWriteBasic {
 
         public static void SwWriteIndent2(string s)
         {
-            writer.Write(Tab3 + s);
+            writer.Write(IndentString(outputLanguage) + Tab1 + s);
         }
 
         static void WriteHeaderPython()
