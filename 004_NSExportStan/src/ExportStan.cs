@@ -395,9 +395,9 @@ namespace NS_ExportStan
                         for (int i = 1; i <= gg.DataFileNCases; ++i)   // for each case
                         {
 
+                            CPublicVariables.dbGraphics.AdbReadCaseRecord();
                             if (CPublicVariables.dbGraphics.CaseRecordIsInGroup(gg))  // fortran_adbCaseRecordIsInGroup
                             {
-                                CPublicVariables.dbGraphics.AdbReadCaseRecord();
 
                                 if (caseCount > 0)
                                 {
@@ -476,9 +476,9 @@ namespace NS_ExportStan
                         var caseCount = 0;
                         for (int i = 1; i <= gg.DataFileNCases; ++i)   // for each case
                         {
+                            CPublicVariables.dbGraphics.AdbReadCaseRecord();
                             if (CPublicVariables.dbGraphics.CaseRecordIsInGroup(gg))  // fortran_adbCaseRecordIsInGroup
                             {
-                                CPublicVariables.dbGraphics.AdbReadCaseRecord();
 
                                 // Values are separated by commas, with a line break after every
                                 // fourth separator; with six cases the values are split as 4 and
@@ -546,9 +546,8 @@ namespace NS_ExportStan
                 }
             }
 
-            // N is the data file's case count, not the count of cases that are in the group, so
-            // the two match only when every case belongs to the group.
-            theStreamWriter.WriteLine("N <- " + gg.DataFileNCases.ToString());
+            // N is the count of cases that are in the group, the length of each data vector.
+            theStreamWriter.WriteLine("N <- " + gg.DataFileGroupNCases.ToString());
             theStreamWriter.WriteLine("K <- " + countOfSelectedVariables.ToString());
 
         }//end of WriteNandK
