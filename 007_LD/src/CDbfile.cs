@@ -117,6 +117,14 @@ namespace LD
             }
         }
 
+        /// <summary>Opens the data viewer (011) on a data file and table.</summary>
+        public static void DBFileDataViewer(string fileName, string tableName)
+        {
+            WellaVik.Formclass_DataViewer2 viewer = new WellaVik.Formclass_DataViewer2();
+            viewer.PresetFileAndTable(fileName, tableName);
+            viewer.Show();
+        }
+
         #region Model file lock
 
         private static FileStream s_Lock;
@@ -124,7 +132,8 @@ namespace LD
 
         /// <summary>
         /// Holds a .ZenraraLock file beside the model file while it is in use. Returns 0 when the
-        /// lock is held, 2 when another program holds it, 3 when it cannot be made.
+        /// lock is held, 1 when the folder does not allow one (a read-only folder: the model can
+        /// still be read), 2 when another program holds it, 3 when it cannot be made otherwise.
         /// </summary>
         public static int LockAmw(string path)
         {
@@ -138,6 +147,10 @@ namespace LD
                 s_Lock = new FileStream(Path.ChangeExtension(path, "ZenraraLock"), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.None, 1, FileOptions.DeleteOnClose);
                 s_LockedFile = path;
                 return 0;
+            }
+            catch (UnauthorizedAccessException)
+            {
+                return 1;
             }
             catch (IOException)
             {
@@ -449,12 +462,12 @@ namespace LD
 
         /// <summary>
         /// True when the current case belongs to group g: always when g picks no cases by a
-        /// grouping variable, otherwise when its value equals the group's value (character values
-        /// ignoring case).
+        /// grouping variable or the file holds moments (a group's own), otherwise when its value
+        /// equals the group's value (character values ignoring case).
         /// </summary>
         public bool CaseRecordIsInGroup(CAg g)
         {
-            if (!g.GroupingIsActive())
+            if (!g.GroupingIsActive() || m_Table.IsMoments)
             {
                 return true;
             }
