@@ -142,13 +142,14 @@ namespace Zenrara
         }
 
         /// <summary>
-        /// The states of zbutton[].State, which callers also compare with 1 (pressed).
+        /// The states of zbutton[].State. Callers also test State against 1: a state other than
+        /// 1 (Out) means that the command is pressed.
         /// </summary>
         public static class Buttonstate
         {
-            public const int Out = 0;
-            public const int In = 1;
-            public const int On = 2;
+            public const int Out = 1;
+            public const int In = 2;
+            public const int On = 3;
         }
 
         public struct Buttontype
@@ -404,7 +405,7 @@ namespace Zenrara
         public static Formclass_frmPathConflict frmPathConflict;
         public static Formclass_mpick mpick;
         public static Formclass_stringin stringin;
-        public static FrmWriteProgram theFormWriteProgram;
+        public static NSWriteBasic.FrmWriteProgram theFormWriteProgram;
         public static ClassLibrary1.Formclass_frmHelpMonitor frmHelpMonitor;
         public static Formclass_DfForm DfForm;
         public static Formclass_Tutor Tutor;

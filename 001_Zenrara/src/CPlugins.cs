@@ -376,7 +376,7 @@ namespace Zenrara
     {
       PluginsSetup_BeenHere = true;
       // The argument has to match the interface's namespace path exactly.
-      CyveTia.frmScript.SetZenraraAssemblies("IPlugin"); // IPlugin must be exactly as its namespace path.
+      CyveTia.FrmScript.SetZenraraAssemblies("IPlugin"); // IPlugin must be exactly as its namespace path.
       // Search the Plugins folder in the AppData for DLLs that are plugins.
       FindExistingPlugins(GetPaths.Plugins(),"Zenrara.IPlugin");
       // If none were found, stop.

@@ -1,6 +1,4 @@
 using ClassLibrary1;
-using ClassLibraryMain;
-using Zenrara.Options;
 
 using System.Drawing.Text;
 using System.Windows.Media;

@@ -776,7 +776,7 @@ namespace Zenrara
                 {
                     // An exact match with the missing-value sentinel is shown as the localized
                     // word for missing.
-                    if (CPublicVariables.dbGraphics.ag[GroupNumber].GroupingValueNumeric == LibraryPmsg.PMSG.dbGetZenraraMissingValue())
+                    if (CPublicVariables.dbGraphics.ag[GroupNumber].GroupingValueNumeric == LD.CDbfile.GetZenraraMissingValue())
                     {
                         aValue = Rr.Xr("151_missing");
                     }

@@ -1,6 +1,5 @@
 using System;
 
-using ADGUI;
 using SyleLia;
 using Zenrara;
 using Microsoft.VisualBasic;
@@ -9,8 +8,8 @@ using System.Windows.Forms;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
-using M.View;
-using static M.View.AnalysisProperties;
+using static Zenrara.M.View;
+using static Zenrara.M.View.AnalysisProperties;
 using ClassLibrary1;
 using System.Globalization;
 
@@ -869,7 +868,7 @@ namespace Zenrara
 		{
 			this.Hide();
 			Module1d.ButtonOutMenuUncheck(ADRAW.Cmd.PropAnalysis);
-			M.View.MControls.NewLog(typeof(M.View.AnalysisProperties), "Hide", this);
+			MControls.NewLog(typeof(M.View.AnalysisProperties), "Hide", this);
 		}
 		/// <summary>
 		/// Replaces text that is not numeric with the default, drops any fraction, and raises

@@ -9,8 +9,8 @@ using TalviVio;
 using ClassLibrary1;
 using static ClassLibrary1.Rr;
 using IO = System.IO;
-using M.View.InterfaceProperties;
-using M.View.InterfaceProperties.Syntax;
+using static Zenrara.M.View.InterfaceProperties;
+using static Zenrara.M.View.InterfaceProperties.Syntax;
 
 namespace Zenrara
 {
@@ -361,7 +361,7 @@ namespace Zenrara
 
 			// Unknown text is offered for adding only when it is a valid identifier. Otherwise
 			// both buttons stay disabled.
-			if (CyveTia.frmScript.IsValidIdentifier(ComboThemes.Text))
+			if (CyveTia.FrmScript.IsValidIdentifier(ComboThemes.Text))
 			{
 				ButtonAddTheme.Enabled = true;
 				ButtonDeleteTheme.Enabled = false;

@@ -481,7 +481,7 @@ namespace Zenrara
         /// </summary>
         private void ButtonAddTheme0()
         {
-            if (CyveTia.frmScript.IsValidIdentifier(ComboThemes.Text))
+            if (CyveTia.FrmScript.IsValidIdentifier(ComboThemes.Text))
             {
                 CreateNewTheme(ComboThemes.Text);
                 MControls.NewLog(typeof(M.View.InterfaceProperties.Syntax.ColorThemes), "Add", ButtonAddTheme);

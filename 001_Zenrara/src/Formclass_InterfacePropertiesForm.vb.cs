@@ -1,5 +1,5 @@
 using System;
-using ZenraraEngine;
+using SyleLia;
 
 namespace Zenrara
 {

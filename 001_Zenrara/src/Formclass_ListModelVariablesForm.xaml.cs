@@ -7,22 +7,17 @@ using System.Windows.Input;
 using System.Windows.Media;
 using System.Windows;
 using System.Windows.Controls;
-using ADRAW;
+using static Zenrara.ADRAW;
 using C = ClassLibrary1.Rr;
-using CConfig;
-using AmConfig = CConfig.ConfigZenrara;
-using static DRAW.DRAW1;
+using static Zenrara.DRAW1;
 using static Zenrara.GRAPHOUT;
-using MControls;
 using Zenrara;
-using Pd;
-using static Zenrara.Module1;
+using static Zenrara.Pd;
+using static Zenrara.MODULE1;
 using static Zenrara.Module1a;
 using static Zenrara.Module1b;
 using static Zenrara.Module1d;
 using static Zenrara.Module1e;
-using static Zenrara.MiscFunc;
-using static ADRAW.MForms;
 using static ClassLibrary1.GEHandlerModule;
 
 namespace Zenrara
@@ -39,7 +34,7 @@ namespace Zenrara
             try
             {
                 C.LocalizeControlsOnWindow(this);
-                Rectangle z = AmConfig.RectangleModelVariables;
+                Rectangle z = CConfig.ConfigZenrara.RectangleModelVariables;
                 Left = z.Left;
                 Top = z.Top;
                 Width = z.Width;
@@ -176,10 +171,10 @@ namespace Zenrara
         {
             MControls.NewLog(typeof(M.View.VariablesInModel), "Show", null);
 
-            List1.FontFamily = new FontFamily(AmConfig.Afont.Name);
+            List1.FontFamily = new FontFamily(CConfig.ConfigZenrara.Afont.Name);
             // Converts the configured point size to WPF device-independent units (1/96 inch); for
             // example, 9 pt gives 9 * 96 / 72 = 12.
-            List1.FontSize = AmConfig.Afont.Size * 96d / 72d;
+            List1.FontSize = CConfig.ConfigZenrara.Afont.Size * 96d / 72d;
 
             List<string> modelVarsWPF = new List<string>();
             // qq is read from 1 to NObjects inclusive. Only rectangles and ellipses with a
@@ -223,7 +218,7 @@ namespace Zenrara
 
             if (IsVisible == false)
             {
-                Owner = MForms.mf_wpf;
+                Owner = ADRAW.mf_wpf;
                 Show();
             }
         }
@@ -232,7 +227,7 @@ namespace Zenrara
         {
             // The double bounds are truncated to int and stored in the same setting that
             // Window_Loaded reads.
-            AmConfig.RectangleModelVariables = new System.Drawing.Rectangle((int)Left, (int)Top, (int)Width, (int)Height);
+            CConfig.ConfigZenrara.RectangleModelVariables = new System.Drawing.Rectangle((int)Left, (int)Top, (int)Width, (int)Height);
         }
     }
 }

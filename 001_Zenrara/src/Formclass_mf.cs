@@ -1,7 +1,6 @@
 using CyveTia;
 using LD;
 using LibraryColorAccess;
-using LibraryPmsg;
 using System;
 using System.IO;
 using System.Windows;

@@ -1,8 +1,6 @@
 using System.Runtime.InteropServices;
 using System.Text;
-using ClassLibraryMain;
 using LD;
-using Zenrara.Utils;
 using ClassLibrary1;
 namespace Zenrara;
 /// <summary>

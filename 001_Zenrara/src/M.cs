@@ -2,7 +2,6 @@ using System;
 using System.Drawing;
 using System.Windows.Input;
 using System.Windows.Media;
-using Zenrara.NSMain;
 using Zenrara.NSMultipleGroups;
 
 using ClassLibrary1;
@@ -11,7 +10,6 @@ using System.ComponentModel;
 using System.Windows.Forms;
 using Zenrara.NSSpecSearch;
 using Microsoft.VisualBasic;
-using Zenrara.NSLoadListsIncomplete;
 using LD;
 
 namespace Zenrara

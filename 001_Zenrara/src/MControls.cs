@@ -32,7 +32,7 @@ namespace Zenrara
         {
             if (CyveTia.ScriptTest.TheScriptEditor == null) return;
 
-            CyveTia.frmScript TheForm = CyveTia.ScriptTest.TheScriptEditor.TheForm;
+            CyveTia.FrmScript TheForm = CyveTia.ScriptTest.TheScriptEditor.TheForm;
             TheForm.LogAMessage(message);
         } //LogAMessage()
 
@@ -42,7 +42,7 @@ namespace Zenrara
         /// <param name="apiType">The type of the api that is calling this member.</param>
         /// <param name="memberName">The Name of the member that is calling this.</param>
         /// <param name="theControl">The control whose action is logged, or null.</param>
-        public static void NewLog(Type apiType, string memberName, Control theControl)
+        public static void NewLog(Type apiType, string memberName, Control theControl = null)
         {
             NewLogEx(apiType, memberName, "", theControl);
         } //NewLog
@@ -75,7 +75,7 @@ namespace Zenrara
                 // {"Zenrara", "Outer", "Inner"}.
                 string[] ClassNameAndMemberName = apiType.FullName.Split('+', '.');
 
-                CyveTia.frmScript TheForm = CyveTia.ScriptTest.TheScriptEditor.TheForm;
+                CyveTia.FrmScript TheForm = CyveTia.ScriptTest.TheScriptEditor.TheForm;
                 // With no control, the member is logged as a call with the argument in
                 // parentheses, e.g. argument "2" gives "(2)".
                 if (theControl == null)

@@ -14,7 +14,6 @@ using static Zenrara.Module1b;
 using static Zenrara.MODULE1;
 using static Zenrara.MODULE2;
 using static Zenrara.Pd;
-using LibraryPmsg;
 using LibraryColorAccess;
 using Zenrara;
 using System.Windows.Forms;
@@ -104,7 +103,7 @@ namespace Zenrara
 				PicturePD_MouseMove_Busy = false;
 				return;
 			}
-			_ = TBox1Form.Show_short_explanation(0);
+			TBox1Form.Show_short_explanation(0);
 
 			// Keep the raw pointer position before snapping. Hit testing, zoom and label placement
 			// use the unsnapped point. Drawing, moving and reshaping use the snapped one.

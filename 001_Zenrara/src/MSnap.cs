@@ -104,7 +104,7 @@ namespace Zenrara
 
 			if (InterfacePropertiesForm.SnapComboSnap.Visible)
 				{
-				_ = Set_focus (InterfacePropertiesForm.SnapComboSnap);
+				Set_focus (InterfacePropertiesForm.SnapComboSnap);
 				}
 			}
 
@@ -115,7 +115,7 @@ namespace Zenrara
 				// snap_unit is reset to the new base value, and the drawing is marked as changed.
 				base_snap_unit = StringToDouble (InterfacePropertiesForm.SnapComboSnap.Text);
 				snap_unit = base_snap_unit;
-				_ = Make_dirty (1);
+				Make_dirty (1);
 				}
 			}
 		}

@@ -5,19 +5,16 @@
 
 using System.Windows.Forms;
 using ClassLibrary1;
-using CConfig;
+using static Zenrara.CConfig;
 using Microsoft.VisualBasic;
-using AppViewer;
 using System;
 
 using static Zenrara.ADRAW;
-using static Zenrara.CFileSystem;
 using static Zenrara.GRAPHOUT;
 using static Zenrara.MformCode;
 using static Zenrara.MODULE1;
 using static Zenrara.MODULE2;
 using static Zenrara.Module1a;
-using static Zenrara.ModGroup;
 using static Zenrara.Module1d;
 using static Zenrara.Module1e;
 
@@ -192,20 +189,20 @@ namespace Zenrara
 			// Restores the previous list selection only if that index still exists after the list
 			// is rebuilt.
 			X = cmf.MFstyleList.SelectedIndex;
-			_ = InitStylelist ();
+			InitStylelist ();
 			if (X < cmf.MFstyleList.ItemsCount ())
 				{
-				_ = cmf.MFstyleList.SetSelectedIndex (X, false);
+				cmf.MFstyleList.SetSelectedIndex (X, false);
 				}
 
 			// Redraws the current model so the edited formats appear right away.
 			if (gCurrentModel > 0)
 				{
-				_ = Stow_current_group ();
+				Stow_current_group ();
 				Show_model_group (gCurrentModel, gCurrentGroup, FormatNumberFromControls ());
 				}
 			EnableOrDisableDeleteButton ();
-			_ = Make_dirty (1);
+			Make_dirty (1);
 			}
 		}
 	}

@@ -294,7 +294,7 @@ namespace Zenrara
 		}
 		private void ContextMenuStatusEdit_Click(object sender, RoutedEventArgs e)
 		{
-			EditOrCreateEstimand(CyveTia.frmScript.GetUserFunctionEditorUseThisFilePath());
+			EditOrCreateEstimand(CyveTia.FrmScript.GetUserFunctionEditorUseThisFilePath());
 		}
 		private void ContextMenuStatusEditSomeEstimand_Click(object sender, RoutedEventArgs e)
 		{
@@ -362,7 +362,7 @@ namespace Zenrara
 				{
                     CyveTia.EditorForBootstrapEstimands theFormScript = null;
 
-                    CyveTia.frmScript.NameLists myLists = MODULE2.GetVariableLists();
+                    CyveTia.FrmScript.NameLists myLists = MODULE2.GetVariableLists();
                     myLists.ParameterNames = MODULE2.GetParameterNameList();
                     myLists.GroupNames = MODULE2.GetGroupNameList();
 
@@ -373,7 +373,7 @@ namespace Zenrara
                         return;
                     }
 
-                    CyveTia.frmScript.CheckIfInstanceAlreadyExists();
+                    CyveTia.FrmScript.CheckIfInstanceAlreadyExists();
                     theFormScript = new CyveTia.EditorForBootstrapEstimands(theFilePath, myLists);
 
                     // The combos are filled after the form is built and before it is shown, so
@@ -390,9 +390,9 @@ namespace Zenrara
                 }
                 // Runs only after the dialog closes normally; an exception returns earlier and
                 // leaves the active estimand path unchanged.
-                if (CyveTia.frmScript.GetUserFunctionEditorFilePath() != CyveTia.frmScript.GetUserFunctionEditorUseThisFilePath())
+                if (CyveTia.FrmScript.GetUserFunctionEditorFilePath() != CyveTia.FrmScript.GetUserFunctionEditorUseThisFilePath())
                 {
-                    ADRAW.mf_wpf.SetUserFunctionFilePathAndUpdateStatusBar(CyveTia.frmScript.GetUserFunctionEditorFilePath());
+                    ADRAW.mf_wpf.SetUserFunctionFilePathAndUpdateStatusBar(CyveTia.FrmScript.GetUserFunctionEditorFilePath());
                 }
 			}
 
@@ -403,7 +403,7 @@ namespace Zenrara
 		/// breaks in captions become "_", so a caption "a\r\nb" appears as "a_b". This selects each
 		/// group in turn, leaving the last group selected.
 		/// </summary>
-		private void PopulateFrmScriptCombos(CyveTia.frmScript formScript, List<string> parameterNames)
+		private void PopulateFrmScriptCombos(CyveTia.FrmScript formScript, List<string> parameterNames)
 		{
 			List<List<string>> groupList = new List<List<string>>();
 			for (int j = 1; j <= Pd.NGroups; j++)
@@ -440,9 +440,9 @@ namespace Zenrara
 		/// </summary>
 		internal void SetUserFunctionFilePathAndUpdateStatusBar(string newFilePath)
 		{
-			if (newFilePath != CyveTia.frmScript.GetUserFunctionEditorUseThisFilePath())
+			if (newFilePath != CyveTia.FrmScript.GetUserFunctionEditorUseThisFilePath())
 			{
-				CyveTia.frmScript.SetUserFunctionEditorUseThisFilePath(newFilePath);
+				CyveTia.FrmScript.SetUserFunctionEditorUseThisFilePath(newFilePath);
 			}
 			UpdateStatusBar();
 		}
@@ -475,12 +475,12 @@ namespace Zenrara
 
 				ODialog.Title = ClassLibrary1.Rr.Xr("11308_Open an existing user-defined estimand");
 				{
-					ODialog.Filter = CyveTia.frmScript.FileTypeFilter(true);
+					ODialog.Filter = CyveTia.FrmScript.FileTypeFilter(true);
 				}
-                string fileNameToTry = CyveTia.frmScript.GetUserFunctionEditorUseThisFilePath();
+                string fileNameToTry = CyveTia.FrmScript.GetUserFunctionEditorUseThisFilePath();
 				if(string.IsNullOrEmpty(fileNameToTry))
 				{
-                    fileNameToTry = CyveTia.frmScript.GetUserFunctionEditorFilePath();
+                    fileNameToTry = CyveTia.FrmScript.GetUserFunctionEditorFilePath();
 				}
 				if (!string.IsNullOrEmpty(fileNameToTry))
 				{

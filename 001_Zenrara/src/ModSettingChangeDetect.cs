@@ -7,12 +7,10 @@ using System;
 using static Zenrara.ADRAW;
 using static Zenrara.MODULE2;
 using static Zenrara.MformCode;
-using static Zenrara.Module1;
+using static Zenrara.MODULE1;
 using static Zenrara.Module1a;
-using static Zenrara.ModGroup;
 using static Zenrara.Module1c;
 using static Zenrara.Module1d;
-using static Zenrara.my_Globals;
 
 namespace Zenrara
 	{

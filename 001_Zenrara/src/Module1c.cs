@@ -320,7 +320,7 @@ namespace Zenrara
 
             /* front-end specific actions not dependent on file input */
             /* set the user function editor file */
-            ADRAW.original_UserFunctionEditorUseThisFilePath = CyveTia.frmScript.GetUserFunctionEditorUseThisFilePath();
+            ADRAW.original_UserFunctionEditorUseThisFilePath = CyveTia.FrmScript.GetUserFunctionEditorUseThisFilePath();
 
             MformCode.SetListboxColors(ADRAW.jcolors[0]);
 
@@ -490,9 +490,9 @@ namespace Zenrara
             Wsp_bool("UseDataScalingOptions", ref DbfileModuleCommon.global_UseDataScalingOptions, false);
             Wsp_bool("AllowClustering", ref DbfileModuleCommon.global_AllowClustering, false);
             Wsp_bool("ObjectAllGroupsChecked", ref ADRAW.ObjectAllGroupsChecked, true);
-            var unf = Su.RelativeOrAbsolutePath(CyveTia.frmScript.GetUserFunctionEditorUseThisFilePath());
+            var unf = Su.RelativeOrAbsolutePath(CyveTia.FrmScript.GetUserFunctionEditorUseThisFilePath());
             Wsp_str("UserEstimandFilePath", ref unf, "");
-            CyveTia.frmScript.SetUserFunctionEditorUseThisFilePath(unf);
+            CyveTia.FrmScript.SetUserFunctionEditorUseThisFilePath(unf);
             ADRAW.mf_wpf.UpdateStatusBar();
             if (ADRAW.default_allow_distinct == true) 
             {

@@ -1,6 +1,4 @@
-using Zenrara.AppViewer;
 using TalviVio;
-using Zenrara.MiscTypes;
 using System;
 using System.Windows.Forms;
 

@@ -1,5 +1,4 @@
 using ClassLibrary1;
-using ClassLibraryCommands;
 using System;
 using System.Collections.Specialized;
 using System.Windows.Forms;

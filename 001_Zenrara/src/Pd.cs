@@ -617,9 +617,10 @@ namespace Zenrara
             return LD.CDbfile.TheAmwFileName;
         }
 
+        /// <summary>Opens a model file; true when it could not be opened (the version history relies on it).</summary>
         public static bool FileOpen(string fileName)
         {
-            return Module1e.OldFile_Doit(fileName, "amw", true, PDSaveChangesEnum.pdPromptToSaveChanges) == Module1b.ResultOkCancelError.BOC_OK;
+            return Module1e.OldFile_Doit(fileName, "amw", true, PDSaveChangesEnum.pdPromptToSaveChanges) != Module1b.ResultOkCancelError.BOC_OK;
         }
 
         public static bool FileSave()

@@ -2,6 +2,7 @@ using System;
 using System.Windows.Controls;
 using ClassLibrary1;
 using PDElementType = Zenrara.Pd.PDElementType;
+using static Zenrara.Wpf_Mform;
 
 namespace Zenrara
 {

@@ -1,7 +1,5 @@
 using System;
 using Microsoft.VisualBasic;
-using Zenrara.Models;
-using Zenrara.Options;
 
 namespace Zenrara;
 

@@ -1,4 +1,3 @@
-using Zenrara.Utils;
 
 namespace Zenrara;
 /// <summary>

@@ -1,5 +1,4 @@
 using System;
-using Zenrara.Options;
 
 using ClassLibrary1;
 

@@ -2,7 +2,6 @@ using System;
 using System.Windows.Controls;
 using System.Windows.Shapes;
 using System.Windows.Media.Effects;
-using Zenrara.ZenraraDiagram;
 using LibraryColorAccess;
 using System.Xml.Serialization;
 using System.Windows;

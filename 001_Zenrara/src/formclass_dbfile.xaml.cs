@@ -1,11 +1,6 @@
 using Zenrara;
-using Zenrara.AdoG;
-using Zenrara.Builders;
 using ClassLibrary1;
-using Zenrara.EngineU;
-using Zenrara.FebU;
 using LibraryColorAccess;
-using LibraryPmsg;
 using System;
 using System.Collections.Specialized;
 using System.Windows.Forms;
@@ -387,7 +382,7 @@ namespace Zenrara
         double vnum = 0d;
         string vstring = "";
         var oVar = gi.ObservedVariablesB1;
-        double missingValue = PMSG.dbGetZenraraMissingValue();
+        double missingValue = LD.CDbfile.GetZenraraMissingValue();
         string vName = oVar[k].Name;
         int vType = oVar[k].VType;
         gi.GroupingVariableName = vName;
@@ -491,7 +486,7 @@ namespace Zenrara
         var oVar = gi.ObservedVariablesB1;
         System.Windows.Input.Cursor oldcursor = ADRAW.Dbfile.Cursor;
         ADRAW.Dbfile.Cursor = System.Windows.Input.Cursors.Wait;
-        double missingValue = PMSG.dbGetZenraraMissingValue();
+        double missingValue = LD.CDbfile.GetZenraraMissingValue();
         int k = gi.GroupingVariableIndex;
         string vName = oVar[k].Name;
         int vType = oVar[k].VType;

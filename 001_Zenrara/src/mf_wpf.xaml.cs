@@ -1,6 +1,5 @@
 using ActiproSoftware.Text;
 using ActiproSoftware.Text.Lexing;
-using ActiproSoftware.Text.Projection;
 using ActiproSoftware.Windows.Controls.SyntaxEditor;
 using ActiproSoftware.Windows.Controls.SyntaxEditor.Highlighting;
 using ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt;

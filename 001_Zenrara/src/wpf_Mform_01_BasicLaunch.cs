@@ -194,7 +194,7 @@ namespace Zenrara
 		internal void UpdateStatusBar()
 		{
 			ContextMenuStatusDisplayFullPath.IsChecked = ADRAW.global_StatusBarShowFullPath;
-			string aPath = frmScript.GetUserFunctionEditorUseThisFilePath();
+			string aPath = FrmScript.GetUserFunctionEditorUseThisFilePath();
 			// A path of "." is treated as no estimand file.
 			if (aPath == ".")
 			{

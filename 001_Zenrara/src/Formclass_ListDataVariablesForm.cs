@@ -1,0 +1,6 @@
+namespace Zenrara
+{
+    internal class Formclass_ListDataVariablesForm
+    {
+    }
+}

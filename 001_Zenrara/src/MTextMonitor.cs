@@ -1,0 +1,6 @@
+namespace Zenrara
+{
+    internal static class MTextMonitor
+    {
+    }
+}
