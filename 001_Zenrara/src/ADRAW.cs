@@ -311,6 +311,8 @@ namespace Zenrara
         public static string SOldDateTime2 = "";
         public static string SOldDateTime3 = "";
         public static string previous_filename = "";
+        /// <summary>The template that the diagram was last made from (the object defaults dialog offers it first).</summary>
+        public static string gMostRecentTemplate = "";
         public static string original_curdir = "";
         public static string original_UserFunctionEditorUseThisFilePath = "";
         public static string project_name = "";

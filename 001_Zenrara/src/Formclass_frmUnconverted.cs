@@ -1,6 +1,18 @@
+using System.Drawing;
+using System.Windows.Forms;
+
 namespace Zenrara
 {
-    internal class Formclass_frmUnconverted
+    /// <summary>The lines of an old model file that could not be converted (Module1e writes RichText1).</summary>
+    internal class Formclass_frmUnconverted : Form
     {
+        public RichTextBox RichText1;
+
+        public Formclass_frmUnconverted()
+        {
+            ClientSize = new Size(520, 360);
+            RichText1 = new RichTextBox { Dock = DockStyle.Fill, ReadOnly = true };
+            Controls.Add(RichText1);
+        }
     }
 }

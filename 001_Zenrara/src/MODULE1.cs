@@ -8,6 +8,11 @@ namespace Zenrara
 {
 	internal static class MODULE1
 	{
+		/// <summary>The outcome of a file command as the script API tests it: DoneErr_doit is the failure.</summary>
+		public static class ErrEnum
+		{
+			public const Module1b.ResultOkCancelError DoneErr_doit = Module1b.ResultOkCancelError.BOC_ERROR;
+		}
 		///Disables the save as undo/redo. if true, we just don't save the current objects
 		///this is used to disable undo / redo when we load a file
 		public static bool SaveDoIsDisabled;

@@ -144,35 +144,16 @@ namespace Zenrara
                 OpenZenraraEngine(ref ADRAW.gAE);
                 ZenraraEngine ae = ADRAW.gAE;
                 RunInitializeEx(ae, "");
-                string title = ADRAW.AnalysisPropertiesForm.DescribeText.Text;
-                if (!string.IsNullOrWhiteSpace(title))
-                {
-                    ae.Title(title);
-                }
-                ADRAW.AnalysisPropertiesForm.DollarSubstitute(ae);
-                if (ADRAW.AnalysisPropertiesForm.IsEstimatingMeans())
-                {
-                    ae.ModelMeansAndIntercepts();
-                }
-                ae.GenerateDefaultCovariances(false);
+                ApplyAnalysisProperties(ae);
+                Pd.RaisePreFitOptions(ae);
+                SpecifyModel(ae);
                 int ngroups = CPublicVariables.dbGraphics.ngroups;
-                for (int g = 1; g <= ngroups; g++)
-                {
-                    Module1d.MakeCurrentGroup(g);
-                    MakeBeginGroup(ae, CPublicVariables.dbGraphics.ag[g]);
-                    ae.GroupName(Module1d.Label_to_zenrara(CPublicVariables.dbGraphics.ag[g].Name));
-                    DbFileRelated.DbCallEngineWithPathDiagram(ae);
-                }
                 int nmodels = ADRAW.ModelCollection.Count;
-                for (int m = 1; m <= nmodels; m++)
-                {
-                    string constraints = ADRAW.ModelCollection[m].Constraints ?? "";
-                    ae.Model(ModelName(m), constraints.Split(new[] { ';' }, StringSplitOptions.RemoveEmptyEntries));
-                }
                 for (int m = 1; m <= nmodels; m++)
                 {
                     results.AppendLine("$Model=" + ModelName(m));
                     int status = ae.FitModel(m);
+                    Pd.RaisePostFitResults(ae, ModelName(m), status);
                     if (status != 0)
                     {
                         results.AppendLine("$Convergence=" + ae.ce.GetQErrorDescription());
@@ -182,6 +163,7 @@ namespace Zenrara
                     results.AppendLine("$cmin=" + ae.Cmin().ToString(CultureInfo.CurrentCulture));
                     results.AppendLine("$df=" + ae.ce.DegreesOfFreedom().ToString(CultureInfo.CurrentCulture));
                     results.AppendLine("$p=" + ae.P().ToString(CultureInfo.CurrentCulture));
+                    results.AppendLine("$npar=" + ae.NumberOfParameters().ToString(CultureInfo.CurrentCulture));
                     for (int g = 1; g <= ngroups; g++)
                     {
                         results.AppendLine("$Group=" + CPublicVariables.dbGraphics.ag[g].Name);
@@ -217,6 +199,42 @@ namespace Zenrara
             if (ADRAW.global_AutoShowTextOutput && ADRAW.zbutton[(int)ADRAW.Cmd.ViewOutput].Enabled)
             {
                 ViewOutput();
+            }
+        }
+
+        /// <summary>The analysis properties (title and options) go into the engine.</summary>
+        public static void ApplyAnalysisProperties(ZenraraEngine ae)
+        {
+            string title = ADRAW.AnalysisPropertiesForm.DescribeText.Text;
+            if (!string.IsNullOrWhiteSpace(title))
+            {
+                ae.Title(title);
+            }
+            ADRAW.AnalysisPropertiesForm.DollarSubstitute(ae);
+        }
+
+        /// <summary>
+        /// The model: means and intercepts if estimated, no covariances but those drawn, each
+        /// group's data and diagram, and the models of the model list with their constraints.
+        /// </summary>
+        public static void SpecifyModel(ZenraraEngine ae)
+        {
+            if (ADRAW.AnalysisPropertiesForm.IsEstimatingMeans())
+            {
+                ae.ModelMeansAndIntercepts();
+            }
+            ae.GenerateDefaultCovariances(false);
+            for (int g = 1; g <= CPublicVariables.dbGraphics.ngroups; g++)
+            {
+                Module1d.MakeCurrentGroup(g);
+                MakeBeginGroup(ae, CPublicVariables.dbGraphics.ag[g]);
+                ae.GroupName(Module1d.Label_to_zenrara(CPublicVariables.dbGraphics.ag[g].Name));
+                DbFileRelated.DbCallEngineWithPathDiagram(ae);
+            }
+            for (int m = 1; m <= ADRAW.ModelCollection.Count; m++)
+            {
+                string constraints = ADRAW.ModelCollection[m].Constraints ?? "";
+                ae.Model(ModelName(m), constraints.Split(new[] { ';' }, StringSplitOptions.RemoveEmptyEntries));
             }
         }
 

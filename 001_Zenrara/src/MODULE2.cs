@@ -183,7 +183,7 @@ namespace Zenrara
                     Module1e.Print_doit();
                     break;
                 case ADRAW.Cmd.PSetup:
-                    ShowInterfacePropertiesPage("TabPageLayout");
+                    ShowInterfacePropertiesPage(ADRAW.InterfacePropertiesForm.TabPageLayout);
                     break;
                 case ADRAW.Cmd.Exit_c:
                     ADRAW.mf_wpf.Close();
@@ -232,37 +232,37 @@ namespace Zenrara
 
                 // Windows of the diagram.
                 case ADRAW.Cmd.PropObject:
-                    ShowOrHide(ADRAW.ObjectPropertiesForm ?? (ADRAW.ObjectPropertiesForm = new Formclass_ObjectPropertiesForm()), on);
+                    if (on) (ADRAW.ObjectPropertiesForm ?? (ADRAW.ObjectPropertiesForm = new Formclass_ObjectPropertiesForm())).MakeVisible(); else ADRAW.ObjectPropertiesForm?.MakeInvisible();
                     break;
                 case ADRAW.Cmd.PropDrag:
-                    ShowOrHide(ADRAW.DragPropertiesForm ?? (ADRAW.DragPropertiesForm = new Formclass_DragPropertiesForm()), on);
+                    if (on) (ADRAW.DragPropertiesForm ?? (ADRAW.DragPropertiesForm = new Formclass_DragPropertiesForm())).MakeVisible(); else ADRAW.DragPropertiesForm?.MakeInvisible();
                     break;
                 case ADRAW.Cmd.PropInterface:
-                    ShowOrHide(ADRAW.InterfacePropertiesForm, on);
+                    if (on) ADRAW.InterfacePropertiesForm.MakeVisible(); else ADRAW.InterfacePropertiesForm.MakeInvisible();
                     break;
                 case ADRAW.Cmd.PropAnalysis:
-                    ShowOrHide(ADRAW.AnalysisPropertiesForm, on);
+                    if (on) ADRAW.AnalysisPropertiesForm.MakeVisible(); else ADRAW.AnalysisPropertiesForm.MakeInvisible();
                     break;
                 case ADRAW.Cmd.ListModelVariables:
-                    ShowOrHide(ADRAW.ListModelVariablesForm ?? (ADRAW.ListModelVariablesForm = new Formclass_ListModelVariablesForm()), on);
+                    if (on) (ADRAW.ListModelVariablesForm ?? (ADRAW.ListModelVariablesForm = new Formclass_ListModelVariablesForm())).MakeVisible(); else ADRAW.ListModelVariablesForm?.MakeInvisible();
                     break;
                 case ADRAW.Cmd.ListDataVariables:
-                    ShowOrHide(ADRAW.ListDataVariablesForm ?? (ADRAW.ListDataVariablesForm = new Formclass_ListDataVariablesForm()), on);
+                    if (on) (ADRAW.ListDataVariablesForm ?? (ADRAW.ListDataVariablesForm = new Formclass_ListDataVariablesForm())).MakeVisible(); else ADRAW.ListDataVariablesForm?.MakeInvisible();
                     break;
                 case ADRAW.Cmd.ListParameters:
-                    ShowOrHide(ADRAW.ListParametersForm ?? (ADRAW.ListParametersForm = new Formclass_ListParametersForm()), on);
+                    if (on) (ADRAW.ListParametersForm ?? (ADRAW.ListParametersForm = new Formclass_ListParametersForm())).MakeVisible(); else ADRAW.ListParametersForm?.MakeInvisible();
                     break;
                 case ADRAW.Cmd.ManageModels:
-                    ShowOrHide(ADRAW.ManageModelsForm ?? (ADRAW.ManageModelsForm = new Formclass_ManageModelsForm()), on);
+                    if (on) (ADRAW.ManageModelsForm ?? (ADRAW.ManageModelsForm = new Formclass_ManageModelsForm())).MakeVisible(); else ADRAW.ManageModelsForm?.MakeInvisible();
                     break;
                 case ADRAW.Cmd.ManageGroups:
-                    ShowOrHide(ADRAW.ManageGroupsForm ?? (ADRAW.ManageGroupsForm = new Formclass_ManageGroupsForm()), on);
+                    if (on) (ADRAW.ManageGroupsForm ?? (ADRAW.ManageGroupsForm = new Formclass_ManageGroupsForm())).MakeVisible(); else ADRAW.ManageGroupsForm?.MakeInvisible();
                     break;
                 case ADRAW.Cmd.Df:
-                    ShowOrHide(ADRAW.DfForm ?? (ADRAW.DfForm = new Formclass_DfForm()), on);
+                    if (on) (ADRAW.DfForm ?? (ADRAW.DfForm = new Formclass_DfForm())).MakeVisible(); else ADRAW.DfForm?.MakeInvisible();
                     break;
                 case ADRAW.Cmd.Lab:
-                    ShowOrHide(ADRAW.Tutor ?? (ADRAW.Tutor = new Formclass_Tutor()), on);
+                    if (on) (ADRAW.Tutor ?? (ADRAW.Tutor = new Formclass_Tutor())).MakeVisible(); else ADRAW.Tutor?.MakeInvisible();
                     break;
                 case ADRAW.Cmd.Matrix:
                     ADRAW.mf_wpf.SwitchToOtherView();
@@ -347,47 +347,11 @@ namespace Zenrara
             CommandManager.InvalidateRequerySuggested();
         }
 
-        /// <summary>A window whose command stays down: shown while it is down, hidden when released.</summary>
-        private static void ShowOrHide(Form form, bool show)
-        {
-            if (form == null)
-            {
-                return;
-            }
-            if (show)
-            {
-                MODULE1.Show_wf_over_mainform(form);
-            }
-            else
-            {
-                form.Hide();
-            }
-        }
-
-        private static void ShowOrHide(System.Windows.Window window, bool show)
-        {
-            if (show)
-            {
-                window.Owner = ADRAW.mf_wpf;
-                window.Show();
-                window.Activate();
-            }
-            else
-            {
-                window.Hide();
-            }
-        }
-
-        private static void ShowInterfacePropertiesPage(string pageName)
+        /// <summary>Interface properties, open on one of its pages.</summary>
+        internal static void ShowInterfacePropertiesPage(TabPage page)
         {
             TBox1Form.GuaranteeButtonIn(ADRAW.Cmd.PropInterface);
-            foreach (TabPage page in ADRAW.InterfacePropertiesForm.TabControl1.TabPages)
-            {
-                if (page.Name == pageName)
-                {
-                    ADRAW.InterfacePropertiesForm.TabControl1.SelectedTab = page;
-                }
-            }
+            ADRAW.InterfacePropertiesForm.TabControl1.SelectedTab = page;
         }
 
         #endregion
@@ -751,6 +715,20 @@ namespace Zenrara
         }
 
         /// <summary>A latent variable with indicators (Module1b.Classify_Objects).</summary>
+        public static bool Is_unique_variable(int i)
+        {
+            return i >= 1 && i <= ADRAW.NObjects && ADRAW.qq[i].IsUniqueVariable();
+        }
+
+        /// <summary>The loupe goes away (the window is being laid out anew).</summary>
+        public static void Undo_Loupe()
+        {
+            if (ADRAW.zbutton[(int)ADRAW.Cmd.Magnifier].State != ADRAW.Buttonstate.Out)
+            {
+                TBox1Form.GuaranteeButtonOut(ADRAW.Cmd.Magnifier);
+            }
+        }
+
         public static bool Is_latent_variable(int i)
         {
             if (i < 1 || i > ADRAW.NObjects || !ADRAW.qq[i].IsUnobservedVariable())

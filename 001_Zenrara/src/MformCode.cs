@@ -1,4 +1,4 @@
-using static ClassLibrary1.CConfig;
+using static Zenrara.CConfig;
 using static Zenrara.ADRAW;
 using Infragistics.Win;
 using static Zenrara.MODULE1;

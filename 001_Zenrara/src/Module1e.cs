@@ -342,6 +342,7 @@ namespace Zenrara
             var result = read_status;
             ADRAW.reading_an_old_file = false;
             MODULE2.CheckAnyObjects();
+            ADRAW.gMostRecentTemplate = LD.CDbfile.TheAmwFileName;
             LD.CDbfile.TheAmwFileName = "";
             Module1c.SetPreviousFilename("");
 

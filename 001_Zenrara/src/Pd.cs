@@ -602,6 +602,70 @@ namespace Zenrara
             MformCode.ReplaceModel(ModelNumber, ModelName, ModelConstraints);
         }
 
+        /// <summary>Shows the model of that name (its estimates, when the output is shown).</summary>
+        public static void ModelSelect(string modelName)
+        {
+            for (int i = 0; i < ADRAW.cmf.MFmodelList.ItemsCount(); i++)
+            {
+                if (string.Equals(CodeOnly_ZenraraGraphics.StripOKPrefix(ADRAW.cmf.MFmodelList.ItemString(i)), modelName, StringComparison.OrdinalIgnoreCase))
+                {
+                    ADRAW.cmf.MFmodelList.SetSelectedIndex(i, true);
+                    return;
+                }
+            }
+        }
+
+        /// <summary>The analysis properties go into the engine; 0 when they were applied.</summary>
+        public static int ApplyAnalysisProperties(SyleLia.ZenraraEngine sem)
+        {
+            MODULE2.ApplyAnalysisProperties(sem);
+            return 0;
+        }
+
+        /// <summary>The diagram's groups, their data and diagrams, and the models go into the engine.</summary>
+        public static void SpecifyModel(SyleLia.ZenraraEngine sem)
+        {
+            MODULE2.SpecifyModel(sem);
+        }
+
+        public static void DisplayInputPD()
+        {
+            MODULE2.DisplayInput();
+        }
+
+        public static void DisplayOutputPD()
+        {
+            MODULE2.DisplayOutput();
+        }
+
+        /// <summary>The shown estimates no longer fit the diagram.</summary>
+        public static void InvalidateOutput()
+        {
+            GRAPHOUT.InvalidateAllOutputControls();
+        }
+
+        /// <summary>How far the results file is out of date (Dirty: 0 up to date, 1 appearance ... 6 missing).</summary>
+        public static int IsDirtyAmp()
+        {
+            return Dirty.dirty_flag_amp;
+        }
+
+        /// <summary>A property of the diagram by name: "groupname" is the current group's name.</summary>
+        public static object NewMethod(string propertyName)
+        {
+            if (string.Equals(propertyName, "groupname", StringComparison.OrdinalIgnoreCase))
+            {
+                return CPublicVariables.dbGraphics.ag[ADRAW.gCurrentGroup].Name;
+            }
+            return null;
+        }
+
+        /// <summary>A colour as the diagram's objects keep it.</summary>
+        public static object NewMethod(System.Drawing.Color color)
+        {
+            return Module1_wpf.StringFromDrawingColor(color);
+        }
+
         /// <summary>Deletes the selected model.</summary>
         public static void ModelDelete()
         {

@@ -68,7 +68,7 @@ namespace VersionsLib
 
             // The history archive sits beside the diagram under the same base name, with the
             // extension changed to "ZenraraHistory".
-            return Path.ChangeExtension(filePath, "ZenraraHistory"); 
+            return System.IO.Path.ChangeExtension(filePath, "ZenraraHistory"); 
 
         } // end of ConvertToZipPath
         #endregion
@@ -80,7 +80,7 @@ namespace VersionsLib
         internal static string GetWorkingFolder() {
             // Every derived path comes from WorkingFilePath; while it is still the initial "",
             // these calls do not yield a usable folder.
-            return Path.GetDirectoryName(WorkingFilePath);
+            return System.IO.Path.GetDirectoryName(WorkingFilePath);
         } // end of GetWorkingFolder
 
         // 
@@ -88,21 +88,21 @@ namespace VersionsLib
         // 
         internal static string GetPathDotGit() {
             string workingFolder = GetWorkingFolder(); 
-            return Path.Combine(workingFolder,@".git"); 
+            return System.IO.Path.Combine(workingFolder,@".git"); 
         } // end of GetPathDotGit
 
         // 
         // GetWorkingGitFolder
         //
         internal static string GetWorkingGitFolder() {
-            return Path.ChangeExtension(WorkingFilePath, "gitfolder");
+            return System.IO.Path.ChangeExtension(WorkingFilePath, "gitfolder");
         } // end of GetWorkingGitFolder
 
         // 
         // GetWorkingFileName
         //
         internal static string GetWorkingFileName() {
-            return Path.GetFileName(WorkingFilePath); 
+            return System.IO.Path.GetFileName(WorkingFilePath); 
         } // end of GetWorkingFileName
 
         // 
@@ -149,7 +149,7 @@ namespace VersionsLib
         // 
         internal static void Pd_AmwFileRead(string filePath)
         {
-            string t = Path.GetExtension(filePath);
+            string t = System.IO.Path.GetExtension(filePath);
             // The comparison is case-sensitive, so ".AMT" is treated as an ordinary diagram file.
             if (t      == @".amt") // We are looking at the initial example path diagram, not any model the user has opened
             {
@@ -229,7 +229,7 @@ namespace VersionsLib
             command = command + Environment.NewLine + DateTime.Now.ToString();
 
             // Add the AMP summary info. 
-            string ampFilename = Path.ChangeExtension(WorkingFilePath, "amp");
+            string ampFilename = System.IO.Path.ChangeExtension(WorkingFilePath, "amp");
 
             string line;
             string model;
