@@ -170,7 +170,10 @@ namespace Zenrara
         /// </summary>
         private static ToggleButton CommandToggle(string name)
         {
-            return new ToggleButton { Command = LayoutCommand(name) };
+            // The picture's file name (tb_cmdNN_name.png) tells ButtonMapper which command the
+            // button is.
+            var picture = new Image { Source = new System.Windows.Media.Imaging.BitmapImage(new System.Uri("pack://application:,,,/Resources/tb_" + name.ToLowerInvariant() + ".png")), Width = 16, Height = 16 };
+            return new ToggleButton { Command = LayoutCommand(name), Content = picture, ToolTip = name.Substring(name.IndexOf('_') + 1) };
         }
 
         /// <summary>
