@@ -151,22 +151,22 @@ namespace Zenrara
                 int nmodels = ADRAW.ModelCollection.Count;
                 for (int m = 1; m <= nmodels; m++)
                 {
-                    results.AppendLine("$Model=" + ModelName(m));
+                    results.AppendLine("$model=" + ModelName(m));
                     int status = ae.FitModel(m);
                     Pd.RaisePostFitResults(ae, ModelName(m), status);
                     if (status != 0)
                     {
-                        results.AppendLine("$Convergence=" + ae.ce.GetQErrorDescription());
+                        results.AppendLine("$convergence=" + ae.ce.GetQErrorDescription());
                         continue;
                     }
-                    results.AppendLine("$Convergence=Minimum was achieved");
+                    results.AppendLine("$convergence=Minimum was achieved");
                     results.AppendLine("$cmin=" + ae.Cmin().ToString(CultureInfo.CurrentCulture));
                     results.AppendLine("$df=" + ae.ce.DegreesOfFreedom().ToString(CultureInfo.CurrentCulture));
                     results.AppendLine("$p=" + ae.P().ToString(CultureInfo.CurrentCulture));
                     results.AppendLine("$npar=" + ae.NumberOfParameters().ToString(CultureInfo.CurrentCulture));
                     for (int g = 1; g <= ngroups; g++)
                     {
-                        results.AppendLine("$Group=" + CPublicVariables.dbGraphics.ag[g].Name);
+                        results.AppendLine("$group=" + CPublicVariables.dbGraphics.ag[g].Name);
                         AppendEstimates(results, ae, g);
                     }
                 }

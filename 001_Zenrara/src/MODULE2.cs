@@ -755,16 +755,10 @@ namespace Zenrara
             return form.ShowDialog(ADRAW.mf);
         }
 
-        /// <summary>
-        /// The mouse-up on a parameter of the highlighted object when it is dragged: the
-        /// parameter's place on the object becomes the one under the mouse.
-        /// </summary>
+        /// <summary>In the modeling lab, a click on an object puts its parameters into the lab's panel.</summary>
         public static void Mouseup_parametervalue(int obj)
         {
-            PDElement pde = ADRAW.qq[obj];
-            pde.ParameterPosition = pde.Value_position_from_mouse(ADRAW.GlobalWorkX, ADRAW.GlobalWorkY);
-            pde.UpdateUIParameters();
-            Module1d.Make_dirty(1);
+            ADRAW.Tutor?.ShowParametersOf(obj);
         }
 
         /// <summary>Removes every object and its visuals (the count is left to the caller).</summary>
