@@ -32,7 +32,9 @@ namespace Zenrara.NSBayes
 				SuperLangevin,
 				Hamiltonian,
 				HamiltonianR,
-				RandomWalkRescaled
+				RandomWalkRescaled,
+				ShrinkFromMean,
+				ShrinkFromMLE
 		}
 
 		
