@@ -310,9 +310,6 @@ namespace Zenrara
                 case ADRAW.Cmd.ProgramEditor:
                     ADRAW.cmf.BasicEditorCreateNewPluginFile();
                     break;
-                case ADRAW.Cmd.ViewApiLog:
-                    CyveTia.ScriptTest.RunIDE("", ADRAW.mf);
-                    break;
                 case ADRAW.Cmd.SpecificationSearch:
                     NSSpecSearch.ModSpecSearch.SpecSearchMain("");
                     break;

@@ -136,7 +136,8 @@ namespace Zenrara
             RoutedCommand command;
             if (!LayoutCommands.TryGetValue(name, out command))
             {
-                command = new RoutedCommand(name, typeof(Wpf_Mform));
+                // The shared command of ZenraraGraphicsCommands carries the caption and the keys.
+                command = (RoutedCommand)typeof(ZenraraGraphicsCommands).GetProperty(name)?.GetValue(null) ?? new RoutedCommand(name, typeof(Wpf_Mform));
                 LayoutCommands.Add(name, command);
             }
             return command;
@@ -161,7 +162,20 @@ namespace Zenrara
         /// </summary>
         private static MenuItem CommandItem(string name)
         {
-            return new MenuItem { Command = LayoutCommand(name) };
+            // The tag is the command number, which TranslateMenus looks the caption up by.
+            RoutedCommand command = LayoutCommand(name);
+            return new MenuItem { Command = command, Header = (command as RoutedUICommand)?.Text, Tag = int.Parse(name.Substring(3, 3)).ToString() };
+        }
+
+        /// <summary>A menu of commands by name; "-" is a separator.</summary>
+        private static MenuItem CommandMenu(string header, params object[] items)
+        {
+            MenuItem menu = new MenuItem { Header = header };
+            foreach (object item in items)
+            {
+                menu.Items.Add(item is string name ? (name == "-" ? (object)new Separator() : CommandItem(name)) : item);
+            }
+            return menu;
         }
 
         /// <summary>
@@ -283,43 +297,66 @@ namespace Zenrara
 
             // main menu
             TheMainMenu = new Menu();
-            MenuFile = new MenuItem();
-            MenuItem accessKeyItem = new MenuItem();
-            accessKeyItem.AddHandler(AccessKeyManager.AccessKeyPressedEvent, new AccessKeyPressedEventHandler(AccessKeyPressed));
             MenuItemFileExplorer = CommandItem("Cmd121_FileExplorer");
             MenuItemSpare2 = CommandItem("Cmd126_SpareCommand2");
             MenuItemApiLog = CommandItem("Cmd116_ViewApiLog");
+            MenuItemApiLog.Visibility = Visibility.Collapsed;
             MenuItemVersionsView = CommandItem("Cmd124_VersionsView");
             MenuItemSpare3 = CommandItem("Cmd127_SpareCommand3");
-            MenuFile.Items.Add(accessKeyItem);
-            MenuFile.Items.Add(MenuItemFileExplorer);
-            MenuFile.Items.Add(MenuItemSpare2);
-            MenuFile.Items.Add(MenuItemApiLog);
-            MenuFile.Items.Add(MenuItemVersionsView);
-            MenuFile.Items.Add(MenuItemSpare3);
+            // The file history goes in above the last two items (Wpf_Module2).
+            MenuFile = CommandMenu(ClassLibrary1.Rr.NoTranslate("_File"), "Cmd038_NewFile", "Cmd095_NewWithTemplate", "Cmd039_OldFile",
+                "Cmd070_Backup", "Cmd040_SaveFile", "Cmd041_SaveFileAs", "Cmd096_SaveTemplate", "-", "Cmd043_DataFile", "-",
+                "Cmd044_Print", "-", "Cmd115_BrowsePathDiagrams", "Cmd104_FileManager", MenuItemFileExplorer, MenuItemSpare2,
+                MenuItemApiLog, MenuItemVersionsView, MenuItemSpare3, "-", "Cmd046_Exit");
+            MenuFile.AddHandler(AccessKeyManager.AccessKeyPressedEvent, new AccessKeyPressedEventHandler(AccessKeyPressed));
 
-            MenuExportTo = new MenuItem();
+            MenuItem menuEdit = CommandMenu(ClassLibrary1.Rr.NoTranslate("_Edit"), "Cmd051_Undo", "Cmd052_Redo", "Cmd053_ClipB", "Cmd113_Paste", "-",
+                "Cmd014_Select", "Cmd067_SelectA", "Cmd068_Deselect", "-", "Cmd080_Link", "Cmd009_Move", "Cmd010_Copy", "Cmd005_Erase",
+                "Cmd023_MoveP", "Cmd076_Reflect", "Cmd075_Rotate", "Cmd024_CShape", "Cmd020_SpaceH", "Cmd021_SpaceV", "-",
+                "Cmd086_PropDrag", "Cmd066_Pretty", "Cmd037_PageFit");
+            MenuItem menuView = CommandMenu(ClassLibrary1.Rr.NoTranslate("_View"), "Cmd087_PropInterface", "Cmd088_PropAnalysis",
+                "Cmd085_PropObject", "Cmd089_ListModelVariables", "Cmd090_ListDataVariables", "Cmd091_ListParameters",
+                "Cmd092_Matrix", "Cmd042_ViewOut", "-", "Cmd060_FullScreen", "Cmd008_Zoom", "Cmd031_ZoomIn", "Cmd032_ZoomOut",
+                "Cmd033_ZoomPage", "Cmd030_Scroll", "Cmd025_Loupe", "Cmd083_Refresh");
+            MenuItem menuDiagram = CommandMenu(ClassLibrary1.Rr.NoTranslate("_Diagram"), "Cmd101_Observed", "Cmd002_Unobserved",
+                "Cmd003_Arrow", "Cmd004_Covar", "Cmd006_Title", "Cmd077_Indicator", "Cmd078_Unique", "Cmd022_Toggle");
+            MenuItem menuAnalyze = CommandMenu(ClassLibrary1.Rr.NoTranslate("_Analyze"), "Cmd007_Zenrara", "Cmd098_Stop", "-",
+                "Cmd094_ManageGroups", "Cmd093_ManageModels", "Cmd071_Lab", "Cmd079_Df", "-", "Cmd107_SpecificationSearch",
+                "Cmd108_MultipleGroupAnalysis", "Cmd110_Bayesian", "Cmd111_Imputation", "Cmd117_DSeparation");
+            // Data simulation has no command number: its item starts it directly.
+            MenuItem menuItemDataSimulation = new MenuItem { Header = ClassLibrary1.Rr.NoTranslate("Data Si_mulation...") };
+            menuItemDataSimulation.Click += (sender, e) => NSSimulation.ModDataSimulate.DataSimulateMain();
+            MenuItem menuTools = CommandMenu(ClassLibrary1.Rr.NoTranslate("_Tools"), "Cmd102_ListFont", "Cmd074_Smart", "Cmd072_Outline",
+                "Cmd054_Square", "Cmd055_Golden", "-", "Cmd109_SeedManager", "Cmd112_DataRecode", menuItemDataSimulation,
+                "Cmd114_WriteProgram", "Cmd106_BasicEditor", "Cmd056_Arrange");
+
+            // Shown with the Preview line of technical.txt (Wpf_Mform_Loaded), as the file log is.
             MenuItemLavaan = CommandItem("Cmd119_ExportLavaan");
+            MenuItemLavaan.Visibility = Visibility.Collapsed;
             MenuItemOpenMx = CommandItem("Cmd120_ExportOpenMx");
+            MenuItemOpenMx.Visibility = Visibility.Collapsed;
             MenuItemStan = CommandItem("Cmd122_ExportStan");
-            MenuItemRStan = new MenuItem();
+            MenuItemRStan = new MenuItem { Visibility = Visibility.Collapsed };
             MenuItemSpare4 = CommandItem("Cmd128_SpareCommand4");
-            MenuExportTo.Items.Add(MenuItemLavaan);
-            MenuExportTo.Items.Add(MenuItemOpenMx);
-            MenuExportTo.Items.Add(MenuItemStan);
-            MenuExportTo.Items.Add(MenuItemRStan);
-            MenuExportTo.Items.Add(MenuItemSpare4);
+            MenuExportTo = CommandMenu("", MenuItemLavaan, MenuItemOpenMx, MenuItemStan, MenuItemRStan, MenuItemSpare4, "Cmd118_ExportDAGitty");
 
-            MenuVersionHistory = new MenuItem();
             MenuItemVersionCommit = CommandItem("Cmd123_VersionCommit");
-            MenuVersionHistory.Items.Add(MenuItemVersionCommit);
+            MenuVersionHistory = CommandMenu(ClassLibrary1.Rr.NoTranslate("Version _History"), MenuItemVersionCommit);
 
-            MenuPlugins = new MenuItem();
+            // CPlugins lists the plug-ins below these fixed items.
+            MenuPlugins = CommandMenu(ClassLibrary1.Rr.NoTranslate("_Plugins"), "Cmd105_Plugins", "-");
+            MenuItem menuHelp = CommandMenu(ClassLibrary1.Rr.NoTranslate("_Help"), "Cmd057_Help", "Cmd103_OnTheWeb", "Cmd058_About");
 
             TheMainMenu.Items.Add(MenuFile);
+            TheMainMenu.Items.Add(menuEdit);
+            TheMainMenu.Items.Add(menuView);
+            TheMainMenu.Items.Add(menuDiagram);
+            TheMainMenu.Items.Add(menuAnalyze);
+            TheMainMenu.Items.Add(menuTools);
             TheMainMenu.Items.Add(MenuExportTo);
             TheMainMenu.Items.Add(MenuVersionHistory);
             TheMainMenu.Items.Add(MenuPlugins);
+            TheMainMenu.Items.Add(menuHelp);
 
             // status bar
             StatusBar1 = new StatusBar();
