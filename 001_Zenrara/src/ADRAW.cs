@@ -142,13 +142,14 @@ namespace Zenrara
         }
 
         /// <summary>
-        /// The states of zbutton[].State, which callers also compare with 1 (pressed).
+        /// The states of zbutton[].State. Callers also test State against 1: a state other than
+        /// 1 (Out) means that the command is pressed.
         /// </summary>
         public static class Buttonstate
         {
-            public const int Out = 0;
-            public const int In = 1;
-            public const int On = 2;
+            public const int Out = 1;
+            public const int In = 2;
+            public const int On = 3;
         }
 
         public struct Buttontype
@@ -310,6 +311,8 @@ namespace Zenrara
         public static string SOldDateTime2 = "";
         public static string SOldDateTime3 = "";
         public static string previous_filename = "";
+        /// <summary>The template that the diagram was last made from (the object defaults dialog offers it first).</summary>
+        public static string gMostRecentTemplate = "";
         public static string original_curdir = "";
         public static string original_UserFunctionEditorUseThisFilePath = "";
         public static string project_name = "";
@@ -404,7 +407,7 @@ namespace Zenrara
         public static Formclass_frmPathConflict frmPathConflict;
         public static Formclass_mpick mpick;
         public static Formclass_stringin stringin;
-        public static FrmWriteProgram theFormWriteProgram;
+        public static NSWriteBasic.FrmWriteProgram theFormWriteProgram;
         public static ClassLibrary1.Formclass_frmHelpMonitor frmHelpMonitor;
         public static Formclass_DfForm DfForm;
         public static Formclass_Tutor Tutor;
