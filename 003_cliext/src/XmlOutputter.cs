@@ -40,6 +40,21 @@ public class XmlOutputter
 		if (!suppressing) packager.Save();
 	}
 
+	/// <summary>The model file's date stamps, kept on the top node so that a reader can tell whether the output is current.</summary>
+	public void Xml_SetDateTimes(string dateTime1, string dateTime2, string dateTime3)
+	{
+		XmlElement top = Xml_GetRootNode();
+		top.SetAttribute("datetime1", dateTime1);
+		top.SetAttribute("datetime2", dateTime2);
+		top.SetAttribute("datetime3", dateTime3);
+	}
+
+	/// <summary>A variable's long label, for the current group's label list.</summary>
+	public void Xml_VariableNameAndLabel(string name, string label)
+	{
+		packager.VariableNameAndLabel(name, label);
+	}
+
 	public XmlElement Xml_GetRootNode()
 	{
 		return packager.RootNode();

@@ -188,6 +188,7 @@ namespace SyleLia
             try
             {
                 if (ce.SpecificationDone) Check(ce.CovPart4());
+                if (!string.IsNullOrEmpty(ce.stringDateTime1)) ce.XmlOutput.Xml_SetDateTimes(ce.stringDateTime1, ce.stringDateTime2, ce.stringDateTime3);
                 ce.XmlOutput.Save();
             }
             catch (Exception)
@@ -425,6 +426,12 @@ namespace SyleLia
                 if (g.Cases != null && g.Cases.Any(r => r.Any(double.IsNaN))) return true;
             }
             return false;
+        }
+
+        /// <summary>The long label of a variable of the current group, written with its name into the output.</summary>
+        public void AppendToLabelDictionary(string name, string label)
+        {
+            ce.XmlOutput.Xml_VariableNameAndLabel(name, label);
         }
 
         public void GroupName(string name)
