@@ -137,7 +137,9 @@ internal partial class Module1
 		ce.CurrentTheta = thetaHat;
 		StoreImpliedMoments(ce, null);
 		ce.gBootstrapActualNreps = samples.Count;
-		xo.GlobalNote(ClassLibrary1.Su.Macro2(ClassLibrary1.Rr.NoTranslate("Bootstrap samples used: %1; samples the model could not be fitted to: %2."), samples.Count.ToString(), failed.ToString()));
+		// The model's own bootstrap section (its summary) tells the output viewer that there are bootstrap results.
+		XmlElement summary = ChildSection(ChildSection(xo.Xml_CurrentSubmodelNode(), "bootstrap", "Bootstrap", ce), "bootstrapsummary", "Summary of Bootstrap Iterations", ce);
+		xo.packager.AddTabIndex(xo.packager.AddLine(summary, ClassLibrary1.Su.Macro2(ClassLibrary1.Rr.NoTranslate("Bootstrap samples used: %1; samples the model could not be fitted to: %2."), samples.Count.ToString(), failed.ToString()), 0));
 		if (samples.Count < 2) return;
 		for (group_record g = ce.first_group; g != null; g = g.next)
 		{
@@ -161,7 +163,10 @@ internal partial class Module1
 		}
 	}
 
-	/// <summary>Standard errors, and the percentile and bias-corrected intervals asked for, of one group.</summary>
+	/// <summary>
+	/// Standard errors, and the percentile and bias-corrected intervals asked for, of one group; their
+	/// tables sit in a "scalars" section, where the output viewer looks for the bootstrap of each table.
+	/// </summary>
 	private unsafe static void BootstrapOutput(group_record g, double[] e, double[][] s, List<Tuple<string, ZenraraVariable, ZenraraVariable, int>> names, CEngine ce)
 	{
 		XmlOutputter xo = ce.XmlOutput;
@@ -176,18 +181,18 @@ internal partial class Module1
 		thing_to_bootstrap tt = new thing_to_bootstrap { estimates = pe, samples = ps, count = count };
 		XmlElement boot = ChildSection(xo.Xml_CurrentSubmodelGroupNode(), "bootstrap", "Bootstrap", ce);
 		List<ZenraraVariable> vv = names.Select(t => t.Item2).Concat(names.Select(t => t.Item3 ?? t.Item2)).ToList();
-		Tables(ChildSection(boot, "bootstrapstandarderrors", "Bootstrap standard errors", ce), true, names, vv, &tt, nrep, ce);
+		Tables(ChildSection(ChildSection(boot, "bootstrapstandarderrors", "Bootstrap standard errors", ce), "scalars", "Scalars", ce), true, names, vv, &tt, nrep, ce);
 		XmlElement conf = ChildSection(boot, "bootstrapconfidence", "Bootstrap Confidence", ce);
 		if (ce.GotFlags[82] != 0)
 		{
 			tt.confidence = ce.fgot[82];
-			Tables(ChildSection(conf, "percentile", ClassLibrary1.Su.Macro(ClassLibrary1.Rr.NoTranslate("Percentile method (%1 percent)"), ce.fgot[82].ToString()), ce), false, names, vv, &tt, nrep, ce);
+			Tables(ChildSection(ChildSection(conf, "percentile", ClassLibrary1.Su.Macro(ClassLibrary1.Rr.NoTranslate("Percentile method (%1 percent)"), ce.fgot[82].ToString()), ce), "scalars", "Scalars", ce), false, names, vv, &tt, nrep, ce);
 		}
 		if (ce.GotFlags[83] != 0)
 		{
 			tt.biasCorrected = 1;
 			tt.confidence = ce.fgot[83];
-			Tables(ChildSection(conf, "biascorrected", ClassLibrary1.Su.Macro(ClassLibrary1.Rr.NoTranslate("Bias-corrected percentile method (%1 percent)"), ce.fgot[83].ToString()), ce), false, names, vv, &tt, nrep, ce);
+			Tables(ChildSection(ChildSection(conf, "biascorrected", ClassLibrary1.Su.Macro(ClassLibrary1.Rr.NoTranslate("Bias-corrected percentile method (%1 percent)"), ce.fgot[83].ToString()), ce), "scalars", "Scalars", ce), false, names, vv, &tt, nrep, ce);
 		}
 		free(pe);
 		free(ps);

@@ -1,4 +1,4 @@
-Imports System.IO
+﻿Imports System.IO
 Imports System.Windows.Forms
 Imports CyveTia
 Imports Xunit
@@ -29,12 +29,18 @@ Public Class FrmScriptTests
     End Function
 
     <Fact>
-    Public Sub ProgramRunsAndItsDebugOutputShows()
-        Dim form = OpenEditor(TempFile(".vb", "Imports System.Diagnostics" & vbCrLf & "Module MainModule" & vbCrLf &
-            "    Public Sub Main()" & vbCrLf & "        Debug.WriteLine(""estimate = "" & (6 * 7))" & vbCrLf &
-            "    End Sub" & vbCrLf & "End Module" & vbCrLf))
+    Public Sub ProgramCallingTheEngineRunsAndItsDebugOutputShows()
+        ' y on x by least squares: slope 2.625 / 1.25; the regression is saturated (df 0).
+        Dim data = TempFile(".csv", "x,y" & vbCrLf & "1,2" & vbCrLf & "2,4" & vbCrLf & "3,7" & vbCrLf & "4,8" & vbCrLf)
+        Dim form = OpenEditor(TempFile(".vb", "Imports System.Diagnostics" & vbCrLf & "Imports SyleLia" & vbCrLf & "Module MainModule" & vbCrLf &
+            "    Public Sub Main()" & vbCrLf & "        Dim sem As New ZenraraEngine" & vbCrLf &
+            "        sem.Initialize(""" & Path.ChangeExtension(data, ".amw") & """)" & vbCrLf &
+            "        sem.BeginGroup(""" & data & """)" & vbCrLf & "        sem.AStructure(""y = x + (1) e"")" & vbCrLf &
+            "        sem.FitModel(1)" & vbCrLf &
+            "        Debug.WriteLine(""b = "" & sem.GetEstimate(ZenraraEngine.TMatrixID.PathsMeansIntercepts, ""y"", ""x"").ToString(""F3"") & "", df = "" & sem.ce.DegreesOfFreedom())" & vbCrLf &
+            "        sem.Dispose()" & vbCrLf & "    End Sub" & vbCrLf & "End Module" & vbCrLf))
         form.DoCompileRun(True, FrmScript.WhichPartOfEditorTextToRun.EntireEditorcontents)
-        Assert.Contains("estimate = 42", Child(Of TextBox)(form, "TextBoxDebugOutput").Text)
+        Assert.Contains("b = 2.100, df = 0", Child(Of TextBox)(form, "TextBoxDebugOutput").Text)
         form.Close()
     End Sub
 

@@ -241,7 +241,11 @@ public class EngineTests
 		ce.XmlOutput.Save();
 		Assert.Equal(2 + 30, calls);
 		var doc = System.Xml.Linq.XDocument.Load(Path.Combine(Path.GetTempPath(), "EngineTests_estimand.ZenraraOutput"));
-		var se = doc.Descendants("div").First(d => (string)d.Attribute("ntype") == "bootstrapstandarderrors").Descendants("tr")
+		// Where the output viewer looks: the model's bootstrap summary, and each table in the group's bootstrap "scalars".
+		Func<System.Xml.Linq.XElement, string, System.Xml.Linq.XElement> child = (e, ntype) => e.Elements("div").First(d => (string)d.Attribute("ntype") == ntype);
+		var model = doc.Descendants("div").First(d => (string)d.Attribute("ntype") == "model");
+		child(child(model, "bootstrap"), "bootstrapsummary");
+		var se = child(child(child(child(model, "group"), "bootstrap"), "bootstrapstandarderrors"), "scalars").Descendants("tr")
 			.Select(r => r.Elements().Select(c => (string)c).ToArray()).Where(c => c.Length > 3 && c[1] != "SE").ToList();
 		double b = double.Parse(se.First(c => c[2] == "x")[3]), twice = double.Parse(se.First(c => c[0] == "twice b")[3]);
 		Assert.Equal(2.0 * b, twice, 2);
