@@ -230,6 +230,30 @@ internal partial class Module1
 		return true;
 	}
 
+	/// <summary>
+	/// The observed information at x (ObservedInfo): second derivatives of the objective, from central
+	/// differences of its gradient, in place of the expected information.
+	/// </summary>
+	internal static double[,] ObservedInformation(CFitSpec spec, double[] x, CEngine ce)
+	{
+		int n = x.Length;
+		double[,] H = new double[n, n];
+		double[] gp = new double[n], gm = new double[n], y = (double[])x.Clone();
+		double f;
+		for (int j = 0; j < n; j++) {
+			double h = 1e-5 * Math.Max(1.0, Math.Abs(x[j]));
+			y[j] = x[j] + h;
+			EvaluateFit(spec, y, ce, out f, gp, null);
+			y[j] = x[j] - h;
+			EvaluateFit(spec, y, ce, out f, gm, null);
+			y[j] = x[j];
+			for (int i = 0; i < n; i++) H[i, j] = (gp[i] - gm[i]) / (2.0 * h);
+		}
+		for (int i = 0; i < n; i++)
+			for (int j = 0; j < i; j++) H[i, j] = H[j, i] = 0.5 * (H[i, j] + H[j, i]);
+		return H;
+	}
+
 	internal static Vector<double> Vech(Matrix<double> m)
 	{
 		int q = m.RowCount;
@@ -340,7 +364,11 @@ internal partial class Module1
 				for (int i = 0; i < n; i++) za[i] = x[i] + step[i];
 				int fonly = 0;
 				cyv(scale, n, za, &fn, null, &fonly, passValue, ce);
-				if (fonly == 0 && IsFitNotWorse(fn, fx) != 0) {
+				// A step must win a tenth of the decrease it promises: where the information matrix is
+				// well below the curvature (a misfitting model), a full scoring step overshoots to a point
+				// hardly better, and the iteration would swing between two such points.
+				double promised = -gv.DotProduct(step);
+				if (fonly == 0 && IsFitNotWorse(fn, fx) != 0 && (fx - fn >= 0.1 * promised || promised <= 1e-14 * (1.0 + Math.Abs(fx)))) {
 					accepted = true;
 					break;
 				}

@@ -75,6 +75,7 @@ internal partial class Module1
 		}
 		else if (IsWeightedOrMlEstimation(ce) != 0)
 		{
+			if (ce.gotflags_ObservedInfo) H = ObservedInformation(ce.CurrentFitSpec, ce.CurrentTheta, ce);
 			Matrix<double> cov = Mb.DenseOfArray(H).Inverse() / EffectiveN(ce);
 			ce.ThetaCovariance = cov.ToArray();
 		}

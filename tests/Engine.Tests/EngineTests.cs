@@ -189,6 +189,28 @@ public class EngineTests
 	}
 
 	[Fact]
+	public void MisfittingModelIsFittedAndObservedInfoGivesStandardErrorsFromTheSecondDerivatives()
+	{
+		// Var(x) fixed at 1 while the sample's is 2: the model misfits (its curvature in b is twice the
+		// information), b = 1/2, and the sampling variance of b is 1/80 from the observed information,
+		// 1/40 from the expected one.
+		foreach (bool observed in new[] { false, true })
+		{
+			CEngine ce = NewEngine("observedinfo");
+			ce.zz_ObservedInfo(observed ? 1 : 0);
+			ce.NextgroupCommand();
+			ce.zz_InputUnbiasedMoments(0);
+			ce.PutSampleMomentsW(new[] { "x", "y" }, new[] { 2.0, 1.0, 3.0 }, null, 100);
+			ce.SpecifyElement(2, "x", "x", "", 1.0, 1);
+			ce.SpecifyElement(1, "y", "x", "", 0, 0);
+			ce.SpecifyElement(1, "y", "e", "", 1, 1);
+			Assert.Equal(0, Fit(ce));
+			Assert.Equal(0.5, Archived(ce, 0, "y", "x"), 6);
+			Assert.Equal(Math.Sqrt(observed ? 1 / 80.0 : 1 / 40.0), ce.ParameterStandardErrorW(1), 5);
+		}
+	}
+
+	[Fact]
 	public void BootstrapWithAFixedSeedIsRepeatable()
 	{
 		double[] se = new double[2];
