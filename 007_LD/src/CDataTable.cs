@@ -143,6 +143,42 @@ namespace LD
             return t;
         }
 
+        /// <summary>
+        /// A data frame of an R file, read by R: an .rds file's object, or the object of an .RData
+        /// file that the table names (its first object when none is named).
+        /// </summary>
+        internal static CDataTable ReadR(string path, string tableName)
+        {
+            RDotNet.REngine re = RReader.GetREngine(false, path);
+            if (re == null)
+            {
+                throw new Exception(RReader.GetErrorMessageRNotFound(path));
+            }
+            string file = "'" + path.Replace("\\", "/").Replace("'", "\\'") + "'";
+            string name = "'" + Su.RemoveAnyTrailingDollars(tableName ?? "").Replace("'", "\\'") + "'";
+            RDotNet.SymbolicExpression x = string.Equals(Path.GetExtension(path), ".rds", StringComparison.OrdinalIgnoreCase)
+                ? re.Evaluate("readRDS(" + file + ")")
+                : re.Evaluate("local({ n <- load(" + file + "); get(if (nchar(" + name + ") > 0) " + name + " else n[1]) })");
+            if (!x.IsDataFrame())
+            {
+                throw new Exception(Su.Macro(Rr.NoTranslate("%1 does not contain a data frame."), path));
+            }
+            RDotNet.DataFrame df = x.AsDataFrame();
+            CDataTable t = new CDataTable { Names = df.ColumnNames, TableName = tableName ?? "" };
+            for (int i = 0; i < df.RowCount; i++)
+            {
+                string[] fields = new string[df.ColumnCount];
+                for (int j = 0; j < fields.Length; j++)
+                {
+                    object v = df[i, j];
+                    fields[j] = v is double d ? (double.IsNaN(d) ? "" : d.ToString("R", CultureInfo.InvariantCulture)) : Convert.ToString(v, CultureInfo.InvariantCulture);
+                }
+                t.AddRow(fields);
+            }
+            t.Finish(path);
+            return t;
+        }
+
         private void AddRow(string[] fields)
         {
             if (fields.Length < Names.Length)

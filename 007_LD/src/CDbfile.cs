@@ -379,7 +379,8 @@ namespace LD
                         g.Dbci.TableName = m_Table.TableName;
                         break;
                     case VariableDataBaseType.R:
-                        throw new Exception(GetErrorMessageCannotReadRFile(file));
+                        m_Table = CDataTable.ReadR(file, g.Dbci.TableName);
+                        break;
                     default:
                         throw new Exception(Rr.XrMacro("12025_The file, %1, could not be opened.", file));
                 }

@@ -76,6 +76,39 @@ public class DataFileTests
     }
 
     [Fact]
+    public void RDataFrameIsReadByRWhereRIsInstalled()
+    {
+        string rds = Path.Combine(Path.GetTempPath(), "ld-tests", "sample.rds");
+        File.Delete(rds);
+        RDotNet.REngine r = RDotNet.REngine.GetInstance();
+        if (r != null) r.Evaluate("saveRDS(read.csv('" + Sample() + "'), '" + rds + "')");
+        else File.WriteAllText(rds, "");
+        CDbfile db = new CDbfile(null, "test");
+        db.DbNeed(1);
+        db.X99_GetTableConnectInfoNoPrompt("Rds", rds, "", db.ag[1]);
+        string message = db.GetDataDimensions(db.ag[1], true, true);
+        if (r == null)
+        {
+            Assert.Contains("R must be installed", message);
+            return;
+        }
+        Assert.Equal("", message);
+        Assert.Equal(5, db.ag[1].DataFileNCases);
+        db.AdbOpenReopen(db.ag[1]);
+        double x = 0, sum = 0;
+        int missing = 0;
+        while (db.AdbReadCaseRecord() == 0)
+        {
+            db.AdbGetValueNumericByIndexM(2, ref x);
+            sum += x;
+            db.AdbGetValueNumericByIndexM(3, ref x);
+            if (CDbfile.IsMissingValue(x.ToString())) missing++;
+        }
+        Assert.Equal(15.5, sum);
+        Assert.Equal(1, missing);
+    }
+
+    [Fact]
     public void RecodeFileIsReplacedByAMomentsFileOfItsGroup()
     {
         CDataView view = new CDataView();
