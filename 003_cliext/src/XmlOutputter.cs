@@ -31,7 +31,10 @@ public class XmlOutputter
 	{
 		packager = new CXMLPackager3();
 		string now = DateTime.Now.ToString();
-		packager.OpenAppNode("", projectName, Path.GetFileName(projectName), projectName, "", now, now, now);
+		// The document is named by its own file (the packager drops the extension to save it), so
+		// its title is not the project name with an empty extension ("name.").
+		string file = projectName + ".ZenraraOutput";
+		packager.OpenAppNode("", file, Path.GetFileName(file), file, "", now, now, now);
 	}
 
 	/// <summary>Writes the document, unless output is suppressed.</summary>
