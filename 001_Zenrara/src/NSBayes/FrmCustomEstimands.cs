@@ -576,7 +576,7 @@ namespace Zenrara.NSBayes
         /// both grids and shows the form. Returns 0 on success and 1 when declaring or evaluating
         /// the estimands fails, after a message box has been shown.
         /// </summary>
-        public int CustomEstimandClick2(CyveTia.frmScript formScript, FrmProgress theFrmProgress, SyleLia.IEstimand scriptobject)
+        public int CustomEstimandClick2(CyveTia.FrmScript formScript, FrmProgress theFrmProgress, SyleLia.IEstimand scriptobject)
         {
             double En = 0, E1n = 0, E2n = 0, E3n = 0, E4n = 0, E5n = 0, E6n = 0, E7n = 0, E8n = 0;
             // k and l are the last filled row in each grid. Row 1 is the header, so both start at

@@ -767,8 +767,10 @@ namespace Zenrara.NSBayes
         {
             bool oldPause = ToolPauseSampling.Checked;
             Module1.SetCheckedState(ToolPauseSampling, true);
-            FrmProgress progress = new FrmProgress { Text = Rr.Xr("11762_Additional Estimands"), Owner = this };
+            FrmProgress progress = new FrmProgress { Text = Rr.Xr("11762_Additional Estimands") };
+            // The progress window is owned after the others are disabled, so its Cancel stays usable.
             Module1.EnableFormAndDescendants(this, false);
+            progress.Owner = this;
             progress.Show();
             try
             {
@@ -984,8 +986,10 @@ namespace Zenrara.NSBayes
         {
             bool oldPause = ToolPauseSampling.Checked;
             Module1.SetCheckedState(ToolPauseSampling, true);
-            FrmProgress progress = new FrmProgress { Text = Rr.Xr("12005_Fit Measures"), Owner = this };
+            FrmProgress progress = new FrmProgress { Text = Rr.Xr("12005_Fit Measures") };
+            // The progress window is owned after the others are disabled, so its Cancel stays usable.
             Module1.EnableFormAndDescendants(this, false);
+            progress.Owner = this;
             progress.Show();
             try
             {
@@ -1184,11 +1188,9 @@ namespace Zenrara.NSBayes
                 Module1.VariablePermuter[g].GetCovariancesAsVectorBase0(ref covariances);
                 int k = PImputerMC.CGibbsGroup.GetGibbsGroupB1(g).GetNVariables();
                 int n = PImputerMC.CGibbsGroup.GetGibbsGroupB1(g).GetSampleSize();
-                double[] mean = new double[k];
-                double[] covariance = new double[k * (k + 1) / 2];
-                Module1.ARand.SpecifyPopulation(covariances, means);
-                Module1.ARand.RandomMoments(covariance, mean, k, n);
-                Module1.VariablePermuter[g].PutVectorsOfSampleMoments_Base0(covariance, mean);
+                // RandomMoments replaces the population's moments by those of the simulated cases.
+                Module1.ARand.RandomMoments(covariances, means, k, n);
+                Module1.VariablePermuter[g].PutVectorsOfSampleMoments_Base0(covariances, means);
             }
         }
 
@@ -1209,11 +1211,8 @@ namespace Zenrara.NSBayes
                 {
                     means[i] = impliedMeans[0, i];
                 }
-                double[] mean = new double[k];
-                double[] covariance = new double[k * (k + 1) / 2];
-                Module1.ARand.SpecifyPopulation(covariances, means);
-                Module1.ARand.RandomMoments(covariance, mean, k, Module1.gSem.DataFileNCases(g));
-                Module1.gSem.PutSampleMomentsPacked(covariance, mean, g);
+                Module1.ARand.RandomMoments(covariances, means, k, Module1.gSem.DataFileNCases(g));
+                Module1.gSem.PutSampleMomentsPacked(covariances, means, g);
             }
         }
 

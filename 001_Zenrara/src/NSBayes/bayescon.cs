@@ -74,8 +74,7 @@ namespace Zenrara.NSBayes
                 var num = 0;
                 var num2 = 0.0;
                 var array = new double[Module1.gNParam + 1];
-                // One extra slot because EvaluateEx2a fills this array from index 1. The loop
-                // below copies element j+1 into accumulator slot j.
+                // EvaluateEx2a fills the packed covariances from index 0, as for CPoint.
                 var array2 = new double[checked(Convert.ToInt32(Module1.gNParam* (Module1.gNParam + 1)) / 2) + 1];
                 // Only array2, the packed covariance from this evaluation, is used. Parameter
                 // values are read back through ParameterValue, which is 1-based.
@@ -90,7 +89,7 @@ namespace Zenrara.NSBayes
                 var num4 = Module1.gNParam * (Module1.gNParam + 1) / 2 - 1;
                 for (var j = 0; j <= num4; j++)
                 {
-                    this.cumSigmaZero[j] += array2[j + 1];
+                    this.cumSigmaZero[j] += array2[j];
                 }
             }
         }
