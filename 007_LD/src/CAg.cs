@@ -79,7 +79,17 @@ namespace LD
                 return;
             }
             DbaseName = Path.GetFullPath(FileName);
-            DbaseType = CDbfile.DbaseTypeFromConnect(Connect);
+            // The file's extension decides where it has one that names a format (a .txt or .csv
+            // file is text whatever connect string the model file stored), otherwise Connect.
+            string connect = Connect;
+            try
+            {
+                connect = DbfileModuleCommon.ConstructConnect(Path.GetExtension(FileName).TrimStart('.'));
+            }
+            catch (Exception)
+            {
+            }
+            DbaseType = CDbfile.DbaseTypeFromConnect(connect);
             if (DbaseType == VariableDataBaseType.Text && string.IsNullOrEmpty(TableName))
             {
                 TableName = Path.GetFileNameWithoutExtension(FileName);
@@ -121,6 +131,10 @@ namespace LD
         public int GroupingValueIndex;
         public double GroupingValueNumeric;
         public string GroupingValueChar = "";
+
+        /// <summary>The main program's own per-group state: the number of diagram objects and the group's syntax text.</summary>
+        public int NObjects;
+        public string SyntaxText = "";
 
         /// <summary>Makes this group a copy of another one.</summary>
         public void OpEquals(CAg other)

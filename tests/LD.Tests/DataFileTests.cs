@@ -69,7 +69,7 @@ public class DataFileTests
         CDbfile db = new CDbfile(null, "test");
         db.DbNeed(1);
         db.ag[1].Dbci.Connect = "SPSS";
-        db.ag[1].Dbci.FileName = Sample();
+        db.ag[1].Dbci.FileName = Write("sample.sav", "not read");
         db.ag[1].Dbci.FillIn("");
         Assert.Contains("could not be opened", db.GetDataDimensions(db.ag[1], true, true));
         Assert.Equal(CDbfile.MessageNoDataFile, db.GetDataDimensions(new CAg(), true, true));
@@ -99,8 +99,11 @@ public class DataFileTests
 
         CDbfile db = new CDbfile(null, "test");
         db.DbNeed(1);
-        db.X99_GetTableConnectInfoNoPrompt(connect, file, "", db.ag[1]);
         CAg moments = db.ag[1];
+        moments.GroupingVariableName = "sex";
+        moments.GroupingValueIndex = 1;
+        moments.GroupingValueChar = "boy";
+        db.X99_GetTableConnectInfoNoPrompt(connect, file, "", moments);
         Assert.False(moments.FileHasRawData);
         Assert.Equal(2, moments.DataFileNCases);
         Assert.Equal("rowtype_", moments.ObservedVariablesB1[1].Name);
@@ -111,6 +114,7 @@ public class DataFileTests
         double[] first = new double[5];
         for (int r = 0; db.AdbReadCaseRecord() == 0; r++)
         {
+            Assert.True(db.CaseRecordIsInGroup(moments));
             db.AdbGetValuecharByIndex(1, ref rowtypes[r]);
             db.AdbGetValueNumericByIndexM(3, ref first[r]);
         }

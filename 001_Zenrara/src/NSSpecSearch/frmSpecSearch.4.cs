@@ -7,9 +7,8 @@ namespace Zenrara.NSSpecSearch
 	using ClassLibrary1;
 	using Infragistics.Win.UltraWinToolbars;
 	using Microsoft.VisualBasic;
-	using MiscTypeLib;
 
-	public partial class frmSpecSearch : Form, Rr.IZenraraForm
+	public partial class FrmSpecSearch : Form, Rr.IZenraraForm
 	{
 		/// <summary>
 		/// Returns true, after showing one message, for the first visible optional path or
@@ -118,8 +117,8 @@ namespace Zenrara.NSSpecSearch
 				FrmProgress.DefInstance.cmdCancel.Enabled = true;
 				FrmProgress.DefInstance.lblInfo.Text = "";
 				FrmProgress.DefInstance.Show(this);
-				TopMost = SpecSearchModule.TopMostState == CheckState.Checked;
-				MainModule.UpdateWindow(FrmProgress.DefInstance);
+				TopMost = CConfigSpecSearch.ConfigSpecSearch.KeepOnTop;
+				FrmProgress.DefInstance.Update();
 			}
 			else
 			{
@@ -146,7 +145,7 @@ namespace Zenrara.NSSpecSearch
 		public bool CountTheOptionalArrows()
 		{
 			bool result = false;
-			SpecSearchModule.NOptionalResponses = 0;
+			ModSpecSearch.NOptional = 0;
 			IEnumerator enumerator = Pd.PDElements.GetEnumerator();
 			try
 			{
@@ -155,7 +154,7 @@ namespace Zenrara.NSSpecSearch
 					PDElement pDElement = (PDElement)enumerator.Current;
 					if ((pDElement.IsPath() || pDElement.IsCovariance()) && string.Equals(pDElement.PropertyGet(StringTable.Get(118462), ""), StringTable.Get(90542), StringComparison.OrdinalIgnoreCase))
 					{
-						SpecSearchModule.NOptionalResponses = checked(SpecSearchModule.NOptionalResponses + 1);
+						ModSpecSearch.NOptional = checked(ModSpecSearch.NOptional + 1);
 					}
 				}
 			}
@@ -166,9 +165,9 @@ namespace Zenrara.NSSpecSearch
 					disposable.Dispose();
 				}
 			}
-			MainModule.DeleteEstimationConvergenceCriteria();
-			frmOptions.DefInstance.ShowProjectedNModels();
-			if (SpecSearchModule.InputType == 2 && SpecSearchModule.NOptionalResponses > 30)
+			BranchBound.GetNGraphicsModels();
+			FrmOptions.DefInstance.ShowProjectedNModels();
+			if (ModSpecSearch.Default_Algorithm == ModSpecSearch.ALG_ALLSUBSETS && ModSpecSearch.NOptional > 30)
 			{
 				result = true;
 			}
@@ -177,8 +176,8 @@ namespace Zenrara.NSSpecSearch
 				CheckBox checkBox = Pd.GetCheckBox(StringTable.Get(117974), StringTable.Get(6595));
 				CheckState checkState = checkBox.CheckState;
 				bool flag = checkState == CheckState.Checked;
-				frmOptions.DefInstance.chkNull3.Enabled = flag;
-				frmOptions.DefInstance.chkNull4.Enabled = flag;
+				FrmOptions.DefInstance.chkNull3.Enabled = flag;
+				FrmOptions.DefInstance.chkNull4.Enabled = flag;
 			}
 			return result;
 		}
@@ -242,7 +241,7 @@ namespace Zenrara.NSSpecSearch
 		public bool ApplyAnalysisProperties0(ZenraraEngine Sem)
 		{
 			bool result;
-			if (pd.ApplyAnalysisProperties(Sem) != 0)
+			if (Pd.ApplyAnalysisProperties(Sem) != 0)
 			{
 				Interaction.MsgBox(Rr.Xr(StringTable.Get(126355)), MsgBoxStyle.SystemModal, null);
 				result = true;
@@ -280,9 +279,9 @@ namespace Zenrara.NSSpecSearch
 				// than the count; index 0 stays unused. If NOptionalResponses is stale or zero
 				// while optional arrows exist, the store below fails and the outer catch reports
 				// it.
-				if (SpecSearchModule.NOptionalResponses > 0)
+				if (ModSpecSearch.NOptional > 0)
 				{
-					c5e590c0405a5204340fb5dd2920e9447 = new string[checked(SpecSearchModule.NOptionalResponses + 1)];
+					c5e590c0405a5204340fb5dd2920e9447 = new string[checked(ModSpecSearch.NOptional + 1)];
 				}
 				num = 0;
 				IEnumerator enumerator = Pd.PDElements.GetEnumerator();
@@ -302,7 +301,7 @@ namespace Zenrara.NSSpecSearch
 							// parameter name, so each optional arrow enters the model as a
 							// distinct free parameter.
 							c5e590c0405a5204340fb5dd2920e9447[num] = pDElement.Value1;
-							pDElement.Value1 = SpecSearchModule.OptionalParameterName(num);
+							pDElement.Value1 = ModSpecSearch.PseudoValue1(num);
 						}
 					}
 				}
@@ -313,35 +312,35 @@ namespace Zenrara.NSSpecSearch
 						disposable.Dispose();
 					}
 				}
-				MainModule.Sem = new ZenraraEngine();
-				MainModule.Sem.Initialize(StringTable.Get(88107));
-				MainModule.Sem.NewMethod(StringTable.Get(89650));
-				MainModule.Sem.EnableDisplay(Enable: false);
-				MainModule.Sem.GenerateDefaultCovariances(Generate: false);
-				bool num3 = ApplyAnalysisProperties(MainModule.Sem);
+				BranchBound.gSem = new ZenraraEngine();
+				BranchBound.gSem.Initialize(StringTable.Get(88107));
+				BranchBound.gSem.NewMethod(StringTable.Get(89650));
+				BranchBound.gSem.EnableDisplay(Enable: false);
+				BranchBound.gSem.GenerateDefaultCovariances(Generate: false);
+				bool num3 = ApplyAnalysisProperties(BranchBound.gSem);
 				if (num3)
 				{
 					return true;
 				}
 				if (Pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(6926)).Checked)
 				{
-					SpecSearchModule.HasChiSquare = true;
+					ModSpecSearch.gPValueAvailable = true;
 				}
 				else if (Pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(7025)).Checked)
 				{
-					SpecSearchModule.HasChiSquare = true;
+					ModSpecSearch.gPValueAvailable = true;
 				}
 				else if (Pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(7140)).Checked)
 				{
-					SpecSearchModule.HasChiSquare = false;
+					ModSpecSearch.gPValueAvailable = false;
 				}
 				else if (Pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(7253)).Checked)
 				{
-					SpecSearchModule.HasChiSquare = false;
+					ModSpecSearch.gPValueAvailable = false;
 				}
 				else if (Pd.GetRadioButton(StringTable.Get(117974), StringTable.Get(7366)).Checked)
 				{
-					SpecSearchModule.HasChiSquare = true;
+					ModSpecSearch.gPValueAvailable = true;
 				}
 			}
 			catch (Exception ex2)
@@ -351,7 +350,7 @@ namespace Zenrara.NSSpecSearch
 			}
 			try
 			{
-				pd.SpecifyModel(MainModule.Sem);
+				Pd.SpecifyModel(BranchBound.gSem);
 			}
 			catch
 			{
@@ -389,29 +388,29 @@ namespace Zenrara.NSSpecSearch
 				// separator, and then a closing piece; it stays empty when there are no optional
 				// arrows.
 				string text = "";
-				if (SpecSearchModule.NOptionalResponses > 0)
+				if (ModSpecSearch.NOptional > 0)
 				{
 					num = 1;
-					while (num <= SpecSearchModule.NOptionalResponses)
+					while (num <= ModSpecSearch.NOptional)
 					{
-						text = text + SpecSearchModule.OptionalParameterName(num) + StringTable.Get(1174);
+						text = text + ModSpecSearch.PseudoValue1(num) + StringTable.Get(1174);
 						num = checked(num + 1);
 					}
 					text += StringTable.Get(1967);
 				}
 				num = 1;
-				// Groups are indexed from 1 to NGroups, and each group's model text gets the
-				// parameter fragment through SwapForModel.
-				while (num <= MainModule.NGroups)
+				// Models are indexed from 1 to gNGraphicsModels, and each model's constraints get
+				// the parameter fragment through PooledConstraints.
+				while (num <= BranchBound.gNGraphicsModels)
 				{
-					MainModule.Sem.Model(MainModule.Groups[num].Name, new string[1] { MainModule.Groups[num].SwapForModel(text) });
+					BranchBound.gSem.Model(BranchBound.gGraphicsModels[num].Name, new string[1] { BranchBound.gGraphicsModels[num].PooledConstraints(text) });
 					num = checked(num + 1);
 				}
 				// The model is tested with the iteration count set to 0, and only after that is
 				// the user's limit restored for the search itself.
-				MainModule.Sem.Iterations(0);
-				TestModel(MainModule.Sem);
-				MainModule.Sem.Iterations(num2);
+				BranchBound.gSem.Iterations(0);
+				MultiSampleForStandardizedStructureCoefs(BranchBound.gSem);
+				BranchBound.gSem.Iterations(num2);
 				result = false;
 			}
 			catch (Exception ex)
