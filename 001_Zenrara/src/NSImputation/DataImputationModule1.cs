@@ -60,6 +60,8 @@ namespace Zenrara.NSImputation
                     }
                 }
                 bayes.RestoreInitialOptions();
+                // The window closes also when nothing was sampled.
+                Module1.gMainForm.gOkToClose = true;
                 bayes.UnInit(true);
                 return failure;
             }
