@@ -604,9 +604,28 @@ namespace Zenrara
                 return;
             }
             var bayes = new NSBayes.CZenraraBayes();
-            bayes.Init(xml);
-            bayes.RunSampler0(0, false, false);
-            bayes.UnInit(true);
+            try
+            {
+                // Init gives the reason it cannot start in its exception (none when the user cancels).
+                bayes.Init(xml);
+                if (NSBayes.Module1.gMainForm != null)
+                {
+                    bayes.RunSampler0(0, false, false);
+                }
+                bayes.UnInit(true);
+            }
+            catch (Exception ex)
+            {
+                if (ex.Message != "")
+                {
+                    Su.WinformsErrorMessageBox(ex.Message);
+                }
+            }
+            finally
+            {
+                // The Bayes window disables the main window while it is open.
+                ADRAW.mf_wpf.IsEnabled = true;
+            }
         }
 
         /// <summary>A folder from the folder dialog, "" when cancelled.</summary>
