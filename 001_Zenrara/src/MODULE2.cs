@@ -585,13 +585,23 @@ namespace Zenrara
             {
                 return;
             }
+            // What opens afterwards is the choice on the Stan page of Interface properties.
             if (ADRAW.global_stanopenfileexplorer)
             {
                 Process.Start(folder);
             }
+            if (ADRAW.global_stanopencommandprompt)
+            {
+                Process.Start(new ProcessStartInfo("cmd.exe") { WorkingDirectory = folder });
+            }
+            if (ADRAW.global_stanopencmdstan)
+            {
+                // CmdStan builds a model from its own folder (make <folder>/<name>).
+                Process.Start(new ProcessStartInfo("cmd.exe") { WorkingDirectory = CConfig.ConfigZenrara.CmdStanLocation });
+            }
             if (ADRAW.global_stanopenrstudio)
             {
-                Process.Start(Path.Combine(folder, name + ".R"));
+                Process.Start(Path.Combine(CConfig.ConfigZenrara.RStudioLocation, "rstudio.exe"), "\"" + Path.Combine(folder, name + ".R") + "\"");
             }
         }
 
