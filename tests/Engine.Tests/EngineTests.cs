@@ -189,6 +189,28 @@ public class EngineTests
 	}
 
 	[Fact]
+	public void MisfittingModelIsFittedAndObservedInfoGivesStandardErrorsFromTheSecondDerivatives()
+	{
+		// Var(x) fixed at 1 while the sample's is 2: the model misfits (its curvature in b is twice the
+		// information), b = 1/2, and the sampling variance of b is 1/80 from the observed information,
+		// 1/40 from the expected one.
+		foreach (bool observed in new[] { false, true })
+		{
+			CEngine ce = NewEngine("observedinfo");
+			ce.zz_ObservedInfo(observed ? 1 : 0);
+			ce.NextgroupCommand();
+			ce.zz_InputUnbiasedMoments(0);
+			ce.PutSampleMomentsW(new[] { "x", "y" }, new[] { 2.0, 1.0, 3.0 }, null, 100);
+			ce.SpecifyElement(2, "x", "x", "", 1.0, 1);
+			ce.SpecifyElement(1, "y", "x", "", 0, 0);
+			ce.SpecifyElement(1, "y", "e", "", 1, 1);
+			Assert.Equal(0, Fit(ce));
+			Assert.Equal(0.5, Archived(ce, 0, "y", "x"), 6);
+			Assert.Equal(Math.Sqrt(observed ? 1 / 80.0 : 1 / 40.0), ce.ParameterStandardErrorW(1), 5);
+		}
+	}
+
+	[Fact]
 	public void BootstrapWithAFixedSeedIsRepeatable()
 	{
 		double[] se = new double[2];
@@ -241,7 +263,11 @@ public class EngineTests
 		ce.XmlOutput.Save();
 		Assert.Equal(2 + 30, calls);
 		var doc = System.Xml.Linq.XDocument.Load(Path.Combine(Path.GetTempPath(), "EngineTests_estimand.ZenraraOutput"));
-		var se = doc.Descendants("div").First(d => (string)d.Attribute("ntype") == "bootstrapstandarderrors").Descendants("tr")
+		// Where the output viewer looks: the model's bootstrap summary, and each table in the group's bootstrap "scalars".
+		Func<System.Xml.Linq.XElement, string, System.Xml.Linq.XElement> child = (e, ntype) => e.Elements("div").First(d => (string)d.Attribute("ntype") == ntype);
+		var model = doc.Descendants("div").First(d => (string)d.Attribute("ntype") == "model");
+		child(child(model, "bootstrap"), "bootstrapsummary");
+		var se = child(child(child(child(model, "group"), "bootstrap"), "bootstrapstandarderrors"), "scalars").Descendants("tr")
 			.Select(r => r.Elements().Select(c => (string)c).ToArray()).Where(c => c.Length > 3 && c[1] != "SE").ToList();
 		double b = double.Parse(se.First(c => c[2] == "x")[3]), twice = double.Parse(se.First(c => c[0] == "twice b")[3]);
 		Assert.Equal(2.0 * b, twice, 2);
