@@ -585,13 +585,23 @@ namespace Zenrara
             {
                 return;
             }
+            // What opens afterwards is the choice on the Stan page of Interface properties.
             if (ADRAW.global_stanopenfileexplorer)
             {
                 Process.Start(folder);
             }
+            if (ADRAW.global_stanopencommandprompt)
+            {
+                Process.Start(new ProcessStartInfo("cmd.exe") { WorkingDirectory = folder });
+            }
+            if (ADRAW.global_stanopencmdstan)
+            {
+                // CmdStan builds a model from its own folder (make <folder>/<name>).
+                Process.Start(new ProcessStartInfo("cmd.exe") { WorkingDirectory = CConfig.ConfigZenrara.CmdStanLocation });
+            }
             if (ADRAW.global_stanopenrstudio)
             {
-                Process.Start(Path.Combine(folder, name + ".R"));
+                Process.Start(Path.Combine(CConfig.ConfigZenrara.RStudioLocation, "rstudio.exe"), "\"" + Path.Combine(folder, name + ".R") + "\"");
             }
         }
 
@@ -604,9 +614,28 @@ namespace Zenrara
                 return;
             }
             var bayes = new NSBayes.CZenraraBayes();
-            bayes.Init(xml);
-            bayes.RunSampler0(0, false, false);
-            bayes.UnInit(true);
+            try
+            {
+                // Init gives the reason it cannot start in its exception (none when the user cancels).
+                bayes.Init(xml);
+                if (NSBayes.Module1.gMainForm != null)
+                {
+                    bayes.RunSampler0(0, false, false);
+                }
+                bayes.UnInit(true);
+            }
+            catch (Exception ex)
+            {
+                if (ex.Message != "")
+                {
+                    Su.WinformsErrorMessageBox(ex.Message);
+                }
+            }
+            finally
+            {
+                // The Bayes window disables the main window while it is open.
+                ADRAW.mf_wpf.IsEnabled = true;
+            }
         }
 
         /// <summary>A folder from the folder dialog, "" when cancelled.</summary>
