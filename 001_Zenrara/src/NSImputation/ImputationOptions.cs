@@ -1,6 +1,3 @@
-// The tests of the imputation and simulation data writers reach these internal classes.
-[assembly: System.Runtime.CompilerServices.InternalsVisibleTo("BayesTools.Tests")]
-
 namespace AF
 {
     /// <summary>The options of the data imputation program.</summary>
