@@ -255,6 +255,9 @@ namespace SyleLia
         public void Covest(bool Option1 = true) { Check(Engine.zz_Covest(Option1 ? 1 : 0)); }
         public void Corest(bool Option1 = true) { Check(Engine.zz_Corest(Option1 ? 1 : 0)); }
         public void Crdiff(bool Option1 = true) { Check(Engine.zz_Crdiff(Option1 ? 1 : 0)); }
+        // D-separation tests come from the path diagram: the main program writes them into the output after the fit
+        // (MODULE2); a program of its own has no diagram, so the option is accepted there and changes nothing.
+        public void DSeparation(bool Option1 = true) { }
         public void NormalityCheck(bool Option1 = true) { Check(Engine.zz_Normalitycheck(Option1 ? 1 : 0)); }
         public void ObservedInfo(bool Option1 = true) { Check(Engine.zz_ObservedInfo(Option1 ? 1 : 0)); }
         public void Mods(double threshold) { Check(Engine.zz_Mods(threshold)); }
