@@ -17,21 +17,21 @@ namespace ZenvoNix
         public void SpecifyPopulation(double[] covariances, double[] mean)
         {
             int n = mean.Length;
-            Sqrt(covariances, n);
-            populationMean = (double[])mean.Clone();
-        }
-
-        /// <summary>Draws of RandomVector have covariances (mean 0 unless specified); see SqrDeterminant.</summary>
-        public void Sqrt(double[] covariances, int n)
-        {
             populationSqrt = new double[n * (n + 1) / 2];
             Array.Copy(covariances, populationSqrt, populationSqrt.Length);
             int rank = 0;
             InstantSqrt(n, populationSqrt, ref rank, ref sqrtDeterminant);
-            if (populationMean.Length != n) populationMean = new double[n];
+            populationMean = (double[])mean.Clone();
         }
 
-        /// <summary>The square root of the determinant of the population's covariance matrix.</summary>
+        /// <summary>Replaces the packed covariances by their square root, in place; see SqrDeterminant.</summary>
+        public void Sqrt(double[] covariances, int n)
+        {
+            int rank = 0;
+            InstantSqrt(n, covariances, ref rank, ref sqrtDeterminant);
+        }
+
+        /// <summary>The square root of the determinant of the matrix of the last Sqrt or SpecifyPopulation.</summary>
         public double SqrDeterminant()
         {
             return sqrtDeterminant;
