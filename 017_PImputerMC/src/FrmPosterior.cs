@@ -96,6 +96,7 @@ namespace PImputerMC
             ClientSize = new Size(552, 412);
             KeyPreview = true;
             ShowInTaskbar = false;
+            Name = "frmPosterior";
             Text = "Posterior";
             Load += (s, e) =>
             {
