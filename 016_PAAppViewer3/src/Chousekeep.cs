@@ -10,6 +10,8 @@ namespace PAAppViewer3
         /// </summary>
         public static void Init(Form F)
         {
+            // A saved position wins over the designer's CenterScreen, which Mono applies only when the form is shown.
+            if (Formclass_frmMain.Config.Top != -1 || Formclass_frmMain.Config.Left != -1) F.StartPosition = FormStartPosition.Manual;
             try
             {
                 if (!(Formclass_frmMain.Config.Top == -1)) F.Top = Formclass_frmMain.Config.Top;

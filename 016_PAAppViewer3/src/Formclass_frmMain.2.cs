@@ -93,6 +93,8 @@ namespace PAAppViewer3
 
 		private void ClearTrees()
 		{
+			// Clearing raises no AfterSelect; under Mono removing a selected node selects (and raises) the next one.
+			TreeMatrix.SelectedNode = TreeBoot.SelectedNode = TreeGroups.SelectedNode = TreeModels.SelectedNode = null;
 			TreeMatrix.Nodes.Clear();
 			TreeBoot.Nodes.Clear();
 			TreeGroups.Nodes.Clear();

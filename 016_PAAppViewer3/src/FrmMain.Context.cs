@@ -504,7 +504,6 @@ namespace PAAppViewer3
                 InitTree(TreeBoot);
                 InitTree(TreeMatrix);
 
-                CHouseKeep.Init(this);
                 Module1.gPersistNamesLabels = Config.NamesLabels;
 
                 Module1.gPersistCase = Config.Case;
@@ -534,6 +533,8 @@ namespace PAAppViewer3
                 InitializeContextMenu();
 
                 ClassLibrary1.Rr.LocalizeControls(this);
+                // The saved size is restored after the localized font has rescaled the form (under Mono it widens it).
+                CHouseKeep.Init(this);
                 TranslatePopupHelp();
                 Module1.frmPopup = new formclass_frmPopup();
                 // Localization runs first so that the popup is built after the language is set.

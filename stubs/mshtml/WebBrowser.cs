@@ -183,7 +183,12 @@ namespace SHDocVw
             if (string.Equals(CssDeclarations.Parse(node.GetAttr("style")).Get("display"), "none", StringComparison.OrdinalIgnoreCase)) return;
             bool block = Blocks.Contains(node.NodeName);
             if (block) NewLine(text);
-            if ((node.NodeName == "td" || node.NodeName == "th") && node.previousSibling != null) text.Append('\t');
+            if ((node.NodeName == "td" || node.NodeName == "th") && node.previousSibling != null)
+            {
+                // The tab stands for the cell's padding: a click on it is a click on the cell.
+                runs.Add(new TextRun { Start = text.Length, End = text.Length + 1, Node = node });
+                text.Append('\t');
+            }
             foreach (HTMLNode child in node.Nodes) Render(child, text);
             if (block) NewLine(text);
         }
