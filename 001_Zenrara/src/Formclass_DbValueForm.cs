@@ -42,7 +42,8 @@ namespace Zenrara
             CancelButtonV.Click += (s, e) => Finish(-1);
             ListView1.DoubleClick += (s, e) => Finish(SelectedPosition());
             FormClosing += (s, e) => { if (!finished) ADRAW.Dbfile.DbVarValPostResult(-1); };
-            Shown += (s, e) => { finished = false; foreach (ColumnHeader column in ListView1.Columns) column.Width = -2; };
+            // The form is shown again for each pick (Shown comes only the first time).
+            VisibleChanged += (s, e) => { if (!Visible) return; finished = false; foreach (ColumnHeader column in ListView1.Columns) column.Width = -2; };
             CancelButton = CancelButtonV;
         }
 

@@ -691,11 +691,12 @@ namespace Zenrara
 
         /// <summary>
         /// With data scaling (non-numeric variables) the model can be fitted only by the Bayesian
-        /// tools: the commands that fit or use numeric data are off.
+        /// tools: the commands that fit or use numeric data are off. While the buttons are locked
+        /// (DisableAllButtonsAndMenus) they stay off.
         /// </summary>
         public static void EnableBasedOnDataScalingUse()
         {
-            bool numeric = !DbfileModuleCommon.global_UseDataScalingOptions;
+            bool numeric = !DbfileModuleCommon.global_UseDataScalingOptions && !ADRAW.UserInteractionDisabled;
             foreach (ADRAW.Cmd command in new[] { ADRAW.Cmd.CalculateEstimates, ADRAW.Cmd.SpecificationSearch,
                 ADRAW.Cmd.MultipleGroupAnalysis, ADRAW.Cmd.DSeparation, ADRAW.Cmd.ExportStan })
             {
@@ -974,11 +975,13 @@ namespace Zenrara
             ADRAW.nl = "\r\n";
         }
 
-        /// <summary>Closes the main window when the start cannot go on (inconsistent settings).</summary>
+        /// <summary>
+        /// Closes the main window when the start cannot go on (inconsistent settings): as after an
+        /// error during the load, the close asks nothing more.
+        /// </summary>
         public static void FixupUnload(Formclass_mf host)
         {
-            ADRAW.IsMformFullyLoaded = false;
-            host.Close();
+            host.ErrorDuringLoad = true;
             ADRAW.mf_wpf.Close();
         }
 

@@ -555,10 +555,10 @@ namespace Zenrara
         }
 
         /// <summary>
-        /// The data of group g as the engine takes it: format, table, file, grouping variable and
+        /// The data of group g as the engine takes it: format, file, table, grouping variable and
         /// grouping value.
         /// </summary>
-        public static void GetDataFile(int g, ref MiscZenraraTypes.CDatabaseFormat DatabaseFormat, ref string TableName, ref string FileName, ref string GroupingVariable, ref object GroupingValue)
+        public static void GetDataFile(int g, ref MiscZenraraTypes.CDatabaseFormat DatabaseFormat, ref string FileName, ref string TableName, ref string GroupingVariable, ref object GroupingValue)
         {
             LD.CAg G = CPublicVariables.dbGraphics.ag[g];
             DatabaseFormat = G.Dbci.Connectstringnumber;
