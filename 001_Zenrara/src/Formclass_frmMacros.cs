@@ -44,6 +44,8 @@ namespace Zenrara
             create.Click += (s, e) => ADRAW.cmf.BasicEditorCreateNewPluginFile();
             close.Click += (s, e) => Hide();
             VisibleChanged += (s, e) => { if (Visible) FillList(); };
+            // The one window is shown again by the next Plugins command: closing only hides it.
+            FormClosing += (s, e) => { if (e.CloseReason == CloseReason.UserClosing) { e.Cancel = true; Hide(); } };
         }
 
         /// <summary>The list is bound to the plug-ins that CPlugins keeps up to date.</summary>

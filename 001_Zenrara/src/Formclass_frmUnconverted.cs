@@ -13,6 +13,8 @@ namespace Zenrara
             ClientSize = new Size(520, 360);
             RichText1 = new RichTextBox { Dock = DockStyle.Fill, ReadOnly = true };
             Controls.Add(RichText1);
+            // The one window is shown again for the next old file: closing only hides it.
+            FormClosing += (s, e) => { if (e.CloseReason == CloseReason.UserClosing) { e.Cancel = true; Hide(); } };
         }
     }
 }

@@ -268,12 +268,13 @@ namespace Zenrara
                     ADRAW.mf_wpf.SwitchToOtherView();
                     break;
                 case ADRAW.Cmd.DataFile:
-                    if (ADRAW.Dbfile == null)
-                    {
-                        ADRAW.Dbfile = new Formclass_Dbfile();
-                    }
+                    // A WPF window that has closed cannot be shown again: each showing gets its
+                    // own, which lists the groups (DbfileBeforeShow); Cancel puts them back.
+                    ADRAW.Dbfile = new Formclass_Dbfile();
                     ADRAW.Dbfile.Owner = ADRAW.mf_wpf;
+                    DbFileRelated.DbfileBeforeShow();
                     ADRAW.Dbfile.ShowDialog();
+                    DbFileRelated.DbfileAfterHide();
                     break;
                 case ADRAW.Cmd.DataRecode:
                     CLocalDataViewEditor.ShowDataViewEditor(ADRAW.gCurrentGroup, "");
