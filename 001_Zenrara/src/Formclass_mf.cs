@@ -681,6 +681,12 @@ namespace Zenrara
 					ClassLibrary1.LogWriter.frmLogging = null;
 				}
 
+				// The settings go back to the configuration file that DoLoad read them from (the
+				// Stan export reads its CmdStan folder there too).
+				Persist.SaveAll();
+				XRegistry.RegistrySaveGetAll(true);
+				CConfig.WriteConfiguration();
+
 			} catch (System.Exception ex) {
 				ClassLibrary1.GEHandlerModule.GEHandler(ex);
 			} finally {
