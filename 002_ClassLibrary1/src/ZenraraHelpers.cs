@@ -1106,6 +1106,8 @@ public static class Su
         CreateOneProcessEnvironmentVariable("Examples", GetPaths.Examples);
         CreateOneProcessEnvironmentVariable("Tutorial", GetPaths.Tutorial);
         CreateOneProcessEnvironmentVariable("Docs", GetPaths.Docs);
+        // The user variable is only seen by processes started later; this run reads it too (Write a Program).
+        CreateOneProcessEnvironmentVariable("ZenraraProgram", GetPaths.ProgramPath);
     }
 
     private static void CreateUserEnvironmentVariables() 
