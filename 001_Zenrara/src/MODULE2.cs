@@ -268,12 +268,13 @@ namespace Zenrara
                     ADRAW.mf_wpf.SwitchToOtherView();
                     break;
                 case ADRAW.Cmd.DataFile:
-                    if (ADRAW.Dbfile == null)
-                    {
-                        ADRAW.Dbfile = new Formclass_Dbfile();
-                    }
+                    // A WPF window that has closed cannot be shown again: each showing gets its
+                    // own, which lists the groups (DbfileBeforeShow); Cancel puts them back.
+                    ADRAW.Dbfile = new Formclass_Dbfile();
                     ADRAW.Dbfile.Owner = ADRAW.mf_wpf;
+                    DbFileRelated.DbfileBeforeShow();
                     ADRAW.Dbfile.ShowDialog();
+                    DbFileRelated.DbfileAfterHide();
                     break;
                 case ADRAW.Cmd.DataRecode:
                     CLocalDataViewEditor.ShowDataViewEditor(ADRAW.gCurrentGroup, "");
@@ -691,11 +692,12 @@ namespace Zenrara
 
         /// <summary>
         /// With data scaling (non-numeric variables) the model can be fitted only by the Bayesian
-        /// tools: the commands that fit or use numeric data are off.
+        /// tools: the commands that fit or use numeric data are off. While the buttons are locked
+        /// (DisableAllButtonsAndMenus) they stay off.
         /// </summary>
         public static void EnableBasedOnDataScalingUse()
         {
-            bool numeric = !DbfileModuleCommon.global_UseDataScalingOptions;
+            bool numeric = !DbfileModuleCommon.global_UseDataScalingOptions && !ADRAW.UserInteractionDisabled;
             foreach (ADRAW.Cmd command in new[] { ADRAW.Cmd.CalculateEstimates, ADRAW.Cmd.SpecificationSearch,
                 ADRAW.Cmd.MultipleGroupAnalysis, ADRAW.Cmd.DSeparation, ADRAW.Cmd.ExportStan })
             {
@@ -974,11 +976,13 @@ namespace Zenrara
             ADRAW.nl = "\r\n";
         }
 
-        /// <summary>Closes the main window when the start cannot go on (inconsistent settings).</summary>
+        /// <summary>
+        /// Closes the main window when the start cannot go on (inconsistent settings): as after an
+        /// error during the load, the close asks nothing more.
+        /// </summary>
         public static void FixupUnload(Formclass_mf host)
         {
-            ADRAW.IsMformFullyLoaded = false;
-            host.Close();
+            host.ErrorDuringLoad = true;
             ADRAW.mf_wpf.Close();
         }
 
