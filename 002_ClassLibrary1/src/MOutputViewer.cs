@@ -24,6 +24,7 @@ namespace ClassLibrary1
                 "h1 { font-size: 14pt; }",
                 "h2 { font-size: 12pt; }",
                 "table { border-collapse: collapse; border-style: none; margin-bottom: 10pt; }",
+                "thead { }",
                 "TD { padding-left: 5pt; padding-right: 5pt; text-align: right; }",
                 "TH { padding-left: 5pt; padding-right: 5pt; font-weight: normal; }",
                 ".B1 { text-align: left; border-bottom-style: solid; border-right-style: solid; border-width: 1px; }",
