@@ -227,12 +227,14 @@ namespace LD
         /// <summary>Asks for a data file for group g and reads its dimensions; a cancelled dialog leaves the file name empty.</summary>
         public void GetTableConnectInfo(OpenFileDialog dialog, CDbfile db, CAg g, int groupNumber)
         {
-            string connect = db.dbDefaultConnect;
-            string file = DbfileModuleCommon.GetDataFileName(dialog, ref connect);
+            WellaVik.DbfileModuleCommonDataViewer.DbfileInitializeConstants();
+            string file = WellaVik.DbfileModuleCommonDataViewer.GetDataFileNameDataViewer(dialog, db.dbDefaultConnect);
             if (string.IsNullOrEmpty(file))
             {
                 return;
             }
+            // The format picked in the dialog, unless the file's extension names one.
+            string connect = Module4.GetSet("dbFormat", db.dbDefaultConnect);
             try
             {
                 connect = GetConnectionStringFromExtension(Path.GetExtension(file));

@@ -14,124 +14,12 @@ namespace LD
         public static bool global_UseDataScalingOptions;
         public static bool global_AllowClustering;
 
-        private static readonly Dictionary<string, string> ConnectStringToExtensionDictionary = new Dictionary<string, string>()
-        {
-            { "dBase III", "dbf" },
-            { "dBase IV", "dbf" },
-            { "dBase 5.0", "dbf" },
-            { "Excel 5.0", "xls" },
-            { "Excel 8.0", "xls" },
-            { "Excel 2007", "xlsx" },
-            { "Foxpro 2.0", "dbf" },
-            { "Foxpro 2.5", "dbf" },
-            { "Foxpro 2.6", "dbf" },
-            { "RData", "RData" },
-            { "Rds", "rds" },
-            { "", "mdb" },
-            { "SPSS", "sav" },
-            { "Text", "txt" },
-            { "ZenraraRecode", "amy" },
-            { "ODBC", "" },
-            { "EXMOMENTS", "" }
-        };
-
-        private static string ExtensionFromConnectString(string connectString)
-        {
-            string extension;
-            return ConnectStringToExtensionDictionary.TryGetValue(connectString ?? "", out extension) ? extension : "";
-        }
-
         /// <summary>The connect string of a file extension (without the dot); an unknown extension throws.</summary>
         public static string ConstructConnect(string extension)
         {
-            switch (extension.ToLower())
-            {
-                case "rdata": return "RData";
-                case "rds": return "Rds";
-                case "sav": return "SPSS";
-                case "dbf": return "dBase IV";
-                case "txt":
-                case "csv": return "Text";
-                case "xls": return "Excel 8.0";
-                case "xlsx": return "Excel 2007";
-                case "mdb": return "";
-                case "amy":
-                case "zenrararecode": return "ZenraraRecode";
-                default:
-                    throw new Exception(Rr.XrMacro("181_'%1' is not a recognized extension for a database file name.", extension));
-            }
-        }
-
-        public static string DisplayedConnectString(string trueConnectString)
-        {
-            if (string.IsNullOrEmpty(trueConnectString))
-            {
-                return "MS Access";
-            }
-            if (string.Equals(trueConnectString, "SPSS", StringComparison.OrdinalIgnoreCase))
-            {
-                return "IBM SPSS Statistics";
-            }
-            return trueConnectString;
-        }
-
-        /// <summary>
-        /// Shows the open-file dialog with one filter per data format, starting at the format of
-        /// connect. Returns the chosen file and sets connect to its format, or returns "" when
-        /// cancelled.
-        /// </summary>
-        public static string GetDataFileName(OpenFileDialog ofd, ref string connect)
-        {
-            StringCollection connectStrings = new StringCollection() { "dBase III", "dBase IV", "dBase 5.0", "Excel 5.0", "Excel 8.0" };
-            if (Su.IsAccess2007Installed())
-            {
-                connectStrings.Add("Excel 2007");
-            }
-            connectStrings.Add("Foxpro 2.0");
-            connectStrings.Add("Foxpro 2.5");
-            connectStrings.Add("Foxpro 2.6");
-            if (RReader.GetREngine(false, "") != null)
-            {
-                connectStrings.Add("RData");
-                connectStrings.Add("Rds");
-            }
-            connectStrings.Add("");
-            connectStrings.Add("SPSS");
-            connectStrings.Add("Text");
-            if (Su.File_exists(GetPaths.GetClientPath() + "enable.amy"))
-            {
-                connectStrings.Add("ZenraraRecode");
-            }
-
-            if (string.IsNullOrEmpty(ExtensionFromConnectString(connect)))
-            {
-                connect = "SPSS";
-            }
-            string filter = "";
-            for (int i = 0; i < connectStrings.Count; i++)
-            {
-                string extension = ExtensionFromConnectString(connectStrings[i]);
-                string patterns = connectStrings[i] == "Text" ? "*.txt;*.csv" : "*." + extension;
-                filter += (filter.Length > 0 ? "|" : "") + DisplayedConnectString(connectStrings[i]) + " (" + patterns.Replace(";", "; ") + ")|" + patterns;
-                if (string.Equals(connectStrings[i], connect, StringComparison.OrdinalIgnoreCase))
-                {
-                    ofd.FilterIndex = i + 1;
-                }
-            }
-            ofd.FileName = "";
-            ofd.InitialDirectory = CPDViewerPath.GetValue();
-            ofd.DefaultExt = ExtensionFromConnectString(connect);
-            ofd.CheckFileExists = true;
-            ofd.CheckPathExists = true;
-            ofd.ShowReadOnly = false;
-            ofd.Filter = filter;
-            if (ofd.ShowDialog() == DialogResult.Cancel)
-            {
-                return "";
-            }
-            CPDViewerPath.SetValue(Path.GetDirectoryName(ofd.FileName));
-            connect = connectStrings[ofd.FilterIndex - 1];
-            return ofd.FileName;
+            // Recode files also carry the renamed extension; the data viewer's table knows the others.
+            if (string.Equals(extension, "zenrararecode", StringComparison.OrdinalIgnoreCase)) return "ZenraraRecode";
+            return WellaVik.DbfileModuleCommonDataViewer.ConstructConnect(extension);
         }
 
         public static void MsgboxAndZorder(string message)
