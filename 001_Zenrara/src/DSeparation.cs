@@ -397,7 +397,7 @@ namespace Zenrara
                 DebugWriteLine("This is group number " + groupNumber);
                 DebugWriteLine("Sample partials that are predicted to be zero");
 
-                DoForEachSubsetFindPredictedPartials(true, xo, local_packager, rowHeadNode, correlations, sampleSize);
+                DoForEachSubsetFindPredictedPartials(true, xo, local_packager, tableHeadNode, correlations, sampleSize);   //rows go into the table body
             }
             // Runs only when the flag file exists. It repeats the search on the implied
             // correlations and traces whether the near-zero partials match the DAG's predictions.
