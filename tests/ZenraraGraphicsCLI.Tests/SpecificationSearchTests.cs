@@ -1,5 +1,7 @@
 using System;
 using System.IO;
+using System.Linq;
+using System.Reflection;
 using SyleLia;
 using Xunit;
 using Zenrara.NSSpecSearch;
@@ -33,21 +35,77 @@ public class SpecificationSearchTests
         return sem;
     }
 
+    /// <summary>The set-up that PrepareForSearch makes for this model: 2 optional paths, 4 other parameters, 6 sample moments.</summary>
+    private static void SetUp(ZenraraEngine sem, int nBest)
+    {
+        BranchBound.gSem = sem;
+        BranchBound.gNGraphicsModels = 1;
+        BranchBound.gGraphicsModels = new CGraphicsModel[] { null, new CGraphicsModel { Name = "Default model", Constraints = "", NonOptionalParameters = 4 } };
+        BranchBound.gCurrentGraphicsModel = 1;
+        BranchBound.gProjectedNmodels = 4;
+        BranchBound.StopPending = false;
+        ModSpecSearch.NOptional = 2;
+        ModSpecSearch.gNSampleMoments = 6;
+        ModSpecSearch.AicFactor = 2;
+        ModSpecSearch.gPValueAvailable = true;
+        ModSpecSearch.Current_NBest = nBest;
+        ModSpecSearch.Current_MaxOptional = 0;
+    }
+
+    [Fact]
+    public void AllSubsetsSearchListsTheFourCandidatesRankedByDiscrepancy()
+    {
+        using (ZenraraEngine sem = TwoOptionalPaths())
+        {
+            SetUp(sem, 0);
+            BranchBound.gNModels = 0;
+            BranchBound.Exhaustive = new CFunctionValue[4 + BranchBound.NPotentialBenchmarks + 1];
+            BranchBound.AcrossSuper(new int[3], 2, 0);
+
+            // The results window as SpecSearchMain and Load set it up, but for the diagram (benchmarks not fitted).
+            ModSpecSearch.NewBenchmarks();
+            ModSpecSearch.ColumnInfo = new CColumnStuff[14];
+            for (int i = 1; i <= 13; i++) ModSpecSearch.ColumnInfo[i] = new CColumnStuff();
+            FrmSpecSearch f = FrmSpecSearch.DefInstance;
+            ModSpecSearch.gVS = f.Grid1;
+            ModSpecSearch.InitStrings();
+            f.FitMeasuresInit();
+            foreach (string step in new[] { "ResizeArrays", "SetupTheGrid", "SetupOverallGridFonts" })
+                typeof(FrmSpecSearch).GetMethod(step, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(f, null);
+            // Re-sorting an empty list (an option changed before any search) leaves the grid drawing.
+            f.MakeSortingColumn();
+            ModSpecSearch.Default_OptionAIC = ModSpecSearch.OPTIONAIC_ZEROBASED;
+            BranchBound.DisplayOnGrid(1);
+            f.SortByColumn((int)FrmSpecSearch.EnumFitMeasure.colCMin);
+
+            Assert.Equal(5, f.Grid1.Rows.Count);
+            Assert.True(f.Grid1.Redraw);
+            // Models are numbered in the order searched: all free, jla_1 = 0, both = 0, jla_2 = 0.
+            int[] model = new int[5], df = new int[5];
+            double[] c = new double[5], aic = new double[5];
+            for (int r = 1; r <= 4; r++)
+            {
+                model[r] = Convert.ToInt32(f.Grid1[r, (int)FrmSpecSearch.EnumFitMeasure.colModel]);
+                df[r] = Convert.ToInt32(f.Grid1[r, (int)FrmSpecSearch.EnumFitMeasure.colDF]);
+                c[r] = Convert.ToDouble(f.Grid1[r, (int)FrmSpecSearch.EnumFitMeasure.colCMin]);
+                aic[r] = Convert.ToDouble(f.Grid1[r, (int)FrmSpecSearch.EnumFitMeasure.colAIC]) - c[r] - 2 * (6 - df[r]);
+            }
+            // AIC = C + 2 q, shown less its smallest value.
+            Assert.All(aic.Skip(1), x => Assert.Equal(aic[1], x, 6));
+            Assert.Equal(0, Enumerable.Range(1, 4).Min(r => c[r] + 2 * (6 - df[r])) + aic[1], 6);
+            Assert.Equal(new[] { 0, 1, 4, 2, 3 }, model);
+            Assert.Equal(new[] { 0, 0, 1, 1, 2 }, df);
+            Assert.True(c[1] < 1e-6 && c[1] < c[2] && c[2] < c[3] && c[3] < c[4]);
+            Assert.Equal(ZenraraEngine.ChiSquareProbability(c[2], 1), Convert.ToDouble(f.Grid1[2, (int)FrmSpecSearch.EnumFitMeasure.colP]), 9);
+        }
+    }
+
     [Fact]
     public void BestOneSearchKeepsTheBestFitForEachNumberOfParameters()
     {
         using (ZenraraEngine sem = TwoOptionalPaths())
         {
-            BranchBound.gSem = sem;
-            BranchBound.gNGraphicsModels = 1;
-            BranchBound.gGraphicsModels = new CGraphicsModel[] { null, new CGraphicsModel { Name = "Default model", Constraints = "", NonOptionalParameters = 4 } };
-            BranchBound.gCurrentGraphicsModel = 1;
-            BranchBound.gProjectedNmodels = 4;
-            BranchBound.StopPending = false;
-            ModSpecSearch.NOptional = 2;
-            ModSpecSearch.gNSampleMoments = 6;
-            ModSpecSearch.Current_NBest = 1;
-            ModSpecSearch.Current_MaxOptional = 0;
+            SetUp(sem, 1);
             BranchBound.ReDimBestN();
 
             BranchBound.AcrossSuper(new int[3], 2, 0);

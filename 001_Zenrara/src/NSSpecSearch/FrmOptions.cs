@@ -1043,8 +1043,14 @@ namespace Zenrara.NSSpecSearch
                 this.FormActivating = true;
 
                 List1.SelectedIndex = -1;
-                FrmSpecSearch.DefInstance.CountTheOptionalArrows();
-                this.FormActivating = false;
+                try
+                {
+                    FrmSpecSearch.DefInstance.CountTheOptionalArrows();
+                }
+                finally
+                {
+                    this.FormActivating = false;
+                }
             }
             catch (Exception Exc)
             {
@@ -1123,9 +1129,8 @@ namespace Zenrara.NSSpecSearch
         {
             try
             {
-                // FormActivating is never reset in Load itself. It is cleared only when Activated
-                // runs to completion, so guarded handlers stay inert until the first activation
-                // after load.
+                // FormActivating is never reset in Load itself. It is cleared when Activated
+                // ends, so guarded handlers stay inert until the first activation after load.
                 this.FormActivating = true;
 
                 Rr.LocalizeControls(this);
@@ -1377,7 +1382,6 @@ namespace Zenrara.NSSpecSearch
                     else if (eventsender == _OptionAlgorithm_annealing) { ModSpecSearch.Default_Algorithm = 4; }
                     CConfigSpecSearch.ConfigSpecSearch.Algorithm = ModSpecSearch.Default_Algorithm;
  
-                    FrmSpecSearch.DefInstance.CountTheOptionalArrows();
                     // The maximum number of optional parameters and the best-N limit are enabled
                     // only for all-subsets. Under every other algorithm they stay disabled but
                     // keep their values.
@@ -1386,6 +1390,7 @@ namespace Zenrara.NSSpecSearch
                     NumericUpDownNBest.Enabled = AllSubsets;
                     Label2.Enabled = AllSubsets;
                     Label3.Enabled = AllSubsets;
+                    FrmSpecSearch.DefInstance.CountTheOptionalArrows();
                 }
                 catch (Exception Exc)
                 {

@@ -296,7 +296,6 @@ namespace Zenrara.NSSpecSearch
 
                 this.Hide();
                 ToolbarSettings(UBar1);
-                RunStop(false);
                 Rr.LocalizeControls(this);
                 SetupOverallGridFonts();
                 // Starts at a small height, showing only the toolbar area, after being hidden
@@ -308,6 +307,8 @@ namespace Zenrara.NSSpecSearch
                     SpecSearch.AmwFileRead(Pd.AmwFileName());
                 }
                 this.Visible = true;
+                // Last, so that the tools' set-up, whose names come from a table that may be absent, stops nothing above.
+                RunStop(false);
             }
             catch ( Exception exc )
             {

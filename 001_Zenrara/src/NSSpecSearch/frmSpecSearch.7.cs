@@ -78,6 +78,7 @@ namespace Zenrara.NSSpecSearch
 				FrmPlot.DefInstance.chart1Scatter.Visible = false;
 				FrmPlot.DefInstance.chart1BestFit.Visible = false;
 				FrmPlot.DefInstance.chart1Scree.Visible = false;
+				TheHelper.Dispose();
 				return;
 			}
 
@@ -163,6 +164,8 @@ namespace Zenrara.NSSpecSearch
 			NumLines = checked(Grid1.Rows.Count - 1);
 			if (NumLines < 1)
 			{
+				TheHelper.Dispose();
+				TheSuspender.Dispose();
 				return;
 			}
 			j = 1;
