@@ -172,10 +172,17 @@ namespace Zenrara
                 }
                 if (ADRAW.AnalysisPropertiesForm.DSeparationCheck.Checked)
                 {
-                    string dsep = DSeparation.MakeDSeparationLists(false);
                     for (int g = 1; g <= ngroups; g++)
                     {
-                        DSeparation.CalculatePartialsForTextOutput(ae, g, dsep);
+                        Module1d.MakeCurrentGroup(g);
+                        try
+                        {
+                            DSeparation.CalculatePartialsForTextOutput(ae, g, DSeparation.MakeDSeparationLists(false));
+                        }
+                        catch (Exception ex)
+                        {
+                            DSeparation.ShowDSeparationDiagnostic(ex.Message, g, ae);
+                        }
                     }
                 }
             }

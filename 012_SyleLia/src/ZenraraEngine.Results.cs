@@ -153,6 +153,7 @@ namespace SyleLia
 
         private double[] Archived(TMatrixID id, int groupNumber, out int shape, out int rows, out int columns, out int[] rowMap, out int[] columnMap)
         {
+            Specify();
             shape = rows = columns = 0;
             Check(Engine.GetShape(groupNumber, (int)id, ref shape, ref rows, ref columns));
             double[] v = new double[rows * columns];

@@ -111,8 +111,11 @@ namespace Infragistics.Win.UltraWinToolbars
             set
             {
                 var root = (StateButtonTool)Root;
+                if (root.isChecked == value) return;
                 root.isChecked = value;
                 root.UpdateItems();
+                // A change of state is a click: the manager raises ToolClick, also when code sets it.
+                root.Manager?.RaiseToolClick(root);
             }
         }
 
@@ -129,7 +132,6 @@ namespace Infragistics.Win.UltraWinToolbars
         internal override void OnClick()
         {
             Checked = !Checked;
-            base.OnClick();
         }
     }
 

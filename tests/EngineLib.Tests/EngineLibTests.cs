@@ -35,6 +35,31 @@ public class EngineLibTests
 		return sem;
 	}
 
+	/// <summary>
+	/// The d-separation window asks for the sample covariances with no model fitted (iterations 0);
+	/// their correlation is the data's Pearson correlation.
+	/// </summary>
+	[Fact]
+	public void SampleCovariancesAreAvailableWithoutAFit()
+	{
+		ZenraraEngine sem = new ZenraraEngine();
+		sem.Initialize(Path.Combine(Path.GetTempPath(), "EngineLibSample.amw"));
+		sem.GenerateDefaultCovariances(false);
+		sem.Iterations(0);
+		sem.NeedEstimates(ZenraraEngine.TMatrixID.zenrara_DIC);
+		sem.BeginGroup(ExampleData());
+		sem.Var("visperc");
+		sem.Var("cubes");
+		double[,] c = null;
+		sem.GetEstimates(ZenraraEngine.TMatrixID.zenrara_DIC, ref c, 1);
+		sem.Dispose();
+		string[] header = File.ReadAllLines(ExampleData())[0].Split(',');
+		double[][] rows = File.ReadAllLines(ExampleData()).Skip(1).Select(l => l.Split(',').Select(double.Parse).ToArray()).ToArray();
+		double[] x = rows.Select(r => r[Array.IndexOf(header, "visperc")]).ToArray(), y = rows.Select(r => r[Array.IndexOf(header, "cubes")]).ToArray();
+		double r0 = MathNet.Numerics.Statistics.Correlation.Pearson(x, y);
+		Assert.Equal(r0, c[0, 1] / Math.Sqrt(c[0, 0] * c[1, 1]), 8);
+	}
+
 	[Fact]
 	public void ExampleModelFitsWithTheMaximumLikelihoodChiSquareOfItsImpliedMoments()
 	{
