@@ -34,9 +34,9 @@ namespace Zenrara.NSSimulation
 		public static void DataSimulateMain()
 		{
 	
-            // An upper bound above 0 means at least two processes share this name, counting the
-            // current one.
-            if (Process.GetProcessesByName(Process.GetCurrentProcess().ProcessName).GetUpperBound(0) > 0)
+            // Data simulation runs inside the main program: it is already running when its window is open
+            // (another process of the same name is another main window, or under Mono any program).
+            if (FrmDataSimulationMain.DefInstance.Visible)
             {
                 Interaction.MsgBox(Noxr("The Data Simulation program is already running."), MsgBoxStyle.SystemModal, null);
             }

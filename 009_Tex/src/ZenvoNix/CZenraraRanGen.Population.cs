@@ -157,15 +157,20 @@ namespace ZenvoNix
 
         /// <summary>
         /// The sample covariances (packed, divisor n) and means of n cases drawn from N(mean,
-        /// covariances) of p variables, written over the arguments; returns 0.
+        /// covariances) of p variables, written over the arguments; returns 0. The population of
+        /// RandomVector (the sampler's steps) stays as it was.
         /// </summary>
         public int RandomMoments(double[] covariances, double[] mean, int p, int n)
         {
-            SpecifyPopulation(covariances, mean);
             double[] x = new double[p], d = new double[p], m = new double[p], c = new double[p * (p + 1) / 2];
+            double[] sqrt = new double[c.Length], mu = (double[])mean.Clone();
+            Array.Copy(covariances, sqrt, sqrt.Length);
+            int rank = 0;
+            double sqrtDet = 0.0, d2 = 0.0;
+            InstantSqrt(p, sqrt, ref rank, ref sqrtDet);
             for (int k = 1; k <= n; k++)
             {
-                RandomVector(x, p);
+                InstantRandomVectorEx(p, x, mu, sqrt, ref d2);
                 for (int i = 0; i < p; i++)
                 {
                     d[i] = x[i] - m[i];
