@@ -622,8 +622,8 @@ namespace Zenrara
                 if (NSBayes.Module1.gMainForm != null)
                 {
                     bayes.RunSampler0(0, false, false);
+                    bayes.UnInit(true);
                 }
-                bayes.UnInit(true);
             }
             catch (Exception ex)
             {
