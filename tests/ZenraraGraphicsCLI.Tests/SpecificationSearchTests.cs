@@ -121,4 +121,34 @@ public class SpecificationSearchTests
             Assert.Equal(4, BranchBound.NDo);
         }
     }
+
+    [Fact]
+    public void ScreePlotOfTwoTiedSmallestModelsShowsOnlyTheChangeItComputed()
+    {
+        ModSpecSearch.ColumnInfo = new CColumnStuff[14];
+        for (int i = 1; i <= 13; i++) ModSpecSearch.ColumnInfo[i] = new CColumnStuff();
+        FrmSpecSearch f = FrmSpecSearch.DefInstance;
+        f.FitMeasuresInit();
+        f.Grid1.Cols.Count = 14;
+        f.Grid1.Rows.Count = 1;
+        f.Grid1.Rows.Count = 4;
+        // Models 1 and 2 tie at 4 parameters; model 3 has 6 parameters and C 5.
+        double[] q = { 4, 4, 6 }, c = { 10, 10, 5 };
+        for (int r = 1; r <= 3; r++)
+        {
+            f.Grid1[r, (int)FrmSpecSearch.EnumFitMeasure.colModel] = r;
+            f.Grid1[r, (int)FrmSpecSearch.EnumFitMeasure.colParams] = q[r - 1];
+            f.Grid1[r, (int)FrmSpecSearch.EnumFitMeasure.colCMin] = c[r - 1];
+        }
+        FrmPlot p = FrmPlot.DefInstance;
+        p.chart1Scree.ChartGroups[0].ChartData.SeriesList.AddNewSeries();
+
+        p.DrawBestFitOrScreePlot(p.chart1Scree, (int)FrmSpecSearch.EnumFitMeasure.colCMin, true);
+
+        // One change: C falls by 5 over 2 parameters, at 6 parameters.
+        var s = p.chart1Scree.ChartGroups[0].ChartData.SeriesList[0];
+        Assert.Equal(1, s.Length);
+        Assert.Equal(6.0, Convert.ToDouble(s.X[0]));
+        Assert.Equal(2.5, Convert.ToDouble(s.Y[0]));
+    }
 }

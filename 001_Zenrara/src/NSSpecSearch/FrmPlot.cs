@@ -1306,8 +1306,8 @@ namespace Zenrara.NSSpecSearch
             var xMargin = default(double);
             var yMargin = default(double);
             int iend = NDisplayedPoints - 1;
-            vx = new double[xy.GetUpperBound(1) + 1];
-            vy = new double[xy.GetUpperBound(1) + 1];
+            vx = new double[NDisplayedPoints];
+            vy = new double[NDisplayedPoints];
             ChartDataSeries S;
             for (i = 0; i <= iend; i++)
             {
