@@ -97,6 +97,10 @@ public class SpecificationSearchTests
             Assert.Equal(new[] { 0, 0, 1, 1, 2 }, df);
             Assert.True(c[1] < 1e-6 && c[1] < c[2] && c[2] < c[3] && c[3] < c[4]);
             Assert.Equal(ZenraraEngine.ChiSquareProbability(c[2], 1), Convert.ToDouble(f.Grid1[2, (int)FrmSpecSearch.EnumFitMeasure.colP]), 9);
+
+            // Shown again (as the Options' show-benchmark boxes do), the list keeps the user's sort.
+            BranchBound.DisplayOnGrid(f.LatestSortCol);
+            Assert.Equal(new[] { 0, 1, 4, 2, 3 }, Enumerable.Range(0, 5).Select(r => r == 0 ? 0 : Convert.ToInt32(f.Grid1[r, (int)FrmSpecSearch.EnumFitMeasure.colModel])));
         }
     }
 

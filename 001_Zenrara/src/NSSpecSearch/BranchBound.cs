@@ -433,7 +433,7 @@ namespace Zenrara.NSSpecSearch
                     // written, because hidden benchmarks leave slots unused.
                     FrmSpecSearch.DefInstance.Grid1.Rows.Count = R + 1;
                     FrmSpecSearch.DefInstance.MakeSortingColumn();
-                    FrmSpecSearch.DefInstance.SortByColumn(1);
+                    FrmSpecSearch.DefInstance.SortByColumn(sortCol);
                     ModSpecSearch.AppendOrRemoveExtraFitMeasures();
                     if (FrmSpecSearch.DefInstance.WindowState == FormWindowState.Minimized)
                     {
