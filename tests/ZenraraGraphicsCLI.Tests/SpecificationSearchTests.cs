@@ -155,4 +155,14 @@ public class SpecificationSearchTests
         Assert.Equal(6.0, Convert.ToDouble(s.X[0]));
         Assert.Equal(2.5, Convert.ToDouble(s.Y[0]));
     }
+
+    [Fact]
+    public void RmseaHasNoValueForAModelWithoutDegreesOfFreedom()
+    {
+        ModSpecSearch.FSaturated = new CFunctionValue { y_Status = 0 };
+        ModSpecSearch.GrandNMinusR = 100;
+        Assert.Equal(0.2, ModSpecSearch.Rmsea(50, 10), 12);
+        // A just-identified candidate fits to about zero: no RMSEA (was Infinity).
+        Assert.True(ModSpecSearch.Rmsea(1e-9, 0) < 0);
+    }
 }

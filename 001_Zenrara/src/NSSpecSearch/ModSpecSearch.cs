@@ -540,6 +540,11 @@ public static double Rmsea(double C, double df)
 		{
 			tt = 0d;
 		}
+		else if (df * GrandNMinusR == 0d)
+		{
+			// Double division does not throw, so no df gives no value here as the catch below would.
+			return -1d;
+		}
 		else
 		{
 			tt = (C - df) / (df * GrandNMinusR);
