@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using System.Reflection;
+using System.Text.RegularExpressions;
 using CyveTia;
 using SyleLia;
 using Xunit;
@@ -74,5 +75,21 @@ public class WriteProgramTests
             // Two variances, a covariance, two weights and the unique's variance: 6 moments, 6 parameters.
             Assert.Equal(6, sem.NumberOfParameters());
         }
+    }
+    [Fact]
+    public void ThePythonProgramReferencesTheEngineThroughTheProgramFolderVariable()
+    {
+        ModWriteBasic.MultigroupModel = Model(Path.Combine(Folder(), "data.csv"));
+        ModWriteBasic.AnalysisProperties = new PXMLPersist.CAnalysisProperties { Crit1Text = "1E-05", Crit2Text = "0.001", FisherText = "0" };
+        string program = Path.Combine(Folder(), "program.py");
+        ModWriteBasic.WriteProgramToFileName(program, ModWriteBasic.languageEnum.PYTHON, ModWriteBasic.syntaxEnum.PATHCOV);
+
+        // The program starts it with the variables that the program itself sets.
+        ClassLibrary1.Su.CreateProcessEnvironmentVariables();
+        Match m = Regex.Match(File.ReadAllText(program), @"clr\.AddReference\(str\(os\.getenv\('(\w+)'\)\) \+ '/([^']+)'\)");
+        Assert.True(m.Success);
+        string folder = Environment.GetEnvironmentVariable(m.Groups[1].Value);
+        Assert.NotNull(folder);
+        Assert.True(File.Exists(Path.Combine(folder, m.Groups[2].Value)));
     }
 }

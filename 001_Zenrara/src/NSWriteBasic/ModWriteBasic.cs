@@ -221,7 +221,7 @@ namespace Zenrara.NSWriteBasic {
         static void WriteHeaderPython()
         {
             SwWriteLineNoindent("import clr, System, os");
-            SwWriteLineNoindent("clr.AddReference(str(os.getenv('amosprogram')) + '/Zenrara.EngineLib.dll')");
+            SwWriteLineNoindent("clr.AddReference(str(os.getenv('ZenraraProgram')) + '/Zenrara.EngineLib.dll')");
             SwWriteLineNoindent("from SyleLia import ZenraraEngine");
         }
 
