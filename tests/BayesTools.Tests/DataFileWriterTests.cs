@@ -62,5 +62,26 @@ namespace BayesTools.Tests
             }
             Assert.Equal(new[] { "y1\ty2\tGroupName\tSampleNo", "0.5\t-2\tnumber_1\t1", "1\t3\tnumber_1\t2" }, File.ReadAllLines(file));
         }
+
+        /// <summary>The data simulation window keeps each group's sample size in its settings file for the next run.</summary>
+        [Fact]
+        public void SimulationSampleSizesAreSavedAndReadBack()
+        {
+            string path = ClassLibrary1.Su.GetConfigFilesFolder() + "Simlation.ZenraraConfig2";
+            string before = File.Exists(path) ? File.ReadAllText(path) : null;
+            Zenrara.NSSimulation.CConfig config = Zenrara.NSSimulation.CConfig.DataSimulationConfig;
+            System.Collections.Generic.List<string> sizes = config.SampleSizes;
+            try
+            {
+                config.SampleSizes = new System.Collections.Generic.List<string> { "120", "80" };
+                config.WriteConfiguration();
+                Assert.Equal(new[] { "120", "80" }, Zenrara.NSSimulation.CConfig.GetConfiguration().SampleSizes);
+            }
+            finally
+            {
+                config.SampleSizes = sizes;
+                if (before == null) File.Delete(path); else File.WriteAllText(path, before);
+            }
+        }
     }
 }

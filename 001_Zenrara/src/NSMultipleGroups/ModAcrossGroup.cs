@@ -262,7 +262,7 @@ public static class ModAcrossGroup
         {
             // Column 0 yields character '1', so the model name is the column number plus one. This
             // only stays a single digit up to column 8.
-            Item = Rr.XrMacro("11024_Model %1", (int)Strings.Chr(checked(Strings.Asc("1") + Column)));
+            Item = Rr.XrMacro("11024_Model %1", Strings.Chr(checked(Strings.Asc("1") + Column)).ToString());
         }
         // With default constraints a model is added only when its text differs from the previous
         // call's, case ignored, so identical consecutive columns don't create duplicate models.

@@ -11,7 +11,7 @@ using System.Resources;
 namespace Zenrara.NSSimulation
 {
     /// <summary>
-    /// Settings serialized as JSON. Only public properties and fields are round-tripped, and the
+    /// Settings serialized as JSON. Only public properties are round-tripped, and the
     /// initializers below apply to a new file or to fields missing from it.
     /// </summary>
     class CConfig
@@ -20,7 +20,7 @@ namespace Zenrara.NSSimulation
 
         // set defaults
         public int SeparateFiles { get; set; } = 1;
-        public List<string> SampleSizes = new List<string>();
+        public List<string> SampleSizes { get; set; } = new List<string>();
         public int ObservedOnly { get; set; } = 1;
         public string OutputPath { get; set; } = "";
         public int FilterIndex { get; set; } = 1;
