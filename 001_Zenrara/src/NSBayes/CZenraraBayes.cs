@@ -303,6 +303,8 @@ namespace Zenrara.NSBayes
             }
             if (Module1.gNewMaxRetain > 0) {
                 Persist().MaxRetain = Module1.gNewMaxRetain;
+                // The next analysis reads its options from the file (CBayesPersist), and the window wrote them when it closed above.
+                CConfig.WriteConfiguration();
             }
         }
 
