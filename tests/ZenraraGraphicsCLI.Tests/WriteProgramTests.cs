@@ -76,6 +76,7 @@ public class WriteProgramTests
             Assert.Equal(6, sem.NumberOfParameters());
         }
     }
+
     [Fact]
     public void ThePythonProgramReferencesTheEngineThroughTheProgramFolderVariable()
     {
