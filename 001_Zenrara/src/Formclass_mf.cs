@@ -250,7 +250,12 @@ namespace Zenrara
 		{
 			try {
 				int i = 0;
-                LibraryColorAccess.CSpSecurity.LicenseIsGood(new OnDevelopmentMessages());
+				// Nothing on the command line (model, data, plug-ins) is acted on without a licence: the
+				// main window has not been shown yet, so the refusal ends the program here.
+				if (LibraryColorAccess.CSpSecurity.LicenseIsGood(new OnDevelopmentMessages()) == false) {
+					CSpSecurity.ShowMessage();
+					Environment.Exit(0);
+				}
 				MODULE2.gContextHelper = new ClassLibrary1.CContextHelper();
 				MODULE2.gContextHelper.SetParentWindow(Handle.ToInt32(), this);
 				MODULE2.gContextHelper.GetContextIDs("ZenraraReference");

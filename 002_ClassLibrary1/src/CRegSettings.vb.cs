@@ -21,9 +21,10 @@ namespace ClassLibrary1
         [DllImport("UnmanagedProject", CharSet = CharSet.Unicode)]
         public static extern void LogOpen(string fileName);
 
-        // Appends to the log file of the app-data Logs folder.
+        // Appends to the log file of the app-data Logs folder, which it makes on a new user profile.
         public static void LogWrite(string message)
         {
+            Su.MakeDirectory(GetPaths.Logs());
             System.IO.File.AppendAllText(System.IO.Path.Combine(GetPaths.Logs(), "Zenrara.log"), message + "\r\n");
         }
 

@@ -1,6 +1,7 @@
 // Part of the R.NET stand-in: the R code that writes a value to a file, and the reader of that file.
 // Layout: "data.frame", columns, rows, then per column its name, its type and one line per value;
-// or a vector's type, its length and one line per value. A line holding only \u0001 is NA.
+// or a vector's type, its length and one line per value (a factor's labels; other values, dates too, as numbers).
+// A line holding only \u0001 is NA.
 using System.Collections.Generic;
 using System.Globalization;
 using RDotNet.Internals;
@@ -12,7 +13,7 @@ namespace RDotNet
         private const string NA = "\u0001";
 
         internal const string WriterScript =
-            ".zenrara_put <- function(x) { y <- gsub(\"[\\r\\n]\", \" \", as.character(x)); y[is.na(x)] <- \"\\001\"; writeLines(y, .zenrara_out) }\n" +
+            ".zenrara_put <- function(x) { y <- gsub(\"[\\r\\n]\", \" \", as.character(if (is.factor(x)) x else unclass(x))); y[is.na(x)] <- \"\\001\"; writeLines(y, .zenrara_out) }\n" +
             ".zenrara_type <- function(x) if (is.factor(x)) \"character\" else typeof(x)\n" +
             "if (is.data.frame(.zenrara_value)) {\n" +
             "  writeLines(c(\"data.frame\", ncol(.zenrara_value), nrow(.zenrara_value)), .zenrara_out)\n" +

@@ -85,14 +85,14 @@ public class DataFileTests
         else File.WriteAllText(rds, "");
         CDbfile db = new CDbfile(null, "test");
         db.DbNeed(1);
-        db.X99_GetTableConnectInfoNoPrompt("Rds", rds, "", db.ag[1]);
-        string message = db.GetDataDimensions(db.ag[1], true, true);
         if (r == null)
         {
-            Assert.Contains("R must be installed", message);
+            System.Exception e = Assert.Throws<System.Exception>(() => db.X99_GetTableConnectInfoNoPrompt("Rds", rds, "", db.ag[1]));
+            Assert.Contains("R must be installed to read the file", e.Message);
             return;
         }
-        Assert.Equal("", message);
+        db.X99_GetTableConnectInfoNoPrompt("Rds", rds, "", db.ag[1]);
+        Assert.Equal("", db.GetDataDimensions(db.ag[1], true, true));
         Assert.Equal(5, db.ag[1].DataFileNCases);
         db.AdbOpenReopen(db.ag[1]);
         double x = 0, sum = 0;
