@@ -1,7 +1,16 @@
 // Stand-in for the ActiproSoftware WPF text library (main window's syntax tab and 001 TestLexer): parsing.
-// The LL grammar classes keep the grammar that the language builds (terminals, non-terminals, productions
-// and tree-construction nodes). Running an LL grammar is not rebuilt: the parser reads the text with the
-// language's token reader and reports, as a parse error at the start, that parsing is not available here.
+// The LL parser reads the text with the language's token reader (past the last token it reads a document
+// end, id -1) by the grammar's productions, from the root: a sequence in order; of alternatives the first
+// that can start at the look-ahead token (a non-terminal's CanMatch callback decides for it, else whether its
+// production can start there); an optional or repeated term while it can start (a term with an OnError
+// callback at any token before the end). A term that cannot be read is a parse error at the look-ahead
+// token, "Expected " and the terminal's ErrorAlias, or for alternatives the non-terminal's; an OnError
+// callback then moves the reader on and parsing goes on after the term. Tree: a token is a node of its text;
+// a label on a symbol (or an optional one) holds the symbol's node, on other terms a node of the term's
+// nodes; a production builds its tree-construction nodes from its labels (Ast: a new node spanning the
+// tokens the production read; AstFrom: the label's node; AstChildFrom: its first child; AstChildrenFrom: its
+// children); a non-terminal whose production read no tree construction of its own gives a node of its
+// nodes, ToProduction the term's nodes, "> null" none.
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -212,7 +221,7 @@ namespace ActiproSoftware.Text.Parsing.LLParser.Implementation
 
         public EbnfTerm ToProduction()
         {
-            return new EbnfProduction(this, null);
+            return new EbnfTerm("production", this);
         }
 
         public EbnfTerm OnError(ParserErrorCallback callback)
@@ -223,6 +232,22 @@ namespace ActiproSoftware.Text.Parsing.LLParser.Implementation
         public EbnfTerm OnSuccess(ParserCallback callback)
         {
             return new EbnfTerm("on-success", this) { SuccessCallback = callback };
+        }
+
+        /// <summary>Whether the term can start at the look-ahead token.</summary>
+        internal bool CanStart(IParserState state)
+        {
+            switch (this)
+            {
+                case Terminal t:
+                    return state.TokenReader.LookAheadToken.Id == t.TokenId;
+                case NonTerminal n:
+                    return n.CanMatch(state);
+            }
+            if (Kind == "on-error") return !state.TokenReader.IsAtEnd;
+            if (Kind == "alternation") return Parts[0].CanStart(state) || Parts[1].CanStart(state);
+            if (Kind == "sequence") return Parts[0].CanStart(state) || Parts[0].Kind is "optional" or "zero-or-more" && Parts[1].CanStart(state);
+            return Parts[0].CanStart(state);
         }
     }
 
@@ -261,32 +286,10 @@ namespace ActiproSoftware.Text.Parsing.LLParser.Implementation
         public EbnfTerm Production { get; set; }
         public ParserCanMatchCallback CanMatchCallback { get; set; }
 
-        /// <summary>The can-match callback's answer, or whether the look-ahead token starts the production.</summary>
+        /// <summary>The can-match callback's answer, or whether the production can start at the look-ahead token.</summary>
         public bool CanMatch(IParserState state)
         {
-            if (CanMatchCallback != null) return CanMatchCallback(state);
-            IToken next = state.TokenReader.LookAheadToken;
-            return next != null && FirstTokenIds(Production, new HashSet<EbnfTerm>()).Contains(next.Id);
-        }
-
-        private static HashSet<int> FirstTokenIds(EbnfTerm term, HashSet<EbnfTerm> seen)
-        {
-            var ids = new HashSet<int>();
-            if (term == null || !seen.Add(term)) return ids;
-            switch (term)
-            {
-                case Terminal t:
-                    if (t.TokenId.HasValue) ids.Add(t.TokenId.Value);
-                    break;
-                case NonTerminal n:
-                    ids.UnionWith(FirstTokenIds(n.Production, seen));
-                    break;
-                default:
-                    if (term.Kind == "sequence") ids.UnionWith(FirstTokenIds(term.Parts[0], seen));
-                    else foreach (EbnfTerm part in term.Parts) ids.UnionWith(FirstTokenIds(part, seen));
-                    break;
-            }
-            return ids;
+            return CanMatchCallback != null ? CanMatchCallback(state) : Production.CanStart(state);
         }
     }
 
@@ -334,6 +337,28 @@ namespace ActiproSoftware.Text.Parsing.LLParser.Implementation
         public IEnumerable<IParseError> Errors { get; set; }
     }
 
+    internal class AstNode : IAstNode
+    {
+        public AstNode(string id, string value, IEnumerable<IAstNode> children)
+        {
+            Id = id;
+            Value = value;
+            Children = children.ToList();
+        }
+
+        public string Id { get; }
+        public IList<IAstNode> Children { get; }
+        public string Value { get; }
+        public int? StartOffset { get; set; }
+        public int? EndOffset { get; set; }
+        public int Length => EndOffset - StartOffset ?? 0;
+
+        public string ToTreeString(int indent)
+        {
+            return new string('\t', indent) + Value + Environment.NewLine + string.Concat(Children.Select(c => c.ToTreeString(indent + 1)));
+        }
+    }
+
     public abstract class LLParserBase : IParser
     {
         protected LLParserBase(Grammar grammar)
@@ -345,29 +370,138 @@ namespace ActiproSoftware.Text.Parsing.LLParser.Implementation
 
         public abstract ITokenReader CreateTokenReader(ITextBufferReader reader);
 
-        /// <summary>Reads the tokens; running the grammar is not available here, which the parse data reports.</summary>
+        /// <summary>Reads the text by the grammar's root production: its tree and its parse errors.</summary>
         public IParseData Parse(IParseRequest request)
         {
-            ITokenReader tokens = CreateTokenReader(new StringBufferReader(request.Snapshot.Text));
-            while (!tokens.IsAtEnd) tokens.Advance();
-            var start = new TextPosition(0, 0);
-            return new LLParseData
+            var run = new Run { TokenReader = CreateTokenReader(new StringBufferReader(request.Snapshot.Text)), Snapshot = request.Snapshot };
+            var data = new LLParseData { Errors = run.Errors };
+            try
             {
-                Errors = new IParseError[] { new ParseError(ParseErrorLevel.Error, "The grammar \"" + Grammar.Key + "\" cannot be run here: no LL parser is available.", new TextPositionRange(start, start)) }
-            };
+                data.Ast = run.Match(Grammar.Root, null, null).FirstOrDefault();
+            }
+            catch (ParseException e)
+            {
+                run.Errors.Add(e.Error);
+            }
+            return data;
+        }
+
+        private class ParseException : Exception
+        {
+            public IParseError Error;
+        }
+
+        /// <summary>One parse: the token reader (the state the grammar's callbacks get), the errors and the tokens read.</summary>
+        private class Run : IParserState
+        {
+            public ITokenReader TokenReader { get; set; }
+            public ITextSnapshot Snapshot;
+            public readonly List<IParseError> Errors = new List<IParseError>();
+            private int read;
+            private IToken last;
+            private bool built;
+
+            /// <summary>Reads the term (of the owner's production, with that production's labels) and returns its nodes.</summary>
+            public List<IAstNode> Match(EbnfTerm term, NonTerminal owner, Dictionary<string, IAstNode> labels)
+            {
+                IToken next = TokenReader.LookAheadToken;
+                int before = read;
+                var nodes = new List<IAstNode>();
+                switch (term)
+                {
+                    case Terminal t:
+                        if (next.Id != t.TokenId) throw Expected(t.ErrorAlias ?? t.Key, next);
+                        last = TokenReader.Advance();
+                        read++;
+                        nodes.Add(new AstNode(t.Key, Snapshot.Text.Substring(next.StartOffset, next.Length), new IAstNode[0]) { StartOffset = next.StartOffset, EndOffset = next.EndOffset });
+                        return nodes;
+                    case NonTerminal n:
+                        bool outer = built;
+                        built = false;
+                        nodes = Match(n.Production, n, new Dictionary<string, IAstNode>());
+                        if (!built) nodes = new List<IAstNode> { new AstNode(n.Key, n.Key, nodes) };
+                        built = outer;
+                        return nodes;
+                    case EbnfProduction p:
+                        labels = new Dictionary<string, IAstNode>();
+                        Match(p.Parts[0], owner, labels);
+                        built = true;
+                        var span = new AstNode(owner.Key, null, new IAstNode[0]) { StartOffset = read > before ? next.StartOffset : (int?)null, EndOffset = read > before ? last.EndOffset : (int?)null };
+                        return p.TreeConstruction == null ? nodes : Build(p.TreeConstruction, labels, span);
+                }
+                switch (term.Kind)
+                {
+                    case "sequence":
+                        nodes.AddRange(Match(term.Parts[0], owner, labels));
+                        nodes.AddRange(Match(term.Parts[1], owner, labels));
+                        break;
+                    case "alternation":
+                        EbnfTerm alternative = term.Parts.FirstOrDefault(part => part.CanStart(this));
+                        if (alternative == null) throw Expected(owner.ErrorAlias ?? owner.Key, next);
+                        return Match(alternative, owner, labels);
+                    case "optional":
+                        if (term.Parts[0].CanStart(this)) return Match(term.Parts[0], owner, labels);
+                        break;
+                    case "zero-or-more":
+                        while (term.Parts[0].CanStart(this)) nodes.AddRange(Match(term.Parts[0], owner, labels));
+                        break;
+                    case "label":
+                        nodes = Match(term.Parts[0], owner, labels);
+                        labels[term.Label] = term.Parts[0].Kind is "terminal" or "non-terminal" or "optional" ? nodes.FirstOrDefault() : new AstNode(owner.Key, term.Label, nodes);
+                        break;
+                    case "on-error":
+                        try
+                        {
+                            return Match(term.Parts[0], owner, labels);
+                        }
+                        catch (ParseException e)
+                        {
+                            Errors.Add(e.Error);
+                            term.ErrorCallback(this);
+                        }
+                        break;
+                    case "on-success":
+                        int errors = Errors.Count;
+                        nodes = Match(term.Parts[0], owner, labels);
+                        if (Errors.Count == errors) term.SuccessCallback(this);
+                        break;
+                    default:
+                        return Match(term.Parts[0], owner, labels);
+                }
+                return nodes;
+            }
+
+            /// <summary>The nodes of a tree-construction node; a new node takes the span's id and offsets.</summary>
+            private static List<IAstNode> Build(ITreeConstructionNode tree, Dictionary<string, IAstNode> labels, AstNode span)
+            {
+                var node = (TreeConstructionNode)tree;
+                if (node.Kind == "ast") return new List<IAstNode> { new AstNode(span.Id, node.Value, node.Children.SelectMany(c => Build(c, labels, span))) { StartOffset = span.StartOffset, EndOffset = span.EndOffset } };
+                labels.TryGetValue(node.Value, out IAstNode labelled);
+                if (labelled == null) return new List<IAstNode>();
+                if (node.Kind == "from") return new List<IAstNode> { labelled };
+                return labelled.Children.Take(node.Kind == "child-from" ? 1 : labelled.Children.Count).ToList();
+            }
+
+            private ParseException Expected(string what, IToken at)
+            {
+                var range = new TextPositionRange(Snapshot.OffsetToPosition(at.StartOffset), Snapshot.OffsetToPosition(at.EndOffset));
+                return new ParseException { Error = new ParseError(ParseErrorLevel.Error, "Expected " + what + ".", range) };
+            }
         }
     }
 
-    /// <summary>Reads tokens from a text with a lexer, one look-ahead at a time.</summary>
+    /// <summary>Reads tokens from a text with a lexer, one look-ahead at a time; past the last token, the document end (id -1).</summary>
     public class MergableTokenReader : ITokenReader
     {
         private readonly List<IToken> tokens;
         private int next;
         private readonly List<IToken> lookAhead = new List<IToken>();
+        private readonly IToken end;
 
         public MergableTokenReader(ITextBufferReader reader, IMergableLexer rootLexer)
         {
             tokens = rootLexer is Lexing.Implementation.DynamicLexer dynamic ? dynamic.Tokenize(reader.Text) : Lexing.Implementation.DynamicLexer.Untokenized(reader.Text);
+            end = new Lexing.Implementation.Token { Id = -1, Key = "DocumentEnd", StartOffset = reader.Text.Length, EndOffset = reader.Text.Length };
         }
 
         private bool reading;
@@ -385,7 +519,7 @@ namespace ActiproSoftware.Text.Parsing.LLParser.Implementation
                 reading = false;
                 if (token != null) lookAhead.Add(token);
             }
-            return count <= lookAhead.Count ? lookAhead[count - 1] : null;
+            return count <= lookAhead.Count ? lookAhead[count - 1] : end;
         }
 
         public IToken Advance()

@@ -26,7 +26,7 @@ namespace Zenrara.TestLexer
         {
             IToken nextToken = base.GetNextToken();
             
-            while (!this.IsAtEnd)
+            while (nextToken != null)
             {
                 // Tokens with the ids listed below are skipped and never reach the parser; an id
                 // added here is hidden from the grammar as well.
@@ -46,8 +46,7 @@ namespace Zenrara.TestLexer
                 }
             }
 
-            // The loop stops at the end of input, so the final token is returned as read even when
-            // its id is one of the skipped ones.
+            // Only skipped tokens were left: none (null) is returned.
             return nextToken;
         }        
     }    
