@@ -24,7 +24,8 @@ namespace Zenrara
         public static void SetGroupNumber(int groupNumber)
         {
             CreateDataViewEditorFormIfNeeded(groupNumber);
-            theDataViewEditorForm.SetGroupNumber(groupNumber);
+            if (theDataViewEditorForm != null)
+                theDataViewEditorForm.SetGroupNumber(groupNumber);
 
         }
 
