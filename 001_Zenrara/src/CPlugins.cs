@@ -113,9 +113,9 @@ namespace Zenrara
       // compiler is used.
       CustomCode.Languages theLang = CustomCode.LanguageFromSourceFileName(filePath);
       var results = CustomCode.CompileScriptWithReferences(strScript,theLang);
-      // Any entry in Errors, warnings included, counts as a failure here, so nothing from that
+      // Any error in Errors, but not a warning, counts as a failure here, so nothing from that
       // file is added to the catalog.
-      if (results.Errors.Count > 0)
+      if (results.Errors.HasErrors)
       {
         // Compile Error, return -1
         return -1;
@@ -713,7 +713,10 @@ namespace Zenrara
           break;
         case ".vb":
         case ".cs":
-          AddOneSourceFileToCatalog(fullPathLower);
+          if (CustomCode.IsCodeEditingAllowed(false))
+          {
+            AddOneSourceFileToCatalog(fullPathLower);
+          }
           break;
       }
     }
