@@ -117,13 +117,14 @@ namespace Zenrara
         private static double GetBorderBrush_PreviousAngle = 0;
         private static System.Windows.Media.GradientBrush GetBorderBrush_PreviousBrush = null;
         /// <summary>
-        /// The cache key is the two colour strings only. A call that changes only the angle returns
-        /// the brush built with the earlier angle.
+        /// The cache key is the two colour strings and the angle. A call that changes any of them
+        /// rebuilds the brush.
         /// </summary>
         internal static System.Windows.Media.GradientBrush GetBorderBrush(string colorString1, string colorString2, double angle)
         {
             if (colorString1 != GetBorderBrush_PreviousColorString1 ||
-                colorString2 != GetBorderBrush_PreviousColorString2)
+                colorString2 != GetBorderBrush_PreviousColorString2 ||
+                angle != GetBorderBrush_PreviousAngle)
             {
                 GetBorderBrush_PreviousColorString1 = colorString1;
                 GetBorderBrush_PreviousColorString2 = colorString2;
@@ -141,13 +142,14 @@ namespace Zenrara
         private static double GetFillBrush_PreviousAngle = 0;
         private static System.Windows.Media.GradientBrush GetFillBrush_PreviousBrush = null;
         /// <summary>
-        /// Same caching as GetBorderBrush. An angle change on its own does not rebuild the brush.
+        /// Same caching as GetBorderBrush. An angle change on its own also rebuilds the brush.
         /// </summary>
         internal static System.Windows.Media.GradientBrush GetFillBrush(string colorString1, string colorString2, double angle)
         {
 
             if (colorString1 != GetFillBrush_PreviousColorString1 ||
-                colorString2 != GetFillBrush_PreviousColorString2)
+                colorString2 != GetFillBrush_PreviousColorString2 ||
+                angle != GetFillBrush_PreviousAngle)
             {
                 GetFillBrush_PreviousColorString1 = colorString1;
                 GetFillBrush_PreviousColorString2 = colorString2;
