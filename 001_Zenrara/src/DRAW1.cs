@@ -107,8 +107,8 @@ namespace Zenrara
         {
             double new_page_top  = MODULE2.gPrinterDummy.ScaleTop;
             double new_page_left = MODULE2.gPrinterDummy.ScaleLeft;
-            double new_page_bottom = ADRAW.page_top + ADRAW.TargetPageHeightWithDefault();
-            double new_page_right = ADRAW.page_left + ADRAW.TargetPageWidthWithDefault();
+            double new_page_bottom = new_page_top + ADRAW.TargetPageHeightWithDefault();
+            double new_page_right = new_page_left + ADRAW.TargetPageWidthWithDefault();
 
             if (ZoomInAnyCase || !(new_page_top == ADRAW.page_top && new_page_bottom == ADRAW.page_bottom && new_page_left == ADRAW.page_left) || !(new_page_right == ADRAW.page_right))
             {
