@@ -91,7 +91,10 @@ namespace Zenrara
                     while (true)
                     {
                         if (textEndPos > Lthelength)
+                        {
+                            TITLE = TITLE.Substring(0, textSlashPos - 2);
                             break;
+                        }
                         s = TITLE.Substring(textEndPos - 1, 1);
                         if (string.Equals(s, " ", StringComparison.OrdinalIgnoreCase))
                         {
