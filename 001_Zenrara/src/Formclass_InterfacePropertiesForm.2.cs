@@ -174,7 +174,13 @@ namespace Zenrara
 					Colors.JColorIndex = 2;
 					using (new LoggingSuppressor())
 					{
-						UpdateColorsCombo();
+						bool wasAllowed = allowListBoxEvents;
+						try
+						{
+							allowListBoxEvents = false;
+							UpdateColorsCombo();
+						}
+						finally { allowListBoxEvents = wasAllowed; }
 					}
 					MControls.NewLog(typeof(Colors), "Highlighted", OptionColors_Highlighted);
 				}
@@ -194,7 +200,13 @@ namespace Zenrara
 					Colors.JColorIndex = 3;
 					using (new LoggingSuppressor())
 					{
-						UpdateColorsCombo();
+						bool wasAllowed = allowListBoxEvents;
+						try
+						{
+							allowListBoxEvents = false;
+							UpdateColorsCombo();
+						}
+						finally { allowListBoxEvents = wasAllowed; }
 					}
 					MControls.NewLog(typeof(Colors), "Selected", OptionColors_Selected);
 				}
@@ -214,7 +226,13 @@ namespace Zenrara
 					Colors.JColorIndex = 0;
 					using (new LoggingSuppressor())
 					{
-						UpdateColorsCombo();
+						bool wasAllowed = allowListBoxEvents;
+						try
+						{
+							allowListBoxEvents = false;
+							UpdateColorsCombo();
+						}
+						finally { allowListBoxEvents = wasAllowed; }
 					}
 					MControls.NewLog(typeof(Colors), "Background", OptionColors_Background);
 				}
