@@ -978,7 +978,7 @@ namespace Zenrara
 
 		/// <summary>
 		/// When the name fails the symbol check, the character just before the caret is deleted.
-		/// That is usually the character just typed. The text before that deletion is what gets
+		/// That is usually the character just typed. The text after that deletion is what gets
 		/// returned.
 		/// </summary>
 		private string TestLabel(System.Windows.Forms.TextBox C)
@@ -992,6 +992,7 @@ namespace Zenrara
 				}
 				C.SelectionLength = 1;
 				C.SelectedText = "";
+				label = Module1e.Remove_trailing(C.Text);
 			}
 			return label;
 		}
