@@ -197,9 +197,9 @@ namespace Zenrara
           writetext.WriteLine("#Intercepts");
           foreach (PDElement v in ADRAW.Objects)
           {
-            // The zero test reads Value2 of the displayed group only, while the multiplier covers
-            // every group, e.g. "y ~ c(m1,m2) * 1".
-            if (v.IsVariable() && !IsZero(v.Value2))
+            // The intercept is left out only when Value2 is zero in every group, and the multiplier
+            // covers every group, e.g. "y ~ c(m1,m2) * 1".
+            if (v.IsVariable() && Enumerable.Range(0, value2ByGroup.GetLength(1)).Any(g => !IsZero(value2ByGroup[v.MyIndex - 1, g])))
             {
               // Export the intercept for this variable.
               writetext.WriteLine(v.NameOrCaption + " ~ " + PremultiplyByVec(value2ByGroup, v.MyIndex) + "1");
@@ -438,12 +438,12 @@ namespace Zenrara
         else
         {
           // At least one group has a non-blank label.
-          if (atLeastOneNumericLabel && !atLeastOneNonnumericLabel)
+          if (atLeastOneNumericLabel || atLeastOneNonnumericLabel)
           {
-            // The multiplier is a vector of constants. Replace the missing values in the vector with "NA"
+            // The multiplier is a vector of constants or labels. Replace the missing values in the vector with "NA"
             for (int groupNumber = 0; groupNumber < nGroups; groupNumber++)
             {
-              // Blanks become NA only when every non-blank label is numeric.
+              // Blanks become NA whether the non-blank labels are numeric or not.
               if (string.IsNullOrEmpty(nonblankLabels[groupNumber]))
               {
                 nonblankLabels[groupNumber] = "NA";
