@@ -51,7 +51,7 @@ namespace Zenrara
                 }
                 if (CDbfile.LockAmw(CDbfile.TheAmwFileName) != 0)
                 {
-                    return Module1b.ResultOkCancelError.BOC_OK;
+                    return Module1b.ResultOkCancelError.BOC_CANCEL;
                 }
                 MODULE1.Stow_current_group();
 
@@ -701,6 +701,7 @@ namespace Zenrara
             }
             catch (System.Exception ex)
             {
+                throw;
             }
         }
 
