@@ -1015,7 +1015,7 @@ namespace Zenrara.NSBayes
                 // the count and double the thinning ratio. With MaxRetain 1000, rows 2,4,...,1000
                 // move to rows 1..500, LSamplesWithBurnin becomes 500 and a ratio of 4 becomes 8,
                 // so the archive covers the same run at half the density.
-                int HalfOfMaxRetain = Convert.ToInt32(Module1.LSamplesWithBurnin / 2.0);
+                int HalfOfMaxRetain = Module1.LSamplesWithBurnin / 2;
                 for (int aTArchive = 1; aTArchive <= HalfOfMaxRetain; aTArchive++) {
                     int aTState = aTArchive * 2;
                     for (int aParameter = 1; aParameter <= Module1.gNParamPlus; aParameter++) {
