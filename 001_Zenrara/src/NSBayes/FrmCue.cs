@@ -33,6 +33,11 @@ namespace Zenrara.NSBayes
                 {
                     components.Dispose();
                 }
+
+                if (_t is object)
+                {
+                    _t.Dispose();
+                }
             }
 
             base.Dispose(disposing);
@@ -96,6 +101,8 @@ namespace Zenrara.NSBayes
                     // Unhooking the old timer before replacing it stops an earlier timer from
                     // hiding a newer message.
                     _t.Tick -= TT_Tick;
+                    _t.Stop();
+                    _t.Dispose();
                 }
 
                 _t = value;
