@@ -573,8 +573,8 @@ namespace Zenrara.NSBayes
 
         /// <summary>
         /// Runs the script's estimands over every snapshot from BurnIn+1 through gNSnapshot, fills
-        /// both grids and shows the form. Returns 0 on success and 1 when declaring or evaluating
-        /// the estimands fails, after a message box has been shown.
+        /// both grids and shows the form. Returns 0 on success or when the run is cancelled, and 1
+        /// when declaring or evaluating the estimands fails, after a message box has been shown.
         /// </summary>
         public int CustomEstimandClick2(CyveTia.FrmScript formScript, FrmProgress theFrmProgress, SyleLia.IEstimand scriptobject)
         {
@@ -615,13 +615,12 @@ namespace Zenrara.NSBayes
                 // the UI thread.
                 if (Module1.GetInputState() != 0)
                     Application.DoEvents();
-                // A true result from Flood ends the loop early. The rows of derivedSeries for
-                // snapshots not reached stay zero, yet the statistics below still use all mLN
-                // rows.
+                // A true result from Flood ends the run early, without computing or showing
+                // statistics, since the rows of derivedSeries for snapshots not reached are empty.
                 if (theFrmProgress.Flood(snapshot - nBurnIn, nSnapshot - nBurnIn + 1))
                 {
                     if (Module1.gMainForm.FormFromName("frmDerived") != null) FrmDerived.DefInstance.Close();
-                    break;
+                    return 0;
                 }
                 // Loads this snapshot's archived parameters into the model (archive rows are
                 // 0-based, parameters 1-based) and evaluates it before the script reads values
