@@ -819,6 +819,8 @@ namespace Zenrara.NSBayes
             // Window redraws stay frozen while the grid is redrawn for each printout. Passing 0
             // afterwards unfreezes them.
             Module1.LockWindowUpdate(Handle.ToInt32());
+            try
+            {
             for (int i = 0; i < ListGroups.Items.Count; i++)
             {
                 if (!ListGroups.GetItemChecked(i))
@@ -846,7 +848,11 @@ namespace Zenrara.NSBayes
                 }
 
             }
-            Module1.LockWindowUpdate(0);
+            }
+            finally
+            {
+                Module1.LockWindowUpdate(0);
+            }
 
         }
 
