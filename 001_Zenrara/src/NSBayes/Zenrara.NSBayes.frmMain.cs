@@ -160,14 +160,20 @@ namespace Zenrara.NSBayes
 			// progress window closes.
 			A.c9a3d036d229932f4bf721c5347770970.c48bf45caa5cc12568dc520f6c6b00a3b (this, false);
 			
-			cdf9ed34850a53913b4c140f7775292e9.Owner = this;
-			cdf9ed34850a53913b4c140f7775292e9.Show ();
-          
-			ComputeDerivedEstimands ();
-			cdf9ed34850a53913b4c140f7775292e9.Close ();
+			try
+			{
+				cdf9ed34850a53913b4c140f7775292e9.Owner = this;
+				cdf9ed34850a53913b4c140f7775292e9.Show ();
 
-			A.c9a3d036d229932f4bf721c5347770970.c48bf45caa5cc12568dc520f6c6b00a3b (this, true);
-			A.c9a3d036d229932f4bf721c5347770970.cf787556f8ec3360f6d2d8763c5fb5dc9 (c55b37cd3b3d7917ae0c8b2ae69e6f3d0, oldCheckState);
+				ComputeDerivedEstimands ();
+			}
+			finally
+			{
+				cdf9ed34850a53913b4c140f7775292e9.Close ();
+
+				A.c9a3d036d229932f4bf721c5347770970.c48bf45caa5cc12568dc520f6c6b00a3b (this, true);
+				A.c9a3d036d229932f4bf721c5347770970.cf787556f8ec3360f6d2d8763c5fb5dc9 (c55b37cd3b3d7917ae0c8b2ae69e6f3d0, oldCheckState);
+			}
 		}
 
 		internal void RunFitSummary ()
@@ -183,14 +189,20 @@ namespace Zenrara.NSBayes
 
 			A.c9a3d036d229932f4bf721c5347770970.c48bf45caa5cc12568dc520f6c6b00a3b (this, false);
 			
-			cdf9ed34850a53913b4c140f7775292e9.Owner = this;
-			cdf9ed34850a53913b4c140f7775292e9.Show ();
-          
-			ComputeFitSummary ();
-			cdf9ed34850a53913b4c140f7775292e9.Close ();
+			try
+			{
+				cdf9ed34850a53913b4c140f7775292e9.Owner = this;
+				cdf9ed34850a53913b4c140f7775292e9.Show ();
 
-			A.c9a3d036d229932f4bf721c5347770970.c48bf45caa5cc12568dc520f6c6b00a3b (this, true);
-			A.c9a3d036d229932f4bf721c5347770970.cf787556f8ec3360f6d2d8763c5fb5dc9 (c55b37cd3b3d7917ae0c8b2ae69e6f3d0, oldCheckState);
+				ComputeFitSummary ();
+			}
+			finally
+			{
+				cdf9ed34850a53913b4c140f7775292e9.Close ();
+
+				A.c9a3d036d229932f4bf721c5347770970.c48bf45caa5cc12568dc520f6c6b00a3b (this, true);
+				A.c9a3d036d229932f4bf721c5347770970.cf787556f8ec3360f6d2d8763c5fb5dc9 (c55b37cd3b3d7917ae0c8b2ae69e6f3d0, oldCheckState);
+			}
 		}
 
 		private void ComputeFitSummary()
