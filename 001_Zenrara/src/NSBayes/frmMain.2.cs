@@ -130,14 +130,14 @@ namespace Zenrara.NSBayes
 					}
 				}
 				// Each data value is followed by a tab, and a line break is written only when the
-				// column index equals g.vr_first_row - 1, so row breaks depend on the heading
-				// count matching g.vr_nvar.
+				// column index equals g.vr_nvar - 1, so each block ends its own row whatever
+				// the heading count.
 				for (int num3 = 0; num3 < g.vr_nblk; num3++)
 				{
 					for (int num2 = 0; num2 < g.vr_nvar; num2++)
 					{
 						streamWriter.Write(g.vr_result[num3, num2]);
-						if (num2 == g.vr_first_row - 1)
+						if (num2 == g.vr_nvar - 1)
 						{
 							streamWriter.WriteLine();
 						}
