@@ -17,13 +17,13 @@ namespace Zenrara.NSBayes
 			{
 				try
 				{
-					// Set before any child window closes, so code reacting to those closes can see
-					// that shutdown is under way.
-					BayesGlobals.ShuttingDown = true;
 					// When this flag is false the close is cancelled and no child windows are
 					// touched.
 					if (frmMain.c11ac8aa53faa7144e9e3c54ae86aa0bf)
 					{
+						// Set before any child window closes, so code reacting to those closes can see
+						// that shutdown is under way.
+						BayesGlobals.ShuttingDown = true;
 						Form form = frmMain.FindForm("frmSQLQuery");
 						if (form != null)
 						{
@@ -250,7 +250,7 @@ namespace Zenrara.NSBayes
 
 		private void ShowUndecided()
 		{
-			ToolAppearances appearancesSmall = ((ToolPropsBase)c.cdb2be371ccd01de6ee5a5f19c09aff7b.SharedProps).AppearancesSmall;
+			ToolAppearances appearancesSmall = ((ToolPropsBase)cdb2be371ccd01de6ee5a5f19c09aff7b.SharedProps).AppearancesSmall;
 			appearancesSmall.Appearance.Image = PictureUndecided.Image;
 			ToolAppearances appearancesLarge = ((ToolPropsBase)cdb2be371ccd01de6ee5a5f19c09aff7b.SharedProps).AppearancesLarge;
 			appearancesLarge.Appearance.Image = PictureUndecided.Image;
