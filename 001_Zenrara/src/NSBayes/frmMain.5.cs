@@ -198,12 +198,18 @@ namespace Zenrara.NSBayes
             // The progress window is shown without blocking, and DoEditRun checks it for
             // cancellation.
             cdf9ed34850a53913b4c140f7775292e9.Show();
-            DoEditRun();
-            cdf9ed34850a53913b4c140f7775292e9.Close();
+            try
+            {
+                DoEditRun();
+            }
+            finally
+            {
+                cdf9ed34850a53913b4c140f7775292e9.Close();
 
-            // If DoEditRun throws, this line is not reached, and the caller's handler runs with
-            // the window still hidden.
-            MenuModule.PM_SetVisib(this, true);
+                // If DoEditRun throws, this line is still reached before the caller's handler
+                // runs, so the window is shown again.
+                MenuModule.PM_SetVisib(this, true);
+            }
         }
 
         private void DoEditRun()
