@@ -218,7 +218,7 @@ namespace Zenrara.NSBayes
             Infragistics.Win.UltraWinToolbars.StateButtonTool eg = new Infragistics.Win.UltraWinToolbars.StateButtonTool("toolPrint", "");
             Infragistics.Win.Appearance eh = new Infragistics.Win.Appearance();
             Infragistics.Win.Appearance ei = new Infragistics.Win.Appearance();
-            string gz = "toolExit";
+            string gz = "lblClose";
             Infragistics.Win.UltraWinToolbars.LabelTool ej = new Infragistics.Win.UltraWinToolbars.LabelTool(gz);
             this.c73680b8d8f64128eaa9437ad012baae4 = new System.Windows.Forms.Label();
             this.c8868390326c81993d1111721789391f9 = new System.Windows.Forms.Label();
