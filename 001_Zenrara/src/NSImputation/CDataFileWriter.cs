@@ -175,7 +175,7 @@ namespace Zenrara.NSImputation
 			
 			int M = VariableNames.GetUpperBound(0);
 			
-			int outVariableCount = M + 3;
+			int outVariableCount = M;
 			int[] TypesWithBLanks = new int[outVariableCount];
 			string[] NamesWithBlanks = new string[outVariableCount];
 
@@ -185,12 +185,6 @@ namespace Zenrara.NSImputation
 				NamesWithBlanks[j - 1] = VariableNames[j];
 				TypesWithBLanks[j - 1] = VTypes[j];
 			}
-			NamesWithBlanks[M] = "CaseNo";
-			NamesWithBlanks[M + 1] = STR_IMPUTENO;
-			NamesWithBlanks[M + 2] = "CaseWt";
-			TypesWithBLanks[M] = 0;
-			TypesWithBLanks[M + 1] = 0;
-			TypesWithBLanks[M + 2] = 0;
 			
 			WriteHeader(OldSpssHandle, OldFileName, CompletedFileName, NamesWithBlanks, TypesWithBLanks, true, true, true);
 		}
@@ -212,14 +206,14 @@ namespace Zenrara.NSImputation
 			int i;
 			int FileFormat;
 			
-			if (string.Equals(CompletedFileName, CurrentCompletedFileName, System.StringComparison.OrdinalIgnoreCase))
+			if (string.Equals(CompletedFileName, CurrentCompletedFileName, System.StringComparison.OrdinalIgnoreCase) && OutFileFormat != FMT_NONE)
 			{
 				//   Output file already open
 				return 0;
 			}
 			CurrentCompletedFileName = CompletedFileName;
-			// The format is captured before CloseFileIfOpen resets it to FMT_NONE, so an append
-			// reopen can restore it below.
+			// The format is captured before CloseFileIfOpen resets it to FMT_NONE; an append
+			// reopen sets the format of the file being reopened below.
 			FileFormat = OutFileFormat;
 			CloseFileIfOpen();
 			
@@ -230,11 +224,13 @@ namespace Zenrara.NSImputation
 				if (IsSpssFile(CompletedFileName))
 				{
 					Chk(DataImputationSpssDioInterface.spssOpenAppend(CompletedFileName, ref spssOutHandle));
+					FileFormat = FMT_SPSSNEW;
 				}
 				else
 				{
 					
 					theStreamWriter = new System.IO.StreamWriter(CompletedFileName, true, System.Text.Encoding.Unicode);
+					FileFormat = FMT_TEXT;
 				}
 				
 				// An appended file keeps the column layout from its first header. The flags and
