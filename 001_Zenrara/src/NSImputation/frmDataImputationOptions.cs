@@ -253,10 +253,12 @@ namespace Zenrara.NSImputation
 		private void cmdOK_Click(System.Object eventSender, System.EventArgs eventArgs)
 		{
 			try {
-			// The three fields are parsed again here, not read from the validators, so OK with a
-			// field still flagged by ErrorProvider1 throws on a non-number and GEHandler reports
-			// it; an in-range check is not repeated, so a number outside its range is stored as
-			// typed.
+			// The three fields are validated again here, so OK with a field flagged by
+			// ErrorProvider1 keeps the form open and stores nothing; valid fields are then parsed
+			// and stored.
+			if (!ValidateNObservations(TextBoxNObservations) | !ValidateRmax(TextBoxRmax) | !ValidateTuning(textBoxTuning)) {
+				return;
+			}
 			this.SetOptions(
 			int.Parse(TextBoxNObservations.Text), 
 			double.Parse(TextBoxRmax.Text), 
