@@ -231,18 +231,18 @@ namespace Zenrara.NSMultipleGroups
 			// So we go through and ensure no constraints are present in
 			// a multi-group model.
 
-			// Clear labels up to the first path that is already set to 1.
+			// Clear all labels except paths that are already set to 1.
 			for (k = 1; k <= NObjects; k++)
 			{
 				// Comparing to "1" ignores case, so only the literal text 1 counts as a fixed
 				// path.
 				if (ModAcrossGroup.m_Elements[k].otype == Pd.PDElementType.o_type_path && string.Equals(ModAcrossGroup.m_Elements[k].Value1, "1", StringComparison.OrdinalIgnoreCase))
 				{
-					break;
+					continue;
 				}
 
-				// Every label before the first fixed path is cleared, whatever kind of element it
-				// is; later labels are kept.
+				// Every other label is cleared, whatever kind of element it
+				// is.
 				ModAcrossGroup.m_Elements[k].Value1 = "";
 			}
 
