@@ -110,15 +110,19 @@ internal class CDataSimulationDataFileWriter : IDisposable {
         }
 
         CurrentCompletedFileName = CompletedFileName;
-        // The format is saved before CloseFileIfOpen resets it to FMT_NONE, so a reopened file
-        // gets it back. It is the format of the file just closed, not of the file being reopened.
-        int tempFormat = OutFileFormat;
+        // The format of the file being opened is taken from its name, so a reopened file gets it
+        // back after CloseFileIfOpen resets OutFileFormat to FMT_NONE.
+        int tempFormat = IsSpssFile(CompletedFileName) ? FMT_SPSSNEW : FMT_TEXT;
         CloseFileIfOpen();
         // A reopened file is appended to with no new header. The column counts and names from the
         // most recent new header are kept.
         if (AlreadyWrittenTo(CompletedFileName)) {
             if (IsSpssFile(CompletedFileName)) {
                 Chk(DataImputationSpssDioInterface.spssOpenAppend(CompletedFileName, ref spssOutHandle));
+                spssOutVariableHandlesB0 = new double[NVariablesPlus+1];
+                for (int k = 0; k < NVariablesPlus; k++) {
+                    Chk(DataImputationSpssDioInterface.spssGetVarHandle(spssOutHandle, uNames[k], ref spssOutVariableHandlesB0[k]));
+                }
             } else {
                 FileNumber = FileSystem.FreeFile();
                 FileSystem.FileOpen(FileNumber, CompletedFileName, OpenMode.Append, OpenAccess.Default, OpenShare.Default, -1);
@@ -246,8 +250,8 @@ internal class CDataSimulationDataFileWriter : IDisposable {
 
 
     public void WriteModelRecordText(int SampleNo, double[] X, string groupName) {
-        // Writes only the values in X, the group and the sample number. No value is written for
-        // the CaseNo column, so when it is in the header the columns after the data shift left.
+        // Writes the values in X, the group and the sample number. The CaseNo column, when it is
+        // in the header, is left empty.
         for (int i = X.GetLowerBound(0); i <= X.GetUpperBound(0); i++) {
             if (i != X.GetLowerBound(0)) {
                 FileSystem.Print(FileNumber, ListSeparator);
@@ -258,6 +262,10 @@ internal class CDataSimulationDataFileWriter : IDisposable {
         if (!string.IsNullOrEmpty(groupName)) {
 
             FileSystem.Print(FileNumber, ListSeparator + groupName);
+        }
+
+        if (bCaseNo) {
+            FileSystem.Print(FileNumber, ListSeparator);
         }
 
         if (bSampleNo) {
@@ -280,6 +288,10 @@ internal class CDataSimulationDataFileWriter : IDisposable {
 
         if (!string.IsNullOrEmpty(groupName)) {
             Chk(DataImputationSpssDioInterface.spssSetValueChar(spssOutHandle, spssOutVariableHandlesB0[k], groupName));
+            k++;
+        }
+
+        if (bCaseNo) {
             k++;
         }
 
