@@ -140,14 +140,14 @@ namespace Zenrara.NSSpecSearch
 
         /// <summary>
         /// Returns the last, worst entry of the sorted best list for this parameter count. If
-        /// nothing has been kept yet it returns a value marked as worst, so the skip test in Across
-        /// never fires on an empty list.
+        /// the list is not yet full it returns a value marked as worst, so the skip test in Across
+        /// never fires while the list still has room.
         /// </summary>
         public static CFunctionValue WorstOfBest(int NParametersUsed)
         {
             CFunctionValue WorstOfBest;
             int n = NFound[NParametersUsed];
-            if (n > 0)
+            if (n > 0 && n >= ModSpecSearch.Current_NBest)
             {
                 WorstOfBest = Bestn[NParametersUsed, n];
             }
@@ -300,6 +300,14 @@ namespace Zenrara.NSSpecSearch
                     int R = 0;
                     string MOD = "";
                     string MODname = "";
+                    ModSpecSearch.FSaturated = new CFunctionValue();
+                    for (int s = 1; s <= gNModels; s++)
+                    {
+                        if ((Exhaustive[s].y_PackedSubset ?? "") == "SS0")
+                        {
+                            ModSpecSearch.FSaturated = Exhaustive[s];
+                        }
+                    }
                     int i, stopPending;
                     stopPending = gNModels;
                     for (i = 1; i <= stopPending; i++)
@@ -806,8 +814,8 @@ namespace Zenrara.NSSpecSearch
         public static bool HaveSaturatedFit()
         {
             // Returns false until a benchmark exists. After that it relies on FSaturated having
-            // been set while the grid was being filled.
-            return Benchmark != null ? ModSpecSearch.FSaturated.y_Status == 0 : false;
+            // been set before the grid rows were filled.
+            return Benchmark != null && ModSpecSearch.FSaturated != null ? ModSpecSearch.FSaturated.y_Status == 0 : false;
         }
 
 
