@@ -137,9 +137,11 @@ namespace Zenrara.NSSpecSearch
                 }
             }
 
-            // Drops the trailing "=". With N below 2 the string is empty and Substring gets a
-            // length of -1.
-            Result = Result.Substring(0, Result.Length - 1);
+            // Drops the trailing "=". With N below 2 the string is empty and is left as it is.
+            if (Result.Length > 0)
+            {
+                Result = Result.Substring(0, Result.Length - 1);
+            }
 
             return Result;
         }
