@@ -1,3 +1,4 @@
+using System;
 using System.Windows.Forms;
 
 namespace Zenrara.NSSpecSearch
@@ -13,7 +14,25 @@ namespace Zenrara.NSSpecSearch
         private void Class_Terminate_Renamed()
         {
             // m_F is null if SetForm was never called.
-            m_F.Cursor = OldMousePointer;
+            Form form = m_F;
+            Cursor cursor = OldMousePointer;
+            if (form == null || form.IsDisposed)
+                return;
+            if (form.InvokeRequired)
+            {
+                try
+                {
+                    form.BeginInvoke((MethodInvoker)delegate { form.Cursor = cursor; });
+                }
+                catch (InvalidOperationException)
+                {
+                    // The form's handle is gone; there is no cursor left to restore.
+                }
+            }
+            else
+            {
+                form.Cursor = cursor;
+            }
         }
         /// <summary>
         /// Restore hourglass on destruction.
