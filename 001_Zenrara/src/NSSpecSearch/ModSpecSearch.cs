@@ -629,9 +629,9 @@ public static bool AboutEqual(double x, double Y)
 	}
 	try
 	{
-		// When both values are 0 the ratio is NaN and the comparison is false, so exact zeros do
-		// not match here.
-		return Math.Abs(x - Y) / ax < 1E-10d;
+		// When both values are 0 the ratio would be NaN, so exact zeros are compared directly
+		// instead.
+		return ax == 0d ? x == Y : Math.Abs(x - Y) / ax < 1E-10d;
 	}
 	catch 
 	{
