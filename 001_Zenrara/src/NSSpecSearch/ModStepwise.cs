@@ -64,19 +64,18 @@ internal static class ModStepwise
     }
 
     /// <summary>
-    /// Runs the interchange search from only one subset size, 18, which fixes the number of
-    /// included parts. StepwiseBest must have at least 19 slots, so NOptional must be at least 17.
-    /// Every size is still reported afterwards.
+    /// Runs the interchange search from every subset size in turn, each of which fixes the number
+    /// of included parts. Every size is reported afterwards.
     /// </summary>
     public static void SimulatedAnnealing()
     {
         StepwiseInit();
         BranchBound.NDo = 0;
-        for (int size = 18; size <= 18; size = checked(size + 1))
+        for (int size = 1; size <= checked(ModSpecSearch.NOptional + 1); size = checked(size + 1))
         {
             gNPassesCompleted = 0;
-            // Interchange replaces StepwiseBest[18] in place through ref with the last accepted
-            // model, which need not be the best one ever seen.
+            // Interchange replaces StepwiseBest[size] in place through ref with the best model
+            // seen during the search.
             Interchange(ref StepwiseBest[size]);
         }
 
@@ -427,6 +426,8 @@ internal static class ModStepwise
             Temperature *= 0.9;
             gNPassesCompleted = checked(gNPassesCompleted + 1);
         }
+
+        CurrentF = bestEver;
     }
 
     /// <summary>
