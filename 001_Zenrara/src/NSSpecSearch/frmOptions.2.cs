@@ -896,12 +896,18 @@ namespace Zenrara.NSSpecSearch
 					ssglobal.Globals.RegSettings.SaveSettingD(reqs.StringTable.Get(121393), reqs.StringTable.Get(121463), Convert.ToDouble(this.chkShowNull.CheckState));
 					ssglobal.BusyCursor busyCursor = new ssglobal.BusyCursor();
 					ssglobal.RedrawLock redrawLock = new ssglobal.RedrawLock();
-					ssglobal.Helpers.ResortModels(frmSpecSearch.DefInstance.LatestSortCol);
-					frmPlot.DefInstance.UpdatePlot();
-					// The lock and busy cursor are released only on success; an exception skips
-					// these Dispose calls.
-					redrawLock.Dispose();
-					busyCursor.Dispose();
+					try
+					{
+						ssglobal.Helpers.ResortModels(frmSpecSearch.DefInstance.LatestSortCol);
+						frmPlot.DefInstance.UpdatePlot();
+					}
+					finally
+					{
+						// The lock and busy cursor are released whether or not re-sorting or
+						// plotting succeeds.
+						redrawLock.Dispose();
+						busyCursor.Dispose();
+					}
 				}
 				catch (Exception ex)
 				{
