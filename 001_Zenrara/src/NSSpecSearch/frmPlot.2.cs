@@ -1308,8 +1308,8 @@ namespace Zenrara.NSSpecSearch
 
             counter = NDisplayedPoints - 1;
 
-            xa = new double[xy.GetUpperBound(1) + 1];
-            ya = new double[xy.GetUpperBound(1) + 1];
+            xa = new double[NDisplayedPoints];
+            ya = new double[NDisplayedPoints];
             for (i = 0; i <= counter; i++)
             {
                 xa[i] = xy[0, i];
@@ -2241,7 +2241,7 @@ namespace Zenrara.NSSpecSearch
                             }
                         case "Close":
                             {
-                                HelpButtonPressed();
+                                MakeInvisible();
                                 Tool.Checked = false;
                                 break;
                             }
