@@ -311,8 +311,8 @@ namespace Zenrara
         }
         /// <summary>
         /// Main entry point for a toolbar or menu press. The order is: permission check, external
-        /// hook, Stop shortcut, re-entry guard, then push and release. The finally block always
-        /// clears the guard, even after an early return.
+        /// hook, Stop shortcut, re-entry guard, then push and release. The finally block clears
+        /// the guard only when this call set it.
         /// </summary>
         public static void Push_rel_button(ADRAW.Cmd NewButton)
         {
@@ -320,6 +320,7 @@ namespace Zenrara
             {
                 return;
             }
+            bool ownsBusyGuard = false;
 
             try
             {
@@ -351,6 +352,7 @@ namespace Zenrara
                         return;
                     }
                     push_rel_button_Busy = true;
+                    ownsBusyGuard = true;
                     if ((int)NewButton != ADRAW.old_button_number)
                     {
                         Show_short_explanation(Convert.ToInt32(NewButton));
@@ -389,7 +391,10 @@ namespace Zenrara
                 {
                     FocusOnMf();
                 }
-                push_rel_button_Busy = false;
+                if (ownsBusyGuard)
+                {
+                    push_rel_button_Busy = false;
+                }
             }
         }
 
