@@ -88,11 +88,33 @@ namespace Zenrara.TestLexer
 		}
 
 		/// <summary>
-		/// Instance state carried across token tags and across GetTags calls, so whether a token
-		/// counts as a parameter depends on which parenthesis was seen last, including one from an
-		/// earlier request.
+		/// State carried across token tags, so whether a token counts as a parameter depends on
+		/// which parenthesis was seen last; it is recomputed from the document text before each range.
 		/// </summary>
 		bool GetTags_ParenthesisPending = false;
+
+		private bool IsParenthesisPendingBefore(TextSnapshotRange snapshotRange)
+		{
+			bool pending = false;
+			if (snapshotRange.StartOffset > 0)
+			{
+				var before = new TextSnapshotRange(snapshotRange.Snapshot, TextRange.FromSpan(0, snapshotRange.StartOffset));
+				var priorTags = this.tokenTagAggregator.GetTags(new TextSnapshotRange[] { before });
+				if (priorTags != null)
+				{
+					foreach (var priorTag in priorTags)
+					{
+						if (priorTag.Tag.Token == null)
+							continue;
+						if (priorTag.Tag.Token.Key == "OpenParenthesis")
+							pending = true;
+						else if (priorTag.Tag.Token.Key == "CloseParenthesis")
+							pending = false;
+					}
+				}
+			}
+			return pending;
+		}
 
 		/// <summary>
 		/// Returns the <see cref="TagSnapshotRange{TTag}"/> instances for the specified collection of snapshot ranges and optional parameter.
@@ -123,6 +145,8 @@ namespace Zenrara.TestLexer
 			{
 				if (!snapshotRange.IsZeroLength)
 				{
+					GetTags_ParenthesisPending = IsParenthesisPendingBefore(snapshotRange);
+
 					// Get all the tagged tokens
 					var tokenTags = this.tokenTagAggregator.GetTags(new TextSnapshotRange[] { snapshotRange });
 					if (tokenTags != null)
