@@ -268,10 +268,13 @@ namespace Zenrara.TestLexer
 
 		private IParserErrorResult AdvanceToStatement(IParserState state)
 		{
-			// Advance once before scanning, so the token that failed is always consumed and
-			// recovery always moves forward. Without this, an error found at a delimiter could
-			// repeat at the same spot.
-			state.TokenReader.Advance();
+			// Advance once before scanning unless the token that failed is a delimiter, so
+			// recovery moves forward while a delimiter is kept for the root loop, which reads it
+			// as an empty statement and so cannot repeat the error at the same spot.
+			if (!this.statementDelimiter.CanMatch(state))
+			{
+				state.TokenReader.Advance();
+			}
 			while (!state.TokenReader.IsAtEnd)
 			{
 				// Stop in front of the delimiter rather than on it. The next pass of the root loop
