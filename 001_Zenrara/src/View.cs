@@ -81,7 +81,8 @@ namespace Zenrara
         public static void Show()
         {
           pd.MakeDiagramActive();
-          pd.ExecuteCommand(pd.View.Cmd.PropObject);
+          if (!pd.IsViewActive(pd.View.ViewWindow.PropertiesObject))
+          { pd.ExecuteCommand(pd.View.Cmd.PropObject); }
         }
         /// <summary>
         /// Close is called only when the panel is active. Calling Hide on a closed panel does
