@@ -733,9 +733,9 @@ namespace Zenrara
             }
             else
             {
-                // Slot 0 is never filled by CopyPathDiagramToSyntax, so a non-empty snapshot
-                // always has a null pds[0] and this returns true every time.
-                if ((pds.Length > 0) && pds[0] == null)
+                // Slot 0 is never filled by CopyPathDiagramToSyntax, so a snapshot holding only
+                // slot 0 means the previous PD had no objects.
+                if (pds.Length < 2)
                 {
                     Comment("Answer 'yes' because the previous PD had no objects.");
                     return true;
