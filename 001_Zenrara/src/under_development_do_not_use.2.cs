@@ -217,11 +217,11 @@ namespace Zenrara
                         public static void Show()
                         {
                             // The appearance tab is selected only in the else branch, when Visible
-                            // reports false for the options form.
+                            // reports true for the options form.
                             bool f = modFormMethods.Visible(Zenrara.NSSpecSearch.frmOptions.DefInstance);
 
                             bool val1 = f;
-                            if (val1)
+                            if (!val1)
                             {
                             }
                             else
@@ -288,12 +288,12 @@ namespace Zenrara
                     public static void Hide()
                     {
 
-                        // Close is called only in the else branch, when Visible reports false.
-                        // When the form is reported visible, nothing is done.
+                        // Close is called only in the else branch, when Visible reports true.
+                        // When the form is reported not visible, nothing is done.
                         bool f = modFormMethods.Visible(Zenrara.NSSpecSearch.frmPlot.DefInstance);
 
                         bool val1 = f;
-                        if (val1)
+                        if (!val1)
                         {
                         }
                         else
@@ -342,8 +342,8 @@ namespace Zenrara
                         Infragistics.Win.UltraWinToolbars.StateButtonTool f2;
 
                         // The toggle runs only in the else branch, that is, when Visible reports
-                        // false. When it reports true, nothing happens.
-                        if (f1)
+                        // true. When it reports false, nothing happens.
+                        if (!f1)
                         {
                         }
                         else
