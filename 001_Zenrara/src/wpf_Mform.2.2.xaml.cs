@@ -79,11 +79,11 @@ namespace Zenrara
                 DebugWrite("ParaPlotMatch ss == null");
                 return true;
             }
-            // A non-empty array whose slot 0 is null is treated as an unfilled cache and forces a
+            // An array whose first used slot (1) is null is treated as an unfilled cache and forces a
             // rebuild.
-            if (ss.Length != 0 && ss[0] == null)
+            if (ss.Length > 1 && ss[1] == null)
             {
-                DebugWrite("ParaPlotMatch ss[0] == null");
+                DebugWrite("ParaPlotMatch ss[1] == null");
                 return true;
             }
             if (saveState != CurrentState.statelabel)
