@@ -224,11 +224,13 @@ namespace Zenrara
                 return 1;
             }
 
-            // On a Variable2 tie, x1 goes after y1 when x1's Variable1 is unique, whatever y1
-            // holds. For that reason, two unique elements never compare as equal.
-            if (x1.Variable1.IsUniqueVariable())
+            // On a Variable2 tie, an element whose Variable1 is unique goes after one whose
+            // Variable1 is not.
+            bool u1 = x1.Variable1.IsUniqueVariable();
+            bool u2 = y1.Variable1.IsUniqueVariable();
+            if (u1 != u2)
             {
-                return 1;
+                return u1 ? 1 : -1;
             }
 
             if (string.CompareOrdinal(s1, s2) < 0)
