@@ -102,7 +102,7 @@ namespace Zenrara
                                     if (v.m.parameter1ParenPresent)
                                     {
                                         ReplaceSubstringIfNeeded(p1OffsetCurrent, v.m.parameter1Length, string2);
-                                        ReplaceSubstringIfNeeded(p2OffsetCurrent, v.m.parameter2Length, string1);
+                                        ReplaceSubstringIfNeeded(p2Offset.TranslateTo(syntaxEditor.Document.CurrentSnapshot, TextOffsetTrackingMode.Positive), v.m.parameter2Length, string1);
                                     }
                                     else
                                     {
