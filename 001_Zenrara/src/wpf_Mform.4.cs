@@ -195,9 +195,9 @@ namespace Zenrara
                     try
                     {
                         // WriteAsync returns before printing has finished. doc.Close then runs
-                        // right after the write has started.
+                        // once the write has completed.
+                        writer.WritingCompleted += (s, a) => doc.Close();
                         writer.WriteAsync(doc.GetFixedDocumentSequence(), c4c99b7d1d4330e0fa8b0e2145c750f48.PrintTicket);
-                        doc.Close();
                     }
                     catch (Exception ex)
                     {
@@ -210,7 +210,6 @@ namespace Zenrara
                 // lines above.
                 XpsDocument doc = new XpsDocument(cc5f8cfe63c43f1628d0edb26325c274b, FileAccess.Read);
                 FixedDocumentSequence imgDoc = doc.GetFixedDocumentSequence();
-                doc.Close();
                 WindowDocViewer docV = new WindowDocViewer();
 
                 docV.docViewer1.Document = imgDoc;
@@ -220,6 +219,7 @@ namespace Zenrara
                 docV.docViewer1.FitToMaxPagesAcross();
 
                 docV.ShowDialog();
+                doc.Close();
             }
 
 
@@ -443,8 +443,9 @@ namespace Zenrara
                                 }
                                 else
                                 {
-                                    foreach (System.Windows.Controls.MenuItem Item3 in Item2.Items)
+                                    foreach (object oItem3 in Item2.Items)
                                     {
+                                        System.Windows.Controls.MenuItem Item3 = oItem3 as System.Windows.Controls.MenuItem;
                                         if (Item3 is System.Windows.Controls.MenuItem)
                                         {
                                             if (Item3.IsMouseOver == true)
@@ -496,12 +497,12 @@ namespace Zenrara
                     foreach (System.Windows.Controls.ToolBar t in cb763ce5eaa0a8d3607bcf1cff148ae29.ToolBars)
                     {
                         t.Focus();
-                        // Each toolbar item is cast to ToggleButton, so a toolbar item of any
-                        // other type throws here. A hovered button with a null Tag also throws, at
-                        // the ToString call.
-                        foreach (System.Windows.Controls.Primitives.ToggleButton oCtrl in t.Items)
+                        // Only toolbar items that are ToggleButtons are checked; items of any
+                        // other type, and hovered buttons with a null Tag, are skipped.
+                        foreach (object oItem in t.Items)
                         {
-                            if ((oCtrl.IsMouseOver == true))
+                            System.Windows.Controls.Primitives.ToggleButton oCtrl = oItem as System.Windows.Controls.Primitives.ToggleButton;
+                            if ((oCtrl != null) && (oCtrl.IsMouseOver == true) && (oCtrl.Tag != null))
                             {
                                 if (!String.IsNullOrEmpty(oCtrl.Tag.ToString()))
                                 {
