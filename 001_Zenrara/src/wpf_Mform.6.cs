@@ -44,7 +44,7 @@ namespace Zenrara
             private void parseParentheses()
             {
                 ITextSnapshot ss = snapshot;
-                var text = ss.GetText(LineTerminator.CarriageReturnNewline);
+                var text = ss.GetText(LineTerminator.Newline);
                 if (text.Length == 0) return;
                 var levelCounter = 0;
                 int lastLocation = -1;
