@@ -803,7 +803,7 @@ namespace Zenrara
 					var XpsDocumentWriter = System.Printing.PrintQueue.CreateXpsDocumentWriter(thePrintDialog.PrintQueue);
 					try
 					{
-						XpsDocumentWriter.WriteAsync(theXpsDocument2.GetFixedDocumentSequence(), thePrintDialog.PrintTicket);
+						XpsDocumentWriter.Write(theXpsDocument2.GetFixedDocumentSequence(), thePrintDialog.PrintTicket);
 						theXpsDocument2.Close();
 					}
 					catch (Exception ex)
@@ -816,13 +816,13 @@ namespace Zenrara
 				// Previewing
 				var theXpsDocument3 = new System.Windows.Xps.Packaging.XpsDocument(XpsDocumentScratchFile, System.IO.FileAccess.Read);
 				FixedDocumentSequence aFixedDocumentSequence = theXpsDocument3.GetFixedDocumentSequence();
-				theXpsDocument3.Close();
 				var theWindowDocViewer = new WindowDocViewer();
 				theWindowDocViewer.docViewer.Document = aFixedDocumentSequence;
 				// The preview fits up to three pages side by side.
 				theWindowDocViewer.docViewer.MaxPagesAcross = 3;
 				theWindowDocViewer.docViewer.FitToMaxPagesAcross();
 				theWindowDocViewer.ShowDialog();
+				theXpsDocument3.Close();
 			}
 		}
 
