@@ -486,6 +486,7 @@ namespace ClassLibrary1
 				withBlock.Serialize(ms1, this);
 				ms1.Position = 0;
 				RetCDataView = ((CDataView)(withBlock.Deserialize(ms1)));
+				RetCDataView.rawDataDirectory = rawDataDirectory;
 			}
 			return RetCDataView;
 		}
