@@ -152,36 +152,33 @@ namespace ClassLibrary1
 			}
 			string text;
 
-			if (theControl.Tag != null)
+			if (theControl.Tag != null && Convert.ToString(theControl.Tag).IndexOf("/") != -1)
 			{
-				if (Convert.ToString(theControl.Tag).IndexOf("/") != -1)
+				text = CContextHelper.BestHtmFileName(Convert.ToString(theControl.Tag));
+				if (!string.IsNullOrEmpty(text))
 				{
-					text = CContextHelper.BestHtmFileName(Convert.ToString(theControl.Tag));
-					if (!string.IsNullOrEmpty(text))
-					{
-						return text;
-					}
-					int num = CContextHelper.GetWhatsThisContextID(theControl);
-					if (num == 0 || num == 999)
-					{
-						num = CContextHelper.GetHelpID(theControl);
-					}
-					if (num == 0 || num == 999)
-					{
-						Form containingForm = GetContainingForm(theControl);
-						if (containingForm != null)
-						{
-							num = CContextHelper.GetHelpID(containingForm);
-						}
-					}
-					if (num != 0 && num != 999)
-					{
-						string text2 = mContextHelper.HtmFileNameFromContextID(num.ToString());
-						if (!string.IsNullOrEmpty(text2) && Operators.CompareString(text2.ToLower(), ".htm", false) != 0 && Operators.CompareString(text2.ToLower(), ".html", false) != 0)
-						{
-							return text2;
-						}
-					}
+					return text;
+				}
+			}
+			int num = CContextHelper.GetWhatsThisContextID(theControl);
+			if (num == 0 || num == 999)
+			{
+				num = CContextHelper.GetHelpID(theControl);
+			}
+			if (num == 0 || num == 999)
+			{
+				Form containingForm = GetContainingForm(theControl);
+				if (containingForm != null)
+				{
+					num = CContextHelper.GetHelpID(containingForm);
+				}
+			}
+			if (num != 0 && num != 999)
+			{
+				string text2 = mContextHelper.HtmFileNameFromContextID(num.ToString());
+				if (!string.IsNullOrEmpty(text2) && Operators.CompareString(text2.ToLower(), ".htm", false) != 0 && Operators.CompareString(text2.ToLower(), ".html", false) != 0)
+				{
+					return text2;
 				}
 			}
 			if (theControl.Tag != null && Convert.ToString(theControl.Tag).StartsWith("see-"))
