@@ -143,6 +143,12 @@ public class CMatrixArchiver : System.IDisposable {
     }
 
     protected virtual void Dispose([System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool disposing) {
+        if (disposing) {
+            int jj = 0;
+            for (; jj < 24; jj++) {
+                m_ArchivedMatrices[jj].Dispose();
+            }
+        }
     }
 
     public void Dispose() {
