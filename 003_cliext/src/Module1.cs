@@ -1802,8 +1802,8 @@ internal partial class Module1
 	internal static void RemoveUnfittedModels(CEngine ce)
 	{
 		model previous = null;
-		// Unlinks models with nparams == -1, meaning never fitted. ce.last_model is not updated,
-		// so it can still point at a removed model.
+		// Unlinks models with nparams == -1, meaning never fitted. ce.last_model is moved back to
+		// the last model kept when the removed model was the last one.
 		for (model model = ce.first_model; model != null; model = model.next)
 		{
 			if (model.nparams == -1)
@@ -1815,6 +1815,10 @@ internal partial class Module1
 				else
 				{
 					ce.first_model = model.next;
+				}
+				if ((object)model == ce.last_model)
+				{
+					ce.last_model = previous;
 				}
 			}
 			else
