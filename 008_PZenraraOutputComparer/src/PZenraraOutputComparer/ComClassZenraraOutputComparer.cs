@@ -2,6 +2,7 @@ using System;
 using System.Windows.Forms;
 using System.Xml;
 using System.Globalization;
+using System.Linq;
 using PZenraraOutputComparer;
 
 namespace PZenraraOutputComparer
@@ -722,7 +723,7 @@ namespace PZenraraOutputComparer
         {
             string innerText;
 
-            foreach (object childObj in aNode.ChildNodes)
+            foreach (object childObj in aNode.ChildNodes.Cast<object>().ToList())
             {
                 if (childObj is XmlElement)
                 {
@@ -885,6 +886,7 @@ namespace PZenraraOutputComparer
                 msg += Environment.NewLine;
                 msg += ex.StackTrace;
                 MessageBox.Show(msg);
+                bRet = false;
             }
             return bRet;
         }
