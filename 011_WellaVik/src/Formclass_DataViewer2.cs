@@ -1281,6 +1281,7 @@ namespace WellaVik
         catch
         {
             ClearGridOfData();
+            throw;
         }
     }
 
