@@ -84,7 +84,7 @@ namespace SyleLia
                     {
                         System.Diagnostics.Trace.Assert(!string.IsNullOrEmpty(GroupVariableName), ClassLibrary1.Rr.NoTranslate("Should not occur. There grouping variable name has been specified."));
                     }
-                    if (groupingVariableValue.GetType() == typeof(string))
+                    if (groupingVariableValue is string)
                     {
                         // A non-empty string value gives a nonzero type (its length), and numeric
                         // values give zero.
