@@ -826,11 +826,10 @@ namespace PXMLPackager3
                 return null;
             }
 
-            if (ToNode.HasChildNodes)
+            if (ToNode.SelectSingleNode("*") != null)
             {
-                // The new section goes in front of the existing first child. This assumes that
-                // child is an element, because a text node would fail the cast.
-                return StartSectionBefore((XmlElement)ToNode.FirstChild, nType, NodeCaption, Caption, HelpID);
+                // The new section goes in front of the existing first child element.
+                return StartSectionBefore((XmlElement)ToNode.SelectSingleNode("*"), nType, NodeCaption, Caption, HelpID);
             }
             else
             {
@@ -1003,10 +1002,10 @@ namespace PXMLPackager3
                 return;
             }
 
-            // The lookup relies on the colgroup being the table's first child, as StartTable and
-            // StartTableH create it. ColumnNumber is a 0-based index into the cols.
-            XmlElement XcolgroupNode = (XmlElement)TableNode.FirstChild;
-            XmlElement XcolNode = (XmlElement)XcolgroupNode.ChildNodes[ColumnNumber];
+            // The lookup relies on the colgroup that StartTable and StartTableH create in the
+            // table. ColumnNumber is a 0-based index into the cols.
+            XmlElement XcolgroupNode = (XmlElement)TableNode.SelectSingleNode("colgroup");
+            XmlElement XcolNode = (XmlElement)XcolgroupNode.SelectNodes("col")[ColumnNumber];
             XcolNode.SetAttribute("colID", sColumnID);
         }
 
