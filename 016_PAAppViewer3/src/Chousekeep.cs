@@ -111,11 +111,12 @@ namespace PAAppViewer3
         {
             Formclass_frmMain.Config.NamesLabels = Module1.gPersistNamesLabels;
             Formclass_frmMain.Config.Case = Module1.gPersistCase;
-            Formclass_frmMain.Config.Top = F.Top;
-            Formclass_frmMain.Config.Left = F.Left;
-            Formclass_frmMain.Config.Height = F.Height;
-            Formclass_frmMain.Config.Width = F.Width;
-            Formclass_frmMain.Config.WindowState = (int)F.WindowState;
+            var b = F.WindowState == FormWindowState.Normal ? F.Bounds : F.RestoreBounds;
+            Formclass_frmMain.Config.Top = b.Top;
+            Formclass_frmMain.Config.Left = b.Left;
+            Formclass_frmMain.Config.Height = b.Height;
+            Formclass_frmMain.Config.Width = b.Width;
+            Formclass_frmMain.Config.WindowState = (int)(F.WindowState == FormWindowState.Minimized ? FormWindowState.Normal : F.WindowState);
         }
     }
 }
