@@ -174,8 +174,9 @@ namespace PAAppViewer3
                         IHTMLDOMNode withBlock6;
                         withBlock6 = (IHTMLDOMNode)eScrollClone;
                         eHeaderDivClone = (IHTMLElement)withBlock6.appendChild(((IHTMLDOMNode)eHeaderDiv).cloneNode(false));
-                        foreach (IHTMLElement eTableHeader in ((IHTMLDOMNode)eHeaderDiv).childNodes)
+                        for (int h = 0; h < ((IHTMLDOMNode)eHeaderDiv).childNodes.length; h++)
                         {
+                            IHTMLElement eTableHeader = (IHTMLElement)((IHTMLDOMNode)eHeaderDiv).childNodes.item(h);
                             IHTMLDOMNode withBlock7;
                             IHTMLDOMNode withBlock8;
                             withBlock7 = (IHTMLDOMNode)eHeaderDivClone;
@@ -188,6 +189,7 @@ namespace PAAppViewer3
                             if (((IHTMLDOMNode)eTableHeader).childNodes.length == 1)
                             {
                                 withBlock8.removeNode(true);
+                                h--;
                             }
                         }
                     }
