@@ -61,7 +61,7 @@ namespace PAAppViewer3
                     // points. Any other unit falls back to 5.
                     string s = Convert.ToString(rule.paddingLeft);
                     // VB_Right throws when the string is shorter than two characters.
-                    if (string.Equals(VB_Right(s, 2), "pt", StringComparison.OrdinalIgnoreCase))
+                    if (s.Length >= 2 && string.Equals(VB_Right(s, 2), "pt", StringComparison.OrdinalIgnoreCase))
                     {
                         s = VB_Left(s, s.Length - 2);
                     }
