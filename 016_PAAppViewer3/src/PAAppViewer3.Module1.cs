@@ -81,7 +81,11 @@ namespace PAAppViewer3
 						G.Name = ModUtilities.GetTheAttribute(t2, ("groupname"));
 						foreach (dynamic a3 in ((mshtml.IHTMLDOMNode)t2).childNodes)
 						{
-							mshtml.IHTMLElement t3 = (mshtml.IHTMLElement)a3;
+							mshtml.IHTMLElement t3 = a3 as mshtml.IHTMLElement;
+							if (t3 == null)
+							{
+								continue;
+							}
 							{
 								var withVar = new CVariable();
 								withVar.Name = ModUtilities.GetTheAttribute(t3, ("vname"));
