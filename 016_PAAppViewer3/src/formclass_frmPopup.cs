@@ -488,8 +488,11 @@ namespace PAAppViewer3
     
     void formclass_frmPopup_FormClosing(object sender, FormClosingEventArgs e)
     {
-        this.Hide();
-        e.Cancel = true;
+        if (e.CloseReason == CloseReason.UserClosing)
+        {
+            this.Hide();
+            e.Cancel = true;
+        }
 
     }
     
