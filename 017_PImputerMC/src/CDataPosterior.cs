@@ -160,7 +160,16 @@ internal class CDataPosterior : IDisposable
                 {
 
                     // conditionalProbabilities is indexed 0-based for both index variables
-                    point = ((conditionalProbabilities[mVariable1Number - mNumberOfVariables - 1, mCase1Number - 1], conditionalProbabilities[mVariable2Number - mNumberOfVariables - 1, mCase2Number - 1]));
+                    // An ordinary variable in the pair is read from the sampler instead
+                    point = default;
+                    if (mVariable1Number > mNumberOfVariables)
+                        point.x = conditionalProbabilities[mVariable1Number - mNumberOfVariables - 1, mCase1Number - 1];
+                    else
+                        ModGibbs.ECheck(ModGibbs.gib.DS_DataScalar(m_groupNumber, mCase1Number, mVariable1Number, ref point.x));
+                    if (mVariable2Number > mNumberOfVariables)
+                        point.y = conditionalProbabilities[mVariable2Number - mNumberOfVariables - 1, mCase2Number - 1];
+                    else
+                        ModGibbs.ECheck(ModGibbs.gib.DS_DataScalar(m_groupNumber, mCase2Number, mVariable2Number, ref point.y));
                     mPlotForm.AddPointBivariate(point.x, point.y);
                     break;
                 }
