@@ -25,4 +25,15 @@ public class OutputComparerTests
         Assert.False(comparer.FilesMatch(a, c));
         Assert.Contains("0.7123", comparer.GetMismatchDescription());
     }
+
+    [Fact]
+    public void EveryBrWrappingTextComparesLikeAnEmptyBrAndItsText()
+    {
+        string a = Path.Combine(Path.GetTempPath(), "br1.ZenraraOutput");
+        string b = Path.Combine(Path.GetTempPath(), "br2.ZenraraOutput");
+        File.WriteAllText(a, "<html><head><title>a</title></head><body><p>x<br>one</br><br>two</br></p></body></html>");
+        File.WriteAllText(b, "<html><head><title>b</title></head><body><p>x<br/>one<br/>two</p></body></html>");
+
+        Assert.True(new ComClassZenraraOutputComparer().FilesMatch(a, b));
+    }
 }
