@@ -426,9 +426,9 @@ namespace Zenrara
             // same variable2X, same variable2Y
             else
             {
-                // This checks only x, so compare(x, y) and compare(y, x) can both return +1 when
-                // both sources are unique variables.
-                if (x.Variable1.IsUniqueVariable()) return +1;
+                bool uniqueX = x.Variable1.IsUniqueVariable();
+                bool uniqueY = y.Variable1.IsUniqueVariable();
+                if (uniqueX != uniqueY) return uniqueX ? +1 : -1;
 
                 if (string.CompareOrdinal(variable1X, variable1Y) < 0) return -1;
                 else if (string.CompareOrdinal(variable1X, variable1Y) > 0) return +1;
