@@ -60,7 +60,6 @@ namespace Zenrara
                                 TextSnapshotOffset my_current_offset_date1 = my_original_offset_date1.TranslateTo(editor.Document.CurrentSnapshot, TextOffsetTrackingMode.Inclusive);
 
                                 TextSnapshotOffset my_original_offset_date2 = new TextSnapshotOffset(snapshot, i.M.Parameter2Offset);
-                                TextSnapshotOffset my_current_offset_date2 = my_original_offset_date2.TranslateTo(editor.Document.CurrentSnapshot, TextOffsetTrackingMode.Inclusive);
                                 // With means and intercepts on, an exogenous variable carries two
                                 // parameters in the text: the mean comes first, then the variance.
                                 // Value2 holds the mean and Value1 holds the variance.
@@ -90,7 +89,7 @@ namespace Zenrara
                                     if (i.M.Parameter1ParenPresent)
                                     {
                                         EditorReplaceText(my_current_offset_date1, i.M.Parameter1Length, s1);
-                                        EditorReplaceText(my_current_offset_date2, i.M.Parameter2Length, s2);
+                                        EditorReplaceText(my_original_offset_date2.TranslateTo(editor.Document.CurrentSnapshot, TextOffsetTrackingMode.Inclusive), i.M.Parameter2Length, s2);
                                     }
                                     else
                                     {
