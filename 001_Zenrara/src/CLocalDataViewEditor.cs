@@ -75,6 +75,7 @@ namespace Zenrara
         public static void ShowDataViewEditor(int groupNumber, string variableName)
         {
             CreateDataViewEditorFormIfNeeded(groupNumber);
+            if (theDataViewEditorForm == null) return;
             theDataViewEditorForm.CopyObjectToWindow();
             theDataViewEditorForm.SelectDatasetVariable(variableName);
             MODULE1.Show_wf_over_mainform(theDataViewEditorForm);
