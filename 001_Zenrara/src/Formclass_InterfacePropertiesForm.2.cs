@@ -629,7 +629,9 @@ namespace Zenrara
 
 					HelpHelper.AddHelpRequestedHandlers(this, new HelpEventHandler(HandleHelpRequested));
 
+					allowListBoxEvents = false;
 					UpdateColorsCombo();
+					allowListBoxEvents = true;
 
 					LoadSyntaxTab();
 
