@@ -924,9 +924,15 @@ namespace Zenrara.NSSpecSearch
 				{
 					ssglobal.BusyCursor busyCursor = new ssglobal.BusyCursor();
 					ssglobal.RedrawLock redrawLock = new ssglobal.RedrawLock();
-					ssglobal.Helpers.ResortModels(frmSpecSearch.DefInstance.LatestSortCol);
-					redrawLock.Dispose();
-					busyCursor.Dispose();
+					try
+					{
+						ssglobal.Helpers.ResortModels(frmSpecSearch.DefInstance.LatestSortCol);
+					}
+					finally
+					{
+						redrawLock.Dispose();
+						busyCursor.Dispose();
+					}
 					frmPlot.DefInstance.UpdatePlot();
 					// Here the state is saved last, so a failure while re-sorting or plotting
 					// leaves the previous value stored.
