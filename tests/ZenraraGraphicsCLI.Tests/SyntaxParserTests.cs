@@ -69,6 +69,14 @@ public class SyntaxParserTests
     }
 
     [Fact]
+    public void AStatementCutShortAtTheLineEndKeepsTheNextStatement()
+    {
+        ILLParseData data = Parse("y =\nx1 <> x2");
+        Assert.Single(data.Errors);
+        Assert.Contains("Covariances[x1 x2]", Tree(data.Ast));
+    }
+
+    [Fact]
     public void ACommentOrBlankAtTheEndIsNoError()
     {
         Assert.Empty(Parse("x1 (v1) {note} ").Errors);
