@@ -127,6 +127,23 @@ public class SpecificationSearchTests
     }
 
     [Fact]
+    public void AnnealingWithTwoOptionalPathsListsTheBestModelOfEachSize()
+    {
+        using (ZenraraEngine sem = TwoOptionalPaths())
+        {
+            SetUp(sem, 0);
+            BranchBound.gNModels = 0;
+            BranchBound.Exhaustive = new CFunctionValue[4 + BranchBound.NPotentialBenchmarks + 1];
+
+            ModStepwise.SimulatedAnnealing();
+
+            // One model for each number of optional paths left free: none, one (the strong path x1), both.
+            Assert.Equal(3, BranchBound.gNModels);
+            Assert.Equal(new[] { "\u0001\u0002", "\u0002", "" }, Enumerable.Range(1, 3).Select(i => BranchBound.Exhaustive[i].y_PackedSubset));
+        }
+    }
+
+    [Fact]
     public void ScreePlotOfTwoTiedSmallestModelsShowsOnlyTheChangeItComputed()
     {
         ModSpecSearch.ColumnInfo = new CColumnStuff[14];
