@@ -224,6 +224,11 @@ namespace Zenrara.NSImputation
 				if (IsSpssFile(CompletedFileName))
 				{
 					Chk(DataImputationSpssDioInterface.spssOpenAppend(CompletedFileName, ref spssOutHandle));
+					spssOutVariableHandles = new double[NVariablesPlus + 1];
+					for (i = 1; i <= NVariablesPlus; i++)
+					{
+						Chk(DataImputationSpssDioInterface.spssGetVarHandle(spssOutHandle, uNames0B[i - 1], ref spssOutVariableHandles[i]));
+					}
 					FileFormat = FMT_SPSSNEW;
 				}
 				else
