@@ -50,6 +50,27 @@ namespace BayesTools.Tests
         }
 
         [Fact]
+        public void CompletedDataFileTakenUpAgainAfterAnotherFileFailedGetsItsRecords()
+        {
+            string file = TempFile("reopened.txt");
+            CDataFileWriter.STR_CASENO = "CaseNo";
+            CDataFileWriter.STR_IMPUTENO = "ImputeNo";
+            CDataFileWriter.STR_CASEWT = "CaseWt";
+            int[] types = { 0 };
+            int[] map = { 0, 1 };
+            using (CDataFileWriter w = new CDataFileWriter())
+            {
+                Assert.Equal(0, w.WriteHeader(0, "data.ZenraraRecode", file, new[] { "x" }, types, true, true, true));
+                w.WriteDataRecord(1, types, new[] { 0.5 }, null, 1, new[] { 0.5 }, map, -1.79E+308);
+                // Another group's file cannot be made; the first file is then taken up again.
+                Assert.Equal(1, w.WriteHeader(0, "data.ZenraraRecode", Path.Combine(file, "no-such-folder", "f.txt"), new[] { "x" }, types, true, true, true));
+                Assert.Equal(0, w.WriteHeader(0, "data.ZenraraRecode", file, new[] { "x" }, types, true, true, true));
+                w.WriteDataRecord(2, types, new[] { 1.5 }, null, 1, new[] { 1.5 }, map, -1.79E+308);
+            }
+            Assert.Equal(new[] { "x\tCaseNo\tImputeNo\tCaseWt", "0.5\t1\t1\t1", "1.5\t1\t2\t1" }, File.ReadAllLines(file, Encoding.Unicode));
+        }
+
+        [Fact]
         public void SimulatedSamplesAreTabSeparatedWithGroupAndSampleNumber()
         {
             string file = TempFile("simulated.txt");
