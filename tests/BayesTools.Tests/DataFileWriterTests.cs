@@ -71,6 +71,20 @@ namespace BayesTools.Tests
         }
 
         [Fact]
+        public void ImputationOptionsOutsideTheirRangeAreNotKept()
+        {
+            double rMax = AF.Options.ImputationOptions.RMax;
+            using (frmDataImputationOptions form = new frmDataImputationOptions())
+            {
+                form.Show();
+                form.Init();
+                form.TextBoxRmax.Text = "2";
+                form.cmdOK.PerformClick();
+                Assert.Equal(rMax, AF.Options.ImputationOptions.RMax);
+            }
+        }
+
+        [Fact]
         public void SimulatedSamplesAreTabSeparatedWithGroupAndSampleNumber()
         {
             string file = TempFile("simulated.txt");
