@@ -251,15 +251,19 @@ Partial Class formclass_frmMain
             eCaptionRow = eCaption.appendChild(eElement2.firstChild.cloneNode(False))
             MoveChildren(eCaptionRow, eElement2.firstChild, nCloneColumn)
             eBody = eSubmatrix.appendChild(eRows1.cloneNode(False))
-            For Each eCell In eRows1.childNodes
+            Dim r As Integer = 0
+            Do While r < eRows1.childNodes.length
+                eCell = eRows1.childNodes.item(r)
                 eCell1 = eBody.appendChild(eCell.cloneNode(False))
                 Call MoveChildren(eCell1, eCell, nCloneColumn)
                 ' A row left holding only one node after the move is dropped from the remaining
                 ' table.
                 If eCell.childNodes.length = 1 Then
                     eCell.removeNode(True)
+                    r -= 1
                 End If
-            Next eCell
+                r += 1
+            Loop
             With CType(eMatrix, IHTMLDOMNode)
                 ' Inserting before the original caption keeps the subtables in column order ahead
                 ' of the remainder.
