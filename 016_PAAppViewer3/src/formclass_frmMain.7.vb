@@ -169,7 +169,7 @@ L0:     Return sDefault
             s = e.paddingLeft
             ' A left padding such as "4pt" gives "4" and selects index 4. Any unit other than pt
             ' falls back to 5.
-            If VB_Right(s, 2) = "pt" Then
+            If Len(s) >= 2 AndAlso VB_Right(s, 2) = "pt" Then
                 s = VB_Left(s, Len(s) - 2)
             Else
                 s = "5"
