@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Reflection;
 using ClassLibrary1;
 using LD;
 using MiscZenraraTypes;
@@ -148,5 +149,45 @@ public class ImputerTests
         Assert.Equal("*", imputer.TestGetPosteriorPredictiveGridEntry(1, 2));
         Assert.Equal("<<", imputer.TestGetPosteriorPredictiveGridEntry(2, 2));
         imputer.Dispose();
+    }
+
+    [Fact]
+    public void AJointPlotOfAnOrdinaryVariableAndAGroupProbabilityTakesBoth()
+    {
+        CGibbsGroup.FlagClustering = true;
+        CGibbsGroup.NGroups = 2;
+        CGibbsGroup.GroupingVariableName = "g";
+        CGibbsGroup.GroupingVariableType = 1;
+        CGibbsGroup.GroupValuesString = new[] { "a", "b" };
+        CImputerMC imputer = null;
+        IDisposable plotter = null;
+        try
+        {
+            CDataView view = new CDataView();
+            view.AddGenericVariable("x");
+            imputer = Imputer("g,x\na,-5\nb,5\n,4.8\n", view);
+            CGibbsGroup group = CGibbsGroup.GetGibbsGroupB1(1);
+            // As the pick window does it for a Ctrl pick of two cells: case 1 of x, and case 1 of the first group probability.
+            plotter = (IDisposable)Activator.CreateInstance(typeof(CImputerMC).Assembly.GetType("PImputerMC.CDataPosterior"), group.GetNVariables());
+            void Call(string name, params object[] args) => plotter.GetType().GetMethod(name, BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic).Invoke(plotter, args);
+            Call("SetCase1Number", 1);
+            Call("SetCase2Number", 1);
+            Call("SetVariable1NumberAndName", 1, "x");
+            Call("SetVariable2NumberAndName", group.GetNVariables() + 1, "p1");
+            Call("SetGibbsGroup", group);
+            Call("InitBivariate");
+            CZenraraRanGen rng = new CZenraraRanGen();
+            rng.Initialize(7);
+            CGibbsGroup.ImputeGroupMembership(new[] { 1.0, 1.0 }, new double[2], new[] { new[] { -5.0 }, new[] { 5.0 } }, new[] { new[] { 1.0 }, new[] { 1.0 } }, rng);
+            Assert.Equal(new[] { -5.0 }, FrmPosterior.GetInstance.mX);
+            Assert.Equal(new[] { 1.0 }, FrmPosterior.GetInstance.mY);
+        }
+        finally
+        {
+            plotter?.Dispose();
+            imputer?.Dispose();
+            CGibbsGroup.FlagClustering = false;
+            CGibbsGroup.NGroups = 0;
+        }
     }
 }
