@@ -41,12 +41,12 @@ public class ViewerTests
                "<div ntype=\"matrices\" nodecaption=\"Matrices\">" + Matrix(name) + "</div></div></div></div>";
     }
 
-    private static Formclass_frmMain Open()
+    private static Formclass_frmMain Open(string cellRule = "TD { padding-left: 5pt; padding-right: 5pt; }")
     {
         string file = Path.Combine(Path.GetTempPath(), "viewertest.ZenraraOutput");
         File.WriteAllText(file,
             "<!DOCTYPE html>\n<html lang=\"en\">\n  <head>\n    <meta charset=\"utf-8\" />\n    <title>viewertest</title>\n" +
-            "    <style>TD { padding-left: 5pt; padding-right: 5pt; }\n.B2 { border-bottom-style: solid; }\ntable { border-style: none; }</style>\n  </head>\n  <body>\n" +
+            "    <style>" + cellRule + "\n.B2 { border-bottom-style: solid; }\ntable { border-style: none; }</style>\n  </head>\n  <body>\n" +
             "    <div nodecaption=\"viewertest.amw\" ntype=\"top\" version=\"10\" decimals=\"3\">\n      <h1>viewertest.amw</h1>\n" +
             "      <div ntype=\"globalsummary\" nodecaption=\"Analysis Summary\"><h2>Analysis Summary</h2></div>\n" +
             "      <div ntype=\"groups\" nodecaption=\"Groups\"><div ntype=\"group\" nodecaption=\"Group number 1\">" +
@@ -160,6 +160,22 @@ public class ViewerTests
             Assert.Single(blocks);
             Assert.Equal("", ModUtilities.GetTheAttribute(blocks[0], "partition"));
             Assert.Equal(before, blocks[0].innerText);
+        }
+        finally
+        {
+            f.Close();
+        }
+    }
+
+    [Fact]
+    public void AReportWhoseCellRuleHasNoLeftPaddingStillLoads()
+    {
+        Formclass_frmMain f = Open("TD { padding-right: 5pt; }");
+        try
+        {
+            Assert.Equal(new[] { "Default model", "Model 2" }, f.TreeModels.Nodes.Cast<TreeNode>().Select(n => n.Text));
+            Assert.Equal(5, f.ComboBoxSpacing.SelectedIndex);
+            Assert.True(f.ButtonTableRules.Checked);
         }
         finally
         {
