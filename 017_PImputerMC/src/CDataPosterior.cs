@@ -150,7 +150,12 @@ internal class CDataPosterior : IDisposable
                 {
 
                     // conditionalProbabilities is indexed 0-based for both index variables
-                    value = conditionalProbabilities[mVariable1Number - mNumberOfVariables - 1, mCase1Number - 1];
+                    // An ordinary variable, picked after a pair that set up this path, is read from the sampler
+                    value = default;
+                    if (mVariable1Number > mNumberOfVariables)
+                        value = conditionalProbabilities[mVariable1Number - mNumberOfVariables - 1, mCase1Number - 1];
+                    else
+                        ModGibbs.ECheck(ModGibbs.gib.DS_DataScalar(m_groupNumber, mCase1Number, mVariable1Number, ref value));
                     mPlotForm.AddPointUnivariate(value);
                     break;
                 }
