@@ -181,6 +181,11 @@ public class ImputerTests
             CGibbsGroup.ImputeGroupMembership(new[] { 1.0, 1.0 }, new double[2], new[] { new[] { -5.0 }, new[] { 5.0 } }, new[] { new[] { 1.0 }, new[] { 1.0 } }, rng);
             Assert.Equal(new[] { -5.0 }, FrmPosterior.GetInstance.mX);
             Assert.Equal(new[] { 1.0 }, FrmPosterior.GetInstance.mY);
+            // Then a plain pick of x alone, which reuses that plotter; the window redraws at most five times a second.
+            Call("InitUnivariate");
+            System.Threading.Thread.Sleep(250);
+            CGibbsGroup.ImputeGroupMembership(new[] { 1.0, 1.0 }, new double[2], new[] { new[] { -5.0 }, new[] { 5.0 } }, new[] { new[] { 1.0 }, new[] { 1.0 } }, rng);
+            Assert.Equal(new[] { -5.0 }, FrmPosterior.GetInstance.mX);
         }
         finally
         {
