@@ -28,10 +28,10 @@ namespace Zenrara
         private void Window_Loaded()
         {
             EnsureVisualStyles();
-            cb8703570f3f86e173b1cf2eff9293d30.SelectionMarginBackground = Brushes.LightGray;
+            editor.SelectionMarginBackground = Brushes.LightGray;
             // The outlining margin copies the selection margin brush so that the two margins show
             // as one grey strip.
-            cb8703570f3f86e173b1cf2eff9293d30.OutliningMarginBackground = cb8703570f3f86e173b1cf2eff9293d30.SelectionMarginBackground;
+            editor.OutliningMarginBackground = editor.SelectionMarginBackground;
 
             var show_tree = ClassLibrary1.Technical.ParseTree();
             if (show_tree == false)

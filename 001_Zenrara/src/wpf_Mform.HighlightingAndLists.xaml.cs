@@ -42,8 +42,8 @@ namespace Zenrara {
 
         //set background, foreground, caret
         internal void ApplyEditorColors() {
-            cb8703570f3f86e173b1cf2eff9293d30.Background = new System.Windows.Media.SolidColorBrush(A.c68968e7e6ccbd7fc08f6bfdf74236adc.c5b8c1dde806db1a8098416aca2b641ac(A.cf72357adbae016c7acda318ce359a10c.DefaultBackcolor));
-            cb8703570f3f86e173b1cf2eff9293d30.Foreground = new System.Windows.Media.SolidColorBrush(A.c68968e7e6ccbd7fc08f6bfdf74236adc.c5b8c1dde806db1a8098416aca2b641ac(A.cf72357adbae016c7acda318ce359a10c.DefaultForecolor));
+            editor.Background = new System.Windows.Media.SolidColorBrush(A.c68968e7e6ccbd7fc08f6bfdf74236adc.c5b8c1dde806db1a8098416aca2b641ac(A.cf72357adbae016c7acda318ce359a10c.DefaultBackcolor));
+            editor.Foreground = new System.Windows.Media.SolidColorBrush(A.c68968e7e6ccbd7fc08f6bfdf74236adc.c5b8c1dde806db1a8098416aca2b641ac(A.cf72357adbae016c7acda318ce359a10c.DefaultForecolor));
             System.Windows.Media.Brush Brush1 = GetContrastBrush(A.cf72357adbae016c7acda318ce359a10c.DefaultBackcolor);
             System.Windows.Media.Color Color1 = GetContrastColor(A.cf72357adbae016c7acda318ce359a10c.DefaultBackcolor);
             // A failure while setting the error style is shown in a message box and the remaining
@@ -58,7 +58,7 @@ namespace Zenrara {
                 Environment.NewLine + Environment.NewLine + E.StackTrace);
             }
 
-            cb8703570f3f86e173b1cf2eff9293d30.CaretBrush = Brush1;
+            editor.CaretBrush = Brush1;
             //set the styles colors
             foreach (A.cf72357adbae016c7acda318ce359a10c.HType Type1 in Enum.GetValues(typeof(A.cf72357adbae016c7acda318ce359a10c.HType)))
             {
@@ -120,7 +120,7 @@ namespace Zenrara {
             CustomClassificationTagger Tagger = default(CustomClassificationTagger);
             // The null-conditional makes the result null when there is no editor, and comparing
             // with true turns that into false.
-            bool Is5 = A.c21243ab785bd5b60a5d94f8aeeca6b03.c8bda23cd8307d199bffb8d5f34970358.cb8703570f3f86e173b1cf2eff9293d30?.Document.Properties.TryGetValue<CustomClassificationTagger>(typeof(CustomClassificationTagger), out Tagger) == true;
+            bool Is5 = A.c21243ab785bd5b60a5d94f8aeeca6b03.c8bda23cd8307d199bffb8d5f34970358.editor?.Document.Properties.TryGetValue<CustomClassificationTagger>(typeof(CustomClassificationTagger), out Tagger) == true;
             if (Is5)
             {
                 if (Tagger.HighlightLatentVariables != Is1)
@@ -139,7 +139,7 @@ namespace Zenrara {
         internal void RefreshUniqueHighlighting() {
             bool Is1 = A.cf72357adbae016c7acda318ce359a10c.cc020863d3834756d92376c1a901573a8[1].cf5f3dbebdf82feb38690d702b90524fa();
             CustomClassificationTagger Tagger = default(CustomClassificationTagger);
-            bool Is5 = A.c21243ab785bd5b60a5d94f8aeeca6b03.c8bda23cd8307d199bffb8d5f34970358.cb8703570f3f86e173b1cf2eff9293d30?.Document.Properties.TryGetValue<CustomClassificationTagger>(typeof(CustomClassificationTagger), out Tagger) == true;
+            bool Is5 = A.c21243ab785bd5b60a5d94f8aeeca6b03.c8bda23cd8307d199bffb8d5f34970358.editor?.Document.Properties.TryGetValue<CustomClassificationTagger>(typeof(CustomClassificationTagger), out Tagger) == true;
             if (Is5)
             {
                 if (Tagger.HighlightUniqueVariables != Is1)
@@ -155,7 +155,7 @@ namespace Zenrara {
         internal void RefreshObservedHighlighting() {
             bool Is2 = A.cf72357adbae016c7acda318ce359a10c.cc020863d3834756d92376c1a901573a8[2].cf5f3dbebdf82feb38690d702b90524fa();
             CustomClassificationTagger Tagger = default(CustomClassificationTagger);
-            bool Is5 = A.c21243ab785bd5b60a5d94f8aeeca6b03.c8bda23cd8307d199bffb8d5f34970358.cb8703570f3f86e173b1cf2eff9293d30?.Document.Properties.TryGetValue<CustomClassificationTagger>(typeof(CustomClassificationTagger), out Tagger) == true;
+            bool Is5 = A.c21243ab785bd5b60a5d94f8aeeca6b03.c8bda23cd8307d199bffb8d5f34970358.editor?.Document.Properties.TryGetValue<CustomClassificationTagger>(typeof(CustomClassificationTagger), out Tagger) == true;
             if (Is5)
             {
                 if (Tagger.HighlightObservedVariables != Is2)
@@ -170,7 +170,7 @@ namespace Zenrara {
         /// </summary>
         internal void ReclassifyEditor() {
             CustomClassificationTagger Tagger = default(CustomClassificationTagger);
-            bool Is1 = A.c21243ab785bd5b60a5d94f8aeeca6b03.c8bda23cd8307d199bffb8d5f34970358.cb8703570f3f86e173b1cf2eff9293d30?.Document.Properties.TryGetValue<CustomClassificationTagger>(typeof(CustomClassificationTagger), out Tagger) == true;
+            bool Is1 = A.c21243ab785bd5b60a5d94f8aeeca6b03.c8bda23cd8307d199bffb8d5f34970358.editor?.Document.Properties.TryGetValue<CustomClassificationTagger>(typeof(CustomClassificationTagger), out Tagger) == true;
             if (Is1)
             {
                 Tagger.ReclassifyEntireDocument();
@@ -182,7 +182,7 @@ namespace Zenrara {
         internal void RefreshMatchingHighlighting() {
             bool Is6 = A.cf72357adbae016c7acda318ce359a10c.cc020863d3834756d92376c1a901573a8[4].cf5f3dbebdf82feb38690d702b90524fa();
             CustomClassificationTagger Tagger = default(CustomClassificationTagger);
-            bool Is7 = A.c21243ab785bd5b60a5d94f8aeeca6b03.c8bda23cd8307d199bffb8d5f34970358.cb8703570f3f86e173b1cf2eff9293d30?.Document.Properties.TryGetValue<CustomClassificationTagger>(typeof(CustomClassificationTagger), out Tagger) == true;
+            bool Is7 = A.c21243ab785bd5b60a5d94f8aeeca6b03.c8bda23cd8307d199bffb8d5f34970358.editor?.Document.Properties.TryGetValue<CustomClassificationTagger>(typeof(CustomClassificationTagger), out Tagger) == true;
             if (Is7)
             {
                 if (Tagger.HighlightMatching != Is6)
@@ -198,7 +198,7 @@ namespace Zenrara {
         internal void RefreshParametersHighlighting() {
             bool Is4 = A.cf72357adbae016c7acda318ce359a10c.cc020863d3834756d92376c1a901573a8[3].cf5f3dbebdf82feb38690d702b90524fa();
             CustomClassificationTagger Tagger = default(CustomClassificationTagger);
-            bool Is5 = A.c21243ab785bd5b60a5d94f8aeeca6b03.c8bda23cd8307d199bffb8d5f34970358.cb8703570f3f86e173b1cf2eff9293d30?.Document.Properties.TryGetValue<CustomClassificationTagger>(typeof(CustomClassificationTagger), out Tagger) == true;
+            bool Is5 = A.c21243ab785bd5b60a5d94f8aeeca6b03.c8bda23cd8307d199bffb8d5f34970358.editor?.Document.Properties.TryGetValue<CustomClassificationTagger>(typeof(CustomClassificationTagger), out Tagger) == true;
             if (Is5)
             {
                 if (Tagger.HighlightParameters != Is4)
@@ -481,7 +481,7 @@ namespace Zenrara {
             }
             try
             {
-                int ii =c27118d1e49cc7553f8bf8bdb3aaf5018.SelectedIndex;
+                int ii =ListboxAmwFiles.SelectedIndex;
                 // SelectedIndex is -1 when nothing is selected; returning here keeps
                 // GetSelectedFileName from dereferencing a null SelectedItem.
                 if (ii == -1)
@@ -500,7 +500,7 @@ namespace Zenrara {
                 var qRes = A.c8cabaf2c3538f0abc0d12e972ee557a2.c98ed97e587c035f95ca2cbafd2b5189d(xx, "After selecting, press the back-slash to revert selection", true, pd.PDSaveChangesEnum.pdPromptToSaveChanges);
                 // The index read before loading is written back afterwards, so the list shows the
                 // same entry after the open.
-                c27118d1e49cc7553f8bf8bdb3aaf5018.SelectedIndex = ii;
+                ListboxAmwFiles.SelectedIndex = ii;
             }
 
             catch (System.Exception Ex)
@@ -522,7 +522,7 @@ namespace Zenrara {
         private string GetSelectedFileName() {
             // The list shows names without an extension; ".pdz" is appended here, so an item
             // "Model1" becomes "Model1.pdz", joined to the viewer folder by the caller.
-            string SelectedFile = c27118d1e49cc7553f8bf8bdb3aaf5018.SelectedItem.ToString() + ".pdz";
+            string SelectedFile = ListboxAmwFiles.SelectedItem.ToString() + ".pdz";
             return SelectedFile;
         }
 

@@ -161,11 +161,11 @@ namespace Zenrara
                 // order.
                 lPs.Sort(Comparaison);
                 string ss1 = CPublicVariables.dbGraphics.ag[MainModule.M_Mform].SyntaxText;
-                string ss2 = cb8703570f3f86e173b1cf2eff9293d30.Document.CurrentSnapshot.Text;
+                string ss2 = editor.Document.CurrentSnapshot.Text;
                 // The stored syntax text is pushed into the editor only when it differs, avoiding
                 // a reset of the document when the two already agree.
                 if (ss1 != ss2)
-                    cb8703570f3f86e173b1cf2eff9293d30.Document.SetText(CPublicVariables.dbGraphics.ag[MainModule.M_Mform].SyntaxText);
+                    editor.Document.SetText(CPublicVariables.dbGraphics.ag[MainModule.M_Mform].SyntaxText);
                 EditorSettings.AllowHighlightingMatchedStrings = false;
                 var p = new ParaCollect();
                 // A true result means lightweight matching failed and the parameters are placed by
@@ -189,7 +189,7 @@ namespace Zenrara
         /// </summary>
         private void ParameterPlotCovarianceFIX()
         {
-            string ss = cb8703570f3f86e173b1cf2eff9293d30.Document.CurrentSnapshot.Text;
+            string ss = editor.Document.CurrentSnapshot.Text;
             string aa = ss;
             // The lowercase copy is passed alongside the text so the section searches can ignore
             // case while edits land in the original text.
@@ -214,7 +214,7 @@ namespace Zenrara
             catch (Exception)
             {
             }
-            bool bb4 = cb8703570f3f86e173b1cf2eff9293d30.Document.SetText(aa);
+            bool bb4 = editor.Document.SetText(aa);
         }
         /// <summary>
         /// Keeps the stored syntax text and the editor document identical; the store is written
@@ -223,7 +223,7 @@ namespace Zenrara
         private void SetSyntaxEditor(string ss)
         {
             CPublicVariables.dbGraphics.ag[MainModule.M_Mform].SyntaxText = ss;
-            cb8703570f3f86e173b1cf2eff9293d30.Document.SetText(ss);
+            editor.Document.SetText(ss);
             EditorSettings.AllowHighlightingMatchedStrings = false;
         }
         /// <summary>

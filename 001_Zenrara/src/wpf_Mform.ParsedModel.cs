@@ -101,7 +101,7 @@ namespace Zenrara {
                 if (!AddVariableKey(entry)) {
                     // The error range spans the variable name in the current snapshot; the end
                     // offset uses checked arithmetic, so an overflow throws rather than wrapping.
-                    this.otherErrors.Add(new ActiproSoftware.Text.Parsing.Implementation.ParseError(ParseErrorLevel.Error, ClassLibrary1.rr.xrMacro(A.c80f14bd64520be7fb411aebed9f37025.c5344a8267b66b1390bebb4c5b6d4ca07(175208), entry.m.variable1), new TextPositionRange(A.c21243ab785bd5b60a5d94f8aeeca6b03.c8bda23cd8307d199bffb8d5f34970358.cb8703570f3f86e173b1cf2eff9293d30.Document.CurrentSnapshot.OffsetToPosition(entry.m.variable1Offset), A.c21243ab785bd5b60a5d94f8aeeca6b03.c8bda23cd8307d199bffb8d5f34970358.cb8703570f3f86e173b1cf2eff9293d30.Document.CurrentSnapshot.OffsetToPosition(checked(entry.m.variable1Offset + entry.m.variable1Length)))));
+                    this.otherErrors.Add(new ActiproSoftware.Text.Parsing.Implementation.ParseError(ParseErrorLevel.Error, ClassLibrary1.rr.xrMacro(A.c80f14bd64520be7fb411aebed9f37025.c5344a8267b66b1390bebb4c5b6d4ca07(175208), entry.m.variable1), new TextPositionRange(A.c21243ab785bd5b60a5d94f8aeeca6b03.c8bda23cd8307d199bffb8d5f34970358.editor.Document.CurrentSnapshot.OffsetToPosition(entry.m.variable1Offset), A.c21243ab785bd5b60a5d94f8aeeca6b03.c8bda23cd8307d199bffb8d5f34970358.editor.Document.CurrentSnapshot.OffsetToPosition(checked(entry.m.variable1Offset + entry.m.variable1Length)))));
                 }
             }
             /// <summary>

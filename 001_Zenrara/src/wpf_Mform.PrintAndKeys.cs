@@ -333,58 +333,58 @@ namespace Zenrara
             {
                 if (Keyboard.IsKeyDown(Key.D1))
                 {
-                    enableTabFocus(ca094d17a7e12d42cea69fbabe4e83331);
+                    enableTabFocus(GroupListBase);
                     e.Handled = true;
                     return;
                 }
                 else if (Keyboard.IsKeyDown(Key.D2))
                 {
-                    enableTabFocus(c495760c11444fbf67f5213d94edd0b77);
+                    enableTabFocus(ModelListBase);
                     e.Handled = true;
                     return;
                 }
                 else if (Keyboard.IsKeyDown(Key.D3))
                 {
-                    enableTabFocus(cee1d243933445d57a5238f0aa43710da);
+                    enableTabFocus(StyleListBase);
                     e.Handled = true;
                     return;
                 }
                 else if (Keyboard.IsKeyDown(Key.D4))
                 {
-                    enableTabFocus(c2c9b30c294cfaa8f3ddad37031be65da);
+                    enableTabFocus(wpfListBoxRemark);
                     e.Handled = true;
                     return;
                 }
                 else if (Keyboard.IsKeyDown(Key.D5))
                 {
-                    enableTabFocus(c27118d1e49cc7553f8bf8bdb3aaf5018);
+                    enableTabFocus(ListboxAmwFiles);
                     e.Handled = true;
                     return;
                 }
                 else if (Keyboard.IsKeyDown(Key.D6))
                 {
                     // Focus goes to this control first. In syntax view it moves on to the editor.
-                    c50aca22b446263bd0870e77d42d17039.Focus();
+                    TabControlView.Focus();
                     if ((IsSyntaxView()))
                     {
-                        cb8703570f3f86e173b1cf2eff9293d30.Focus();
+                        editor.Focus();
                     }
                     e.Handled = true;
                     return;
                 }
                 else if (Keyboard.IsKeyDown(Key.D7))
                 {
-                    c674d3db42f104e34a5bc776a3955860b.Focus();
+                    Cmd101_Observed_Button.Focus();
                     e.Handled = true;
                     return;
                 }
                 else if (Keyboard.IsKeyDown(Key.F10))
                 {
-                    if (c7e6ee1f084527bb1690d7a9d6fc678a0.IsEnabled)
+                    if (ButtonOutput.IsEnabled)
                     {
                         // Each branch calls its toggle twice, so the mode ends where it started
                         // and this acts as a refresh.
-                        if ((c9a7e319754020002367914a2895b4f89).IsChecked == true)
+                        if ((ButtonInput).IsChecked == true)
                         {
                             ToggleFastSlow();
                             ToggleFastSlow();
@@ -494,7 +494,7 @@ namespace Zenrara
                     }
 
 
-                    foreach (System.Windows.Controls.ToolBar t in cb763ce5eaa0a8d3607bcf1cff148ae29.ToolBars)
+                    foreach (System.Windows.Controls.ToolBar t in ToolBarTray1.ToolBars)
                     {
                         t.Focus();
                         // Only toolbar items that are ToggleButtons are checked; items of any
@@ -516,7 +516,7 @@ namespace Zenrara
 
                     // The || operator stops at the first control that shows help. Only when none
                     // of them does is the default help file opened.
-                    if ((isSelectedTabIndex(ca094d17a7e12d42cea69fbabe4e83331)) || (isSelectedTabIndex(c495760c11444fbf67f5213d94edd0b77)) || (isSelectedTabIndex(cee1d243933445d57a5238f0aa43710da)) || (isSelectedTabIndex(c2c9b30c294cfaa8f3ddad37031be65da)) || (isSelectedTabIndex(c27118d1e49cc7553f8bf8bdb3aaf5018)) || (isSelectedTabIndex(c9a7e319754020002367914a2895b4f89)) || (isSelectedTabIndex(c7e6ee1f084527bb1690d7a9d6fc678a0)) || (isSelectedTabIndex(cb763ce5eaa0a8d3607bcf1cff148ae29)) || (isSelectedTabIndex(c1fbbfbdcf4f13b386d42190c90e40521)) || (isSelectedTabIndex(c0d186f51746443406e1402b10f23ba00)) || (isSelectedTabIndex(cb8703570f3f86e173b1cf2eff9293d30)) || (isSelectedTabIndex(c82212c2f335e6fe07f83a9dcef5b005a)) || (isSelectedTabIndex(cfdad8c400d55c219c87f0ed6562d4fbe)))
+                    if ((isSelectedTabIndex(GroupListBase)) || (isSelectedTabIndex(ModelListBase)) || (isSelectedTabIndex(StyleListBase)) || (isSelectedTabIndex(wpfListBoxRemark)) || (isSelectedTabIndex(ListboxAmwFiles)) || (isSelectedTabIndex(ButtonInput)) || (isSelectedTabIndex(ButtonOutput)) || (isSelectedTabIndex(ToolBarTray1)) || (isSelectedTabIndex(StatusBar1)) || (isSelectedTabIndex(TabPathDiagram)) || (isSelectedTabIndex(editor)) || (isSelectedTabIndex(errorListView)) || (isSelectedTabIndex(TabSyntax)))
                     {
                     }
                     else if ((ClassLibrary1.Su.ShowHelpByFileName(Appharbor.xr(98746))))

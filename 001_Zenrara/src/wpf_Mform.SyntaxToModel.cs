@@ -39,7 +39,7 @@ namespace Zenrara
 
         void OnEditorDocumentParseDataChanged(object sender, RoutedEventArgs e)
         {
-            c378c77ccacf8bfde4f981c1674a808b0 = true;
+            hasPendingParseData = true;
         }
 
         void editor_UserInterfaceUpdate(object sender, RoutedEventArgs e)
@@ -51,23 +51,23 @@ namespace Zenrara
         {
             // This flag is set just before the editor language is switched. It makes the next call
             // return once without parsing, and clears itself so that later calls run normally.
-            if (cf409a20be1e78575efa549fcee6daafb)
+            if (SuppressSyntaxUIUpdateOnce)
             {
-                cf409a20be1e78575efa549fcee6daafb = false;
+                SuppressSyntaxUIUpdateOnce = false;
                 return;
             }
             if (checkchanges == false)
             {
                 // When called from the UI update, work is done only if the parse data changed
                 // since the last pass. Passing true for checkchanges forces the rebuild.
-                if (c378c77ccacf8bfde4f981c1674a808b0 == false) return;
+                if (hasPendingParseData == false) return;
             }
             // The flag is cleared before the work, so a parse-data change raised during this pass
             // counts for the next one.
-            c378c77ccacf8bfde4f981c1674a808b0 = false;
+            hasPendingParseData = false;
 
             string graphicsstring = CPublicVariables.dbGraphics.ag[PublicLibrary.currentgroup].SyntaxText;
-            IEditorView activeview = cb8703570f3f86e173b1cf2eff9293d30.ActiveView;
+            IEditorView activeview = editor.ActiveView;
             ITextSnapshot snapshot = activeview.CurrentSnapshot;
             string editorstring = snapshot.Text;
             // The text is compared with the stored group text. A mismatch means the editor holds
@@ -75,10 +75,10 @@ namespace Zenrara
             bool changedtest = ((graphicsstring != editorstring));
             if (changedtest)
             {
-               bool ok = SyntaxChecker.SyntaxOk();
+               bool ok = GRAPHOUT.ShowingOutputPD();
                 if (ok == false)
                 {
-                    GraphicsUpdater.UpdateEveryThingElse(3);
+                    Module1d.Make_dirty(3);
                 }
             }
             LLParser_From_AST p = new LLParser_From_AST();
@@ -93,23 +93,23 @@ namespace Zenrara
                     {
                         // Each pair of tabs becomes a single tab, which halves the indentation of
                         // the tree text.
-                        c348103a8e4fad4b59869aa37b779f847.Document.SetText(parseData.Ast.ToTreeString(0).Replace("\t\t", "\t"));
+                        astOutputEditor.Document.SetText(parseData.Ast.ToTreeString(0).Replace("\t\t", "\t"));
                     }
                     else
                     {
                         // With no AST the tree view is emptied, so it never shows a stale tree.
-                        c348103a8e4fad4b59869aa37b779f847.Document.SetText(null);
+                        astOutputEditor.Document.SetText(null);
                     }
                 }
                 // Parse errors are shown first. Only when there are none does the list switch to
                 // the parser's other errors.
-                c82212c2f335e6fe07f83a9dcef5b005a.ItemsSource = parseData.Errors;
+                errorListView.ItemsSource = parseData.Errors;
                 if (parseData.Errors.Count() == 0)
                 {
-                    c82212c2f335e6fe07f83a9dcef5b005a.ItemsSource = p.otherErrors;
+                    errorListView.ItemsSource = p.otherErrors;
                     if (p.otherErrors.Count == 0)
                     {
-                        ToggleButton tb = PublicLibrary.syntaxForm.c9a7e319754020002367914a2895b4f89;
+                        ToggleButton tb = PublicLibrary.syntaxForm.ButtonInput;
                         bool? isChecked = tb.IsChecked;
                         bool? o = true;
                         // This is true only when IsChecked is true. A null (indeterminate) state
@@ -127,11 +127,11 @@ namespace Zenrara
                             // rebuild and later comparisons see the new text.
                             if (changedtest)
                             {
-                                bool ok = SyntaxChecker.SyntaxOk();
+                                bool ok = GRAPHOUT.ShowingOutputPD();
                                 if (ok == false)
                                 {
                                     CAg gnow = CPublicVariables.dbGraphics.ag[PublicLibrary.currentgroup];
-                                    IEditorView activeview1 = cb8703570f3f86e173b1cf2eff9293d30.ActiveView;
+                                    IEditorView activeview1 = editor.ActiveView;
                                     ITextSnapshot snapshot1 = activeview1.CurrentSnapshot;
                                     string editorstring1 = snapshot1.Text;
                                     gnow.SyntaxText = editorstring1;
@@ -164,7 +164,7 @@ namespace Zenrara
                     }
                 }
             }
-            cb8703570f3f86e173b1cf2eff9293d30.Focus();
+            editor.Focus();
         }
         #endregion
 
@@ -181,14 +181,14 @@ namespace Zenrara
                 {
                     ParseSettings.parseNow = ParseType.Zenrara;
                     string editorString;
-                    editorString = cb8703570f3f86e173b1cf2eff9293d30.Document.CurrentSnapshot.Text;
+                    editorString = editor.Document.CurrentSnapshot.Text;
                     // The skip flag is raised before the language is replaced, so the parse
                     // triggered by the switch does not rebuild the diagram.
-                    cf409a20be1e78575efa549fcee6daafb = true;
-                    cb8703570f3f86e173b1cf2eff9293d30.Document.Language = new ZenraraLanguageSyntaxLanguage();
+                    SuppressSyntaxUIUpdateOnce = true;
+                    editor.Document.Language = new ZenraraLanguageSyntaxLanguage();
                     // The saved text is set back after the language change so the document is
                     // parsed again under the new language.
-                    cb8703570f3f86e173b1cf2eff9293d30.Document.SetText(editorString);
+                    editor.Document.SetText(editorString);
                     Console.WriteLine("now syntax is Zenrara");
                 }
             }
@@ -198,8 +198,8 @@ namespace Zenrara
                 if (ParseSettings.parseNow == ParseType.Zenrara || ParseSettings.parseNow == ParseType.ZenraraMxExpectation)
                 {
                     ParseSettings.parseNow = ParseType.Standard;
-                    cf409a20be1e78575efa549fcee6daafb = true;
-                    cb8703570f3f86e173b1cf2eff9293d30.Document.Language = new ZenraraLanguageSyntaxLanguage();
+                    SuppressSyntaxUIUpdateOnce = true;
+                    editor.Document.Language = new ZenraraLanguageSyntaxLanguage();
                     Console.WriteLine("now syntax is default");
                 }
             }
@@ -248,7 +248,7 @@ namespace Zenrara
         {
             // This returns false when the document has no parse data or the parse data is not LL
             // parse data. It returns true only when the error count is zero.
-            object p = cb8703570f3f86e173b1cf2eff9293d30.Document.ParseData;
+            object p = editor.Document.ParseData;
             ILLParseData p0 = p as ILLParseData;
             if (p0 != null)
             {

@@ -8,21 +8,21 @@ namespace Zenrara
     {
         public bool IsPathDiagramView()
         {
-            var isSelected = c0d186f51746443406e1402b10f23ba00.IsSelected;
+            var isSelected = TabPathDiagram.IsSelected;
             return isSelected;
         }
 
         public bool IsSyntaxView()
         {
-            var isSelected = cfdad8c400d55c219c87f0ed6562d4fbe.IsSelected;
+            var isSelected = TabSyntax.IsSelected;
             return isSelected;
         }
 
         internal void ShowSyntaxView()
         {
-            c50aca22b446263bd0870e77d42d17039.SelectedItem = cfdad8c400d55c219c87f0ed6562d4fbe;
+            TabControlView.SelectedItem = TabSyntax;
             UpdateLayout();
-            var focused = cb8703570f3f86e173b1cf2eff9293d30.Focus();
+            var focused = editor.Focus();
         }
 
         private void TabSyntax_GotFocus(object sender, RoutedEventArgs e)
