@@ -1,13 +1,12 @@
 namespace Zenrara.TestLexer
 {
     /// <summary>
-    /// Defines values expected in the ParserType parameter of the MainLexer.GetLexer() method.
-    /// However MathEngLexer can not parse for "means" so this doesn't apply in the context of MathEngLexer. 
+    /// Status of numeric values in the parser.
     /// </summary>
     internal enum ParserTypeEnum
     {
         /// <summary>
-        /// undefined is zero, so an unassigned ParserTypeEnum reads as undefined.
+        /// Status for a numeric value that has not yet been classified.
         /// </summary>
         undefined,
         means,
