@@ -215,11 +215,11 @@ namespace Zenrara.NSBayes
 			// This flag blocks re-entry while a command is running, for example when g.jcP changes
 			// a button state and raises another ToolClick; it is cleared in finally even if the
 			// command throws.
-			if (c3bbe1e27ef1a095aaaa230e4f30d0fff)
+			if (inToolClick)
 			{
 				return;
 			}
-			c3bbe1e27ef1a095aaaa230e4f30d0fff = true;
+			inToolClick = true;
 			try
 			{
 				ToolBase sub = eventArgs.Tool;
@@ -355,7 +355,7 @@ namespace Zenrara.NSBayes
 			}
 			finally
 			{
-				c3bbe1e27ef1a095aaaa230e4f30d0fff = false;
+				inToolClick = false;
 			}
 		}
 

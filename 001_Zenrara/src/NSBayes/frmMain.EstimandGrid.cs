@@ -331,16 +331,16 @@ namespace Zenrara.NSBayes
             {
                 // Shortcuts are saved only the first time, while the saved count is still zero.
                 // Tools added after that are neither cleared nor restored.
-                if (this.cf37d3a227aaaff58ffbc2395fd377ad9 == 0)
+                if (this.theMenuItemNumber == 0)
                 {
-                    this.cf37d3a227aaaff58ffbc2395fd377ad9 = tools.Count;
-                    this.ca6db496d383c5166852c09326671f88c = new Shortcut[this.cf37d3a227aaaff58ffbc2395fd377ad9];
-                    for (i = 0; i < this.cf37d3a227aaaff58ffbc2395fd377ad9; i++)
+                    this.theMenuItemNumber = tools.Count;
+                    this.theMenuItemShortCut = new Shortcut[this.theMenuItemNumber];
+                    for (i = 0; i < this.theMenuItemNumber; i++)
                     {
-                        this.ca6db496d383c5166852c09326671f88c[i] = tools[i].SharedProps.Shortcut;
+                        this.theMenuItemShortCut[i] = tools[i].SharedProps.Shortcut;
                     }
                 }
-                for (i = 0; i < this.cf37d3a227aaaff58ffbc2395fd377ad9; i++)
+                for (i = 0; i < this.theMenuItemNumber; i++)
                 {
                     tools[i].SharedProps.Shortcut = Shortcut.None;
                 }
@@ -349,11 +349,11 @@ namespace Zenrara.NSBayes
             {
                 // If nothing has been saved yet, there is nothing to put back and the toolbar is
                 // left unchanged.
-                if (this.cf37d3a227aaaff58ffbc2395fd377ad9 > 0)
+                if (this.theMenuItemNumber > 0)
                 {
-                    for (i = 0; i < this.cf37d3a227aaaff58ffbc2395fd377ad9; i++)
+                    for (i = 0; i < this.theMenuItemNumber; i++)
                     {
-                        tools[i].SharedProps.Shortcut = this.ca6db496d383c5166852c09326671f88c[i];
+                        tools[i].SharedProps.Shortcut = this.theMenuItemShortCut[i];
                     }
                 }
             }

@@ -20,9 +20,9 @@ namespace Zenrara.NSBayes
             get
             {
                 bool left;
-                if (c5d2b18d057af4ff5933a5ec0ecc17bab is object)
+                if (m_vb6FormDefInstance is object)
                 {
-                    left = c5d2b18d057af4ff5933a5ec0ecc17bab.IsDisposed;
+                    left = m_vb6FormDefInstance.IsDisposed;
                 }
                 else
                 {
@@ -32,17 +32,17 @@ namespace Zenrara.NSBayes
                 {
                     // This flag is true only while the constructor runs, so code reached during
                     // construction can tell it is running inside DefInstance creation.
-                    cb5fdf2575d4c028cd83f87c3dcd132b8 = true;
-                    c5d2b18d057af4ff5933a5ec0ecc17bab = new frmOptions();
-                    cb5fdf2575d4c028cd83f87c3dcd132b8 = false;
+                    m_InitializingDefInstance = true;
+                    m_vb6FormDefInstance = new frmOptions();
+                    m_InitializingDefInstance = false;
                 }
-                return c5d2b18d057af4ff5933a5ec0ecc17bab;
+                return m_vb6FormDefInstance;
             }
 
             // Assigning null makes the next read create a new form.
             set
             {
-                c5d2b18d057af4ff5933a5ec0ecc17bab = value;
+                m_vb6FormDefInstance = value;
             }
         }
 

@@ -16,10 +16,10 @@ namespace Zenrara.NSSpecSearch
 		{
 			// The work runs only when the mode changes. Passing the current mode again leaves the
 			// rows as they are.
-			if (ShortList != c9aac8b66c388194033ad7b54f5f085c4)
+			if (ShortList != shortListMode)
 			{
 				CRedrawSuppress TheSuspender = new CRedrawSuppress();
-				c9aac8b66c388194033ad7b54f5f085c4 = ShortList;
+				shortListMode = ShortList;
 				// Mode 0 is stored but shows no rows and does not touch the menu check.
 				if (ShortList == 0)
 				{
@@ -329,7 +329,7 @@ namespace Zenrara.NSSpecSearch
 		private void ResizeArrays()
 		{
 			// The grid has 14 columns. Column 0 and the sorting column 13 are hidden.
-			c89b8db0dc7dec0f65517a4c1945b0057 = new double[14];
+			bestAIC = new double[14];
 			Grid1.Cols.Count = 14;
 			Grid1.Cols[0].Visible = false;
 			colSorting = 13;

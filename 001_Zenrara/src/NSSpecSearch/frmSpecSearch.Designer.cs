@@ -190,14 +190,14 @@ namespace Zenrara.NSSpecSearch
             try
             {
                 int row = Grid1.Row;
-                if (row != c34e5f58cb202968373706386275d88c4)
+                if (row != lastRow)
                 {
-                    c34e5f58cb202968373706386275d88c4 = Grid1.Row;
+                    lastRow = Grid1.Row;
                 }
-                if (Grid1.Col != c80907cf10ae511764c4fa0bf3781ba85)
+                if (Grid1.Col != lastCol)
                 {
                     int num = Grid1.Col;
-                    c80907cf10ae511764c4fa0bf3781ba85 = num;
+                    lastCol = num;
                 }
             }
             catch (Exception ex)
@@ -285,15 +285,15 @@ namespace Zenrara.NSSpecSearch
             RootToolsCollection tools = UBar1.Tools;
             if (suspend)
             {
-                if (cf37d3a227aaaff58ffbc2395fd377ad9 == 0)
+                if (menuItemCount == 0)
                 {
                     int toolCount = tools.Count;
-                    cf37d3a227aaaff58ffbc2395fd377ad9 = toolCount;
-                    ca6db496d383c5166852c09326671f88c = new Shortcut[cf37d3a227aaaff58ffbc2395fd377ad9];
+                    menuItemCount = toolCount;
+                    menuShortcuts = new Shortcut[menuItemCount];
                     index = 0;
-                    while (index < cf37d3a227aaaff58ffbc2395fd377ad9)
+                    while (index < menuItemCount)
                     {
-                        ca6db496d383c5166852c09326671f88c[index] = tools[index].SharedProps.Shortcut;
+                        menuShortcuts[index] = tools[index].SharedProps.Shortcut;
                         checked
                         {
                             index++;
@@ -301,7 +301,7 @@ namespace Zenrara.NSSpecSearch
                     }
                 }
                 index = 0;
-                while (index < cf37d3a227aaaff58ffbc2395fd377ad9)
+                while (index < menuItemCount)
                 {
                     tools[index].SharedProps.Shortcut = Shortcut.None;
                     checked
@@ -312,13 +312,13 @@ namespace Zenrara.NSSpecSearch
             }
             else
             {
-                bool flag = cf37d3a227aaaff58ffbc2395fd377ad9 > 0;
+                bool flag = menuItemCount > 0;
                 if (flag)
                 {
                     index = 0;
-                    while (index < cf37d3a227aaaff58ffbc2395fd377ad9)
+                    while (index < menuItemCount)
                     {
-                        tools[index].SharedProps.Shortcut = ca6db496d383c5166852c09326671f88c[index];
+                        tools[index].SharedProps.Shortcut = menuShortcuts[index];
                         checked
                         {
                             index++;

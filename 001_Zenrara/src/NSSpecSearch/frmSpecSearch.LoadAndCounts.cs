@@ -277,7 +277,7 @@ namespace Zenrara.NSSpecSearch
         {
             try
             {
-                cc757e91b5a50362186eaecd085548fb1 = true;
+                formLoaded = true;
 
                 SpecSearch = new CSpecSearch();
                 gVS = Grid1;

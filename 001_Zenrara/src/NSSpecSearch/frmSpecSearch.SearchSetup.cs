@@ -281,7 +281,7 @@ namespace Zenrara.NSSpecSearch
 				// it.
 				if (ModSpecSearch.NOptional > 0)
 				{
-					c5e590c0405a5204340fb5dd2920e9447 = new string[checked(ModSpecSearch.NOptional + 1)];
+					optionalArrowValue1 = new string[checked(ModSpecSearch.NOptional + 1)];
 				}
 				num = 0;
 				IEnumerator enumerator = Pd.PDElements.GetEnumerator();
@@ -300,7 +300,7 @@ namespace Zenrara.NSSpecSearch
 							// The arrow's own Value1 is saved before it is replaced by a generated
 							// parameter name, so each optional arrow enters the model as a
 							// distinct free parameter.
-							c5e590c0405a5204340fb5dd2920e9447[num] = pDElement.Value1;
+							optionalArrowValue1[num] = pDElement.Value1;
 							pDElement.Value1 = ModSpecSearch.PseudoValue1(num);
 						}
 					}

@@ -31,9 +31,9 @@ namespace Zenrara.NSSpecSearch
 
         public void ChangeFonts()
         {
-            DefInstance.cd1aca882f885558628ca970e55aac06f.Font = this.Grid1.Font;
-            DialogResult ans = DefInstance.cd1aca882f885558628ca970e55aac06f.ShowDialog();
-            Grid1.Font = DefInstance.cd1aca882f885558628ca970e55aac06f.Font;
+            DefInstance.gridFontDialog.Font = this.Grid1.Font;
+            DialogResult ans = DefInstance.gridFontDialog.ShowDialog();
+            Grid1.Font = DefInstance.gridFontDialog.Font;
 
             // Column widths are refit because the new font changes text widths.
             Grid1.AutoSizeCols();
@@ -201,7 +201,7 @@ namespace Zenrara.NSSpecSearch
                     tmpBestAIC = System.Convert.ToDouble(Grid1[iRow, colNr]);
                     // Stores the column minimum; RescaleRawAIC later subtracts it from every
                     // filled cell, so it must be set before rescaling.
-                    c89b8db0dc7dec0f65517a4c1945b0057[colNr] = tmpBestAIC;
+                    bestAIC[colNr] = tmpBestAIC;
                     break;
                 }
             }
@@ -232,7 +232,7 @@ namespace Zenrara.NSSpecSearch
                     {
                         // Raw criterion minus column minimum, e.g. values 102.4 and 105.0 with
                         // minimum 102.4 become 0 and 2.6. The best model is always 0.
-                        Grid1[row, colNr] = System.Convert.ToDouble(Grid1[row, colNr]) - c89b8db0dc7dec0f65517a4c1945b0057[colNr];
+                        Grid1[row, colNr] = System.Convert.ToDouble(Grid1[row, colNr]) - bestAIC[colNr];
                     }
                 }
             }

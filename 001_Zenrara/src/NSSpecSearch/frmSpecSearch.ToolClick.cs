@@ -18,17 +18,17 @@ namespace Zenrara.NSSpecSearch
 			{
 				// A disposed instance is replaced, so closing the window does not leave callers
 				// holding a dead form. The flag is set only while the constructor runs.
-				if (c5d2b18d057af4ff5933a5ec0ecc17bab == null || c5d2b18d057af4ff5933a5ec0ecc17bab.IsDisposed)
+				if (m_vb6FormDefInstance == null || m_vb6FormDefInstance.IsDisposed)
 				{
-					cb5fdf2575d4c028cd83f87c3dcd132b8 = true;
-					c5d2b18d057af4ff5933a5ec0ecc17bab = new FrmSpecSearch();
-					cb5fdf2575d4c028cd83f87c3dcd132b8 = false;
+					m_InitializingDefInstance = true;
+					m_vb6FormDefInstance = new FrmSpecSearch();
+					m_InitializingDefInstance = false;
 				}
-				return c5d2b18d057af4ff5933a5ec0ecc17bab;
+				return m_vb6FormDefInstance;
 			}
 			set
 			{
-				c5d2b18d057af4ff5933a5ec0ecc17bab = value;
+				m_vb6FormDefInstance = value;
 			}
 		}
 		
@@ -97,11 +97,11 @@ namespace Zenrara.NSSpecSearch
 			// Re-entrancy guard: setting Checked on a state button inside this handler raises
 			// ToolClick again, and the nested call must do nothing. The finally block clears the
 			// flag even when an action throws.
-			if (c3bbe1e27ef1a095aaaa230e4f30d0fff)
+			if (inToolClick)
 			{
 				return;
 			}
-			c3bbe1e27ef1a095aaaa230e4f30d0fff = true;
+			inToolClick = true;
 			
 			try
 			{
@@ -230,7 +230,7 @@ namespace Zenrara.NSSpecSearch
 							// not hidden behind this window, then restored from the keep-on-top
 							// setting.
 							TopMost = false;
-							if (cc757e91b5a50362186eaecd085548fb1)
+							if (formLoaded)
 							{
 								bool localPrintGrid = Grid1.PrintGrid(ClassLibrary1.Rr.Xr("/ss /F"), C1.Win.C1FlexGrid.PrintGridFlags.ShowPreviewDialog);
 							}
@@ -267,7 +267,7 @@ namespace Zenrara.NSSpecSearch
 			}
 			finally
 			{
-				c3bbe1e27ef1a095aaaa230e4f30d0fff = false;
+				inToolClick = false;
 			}
 		}
 		
@@ -385,11 +385,11 @@ namespace Zenrara.NSSpecSearch
 		
 		public void ShowColorDialog()
 		{
-			c4bb8cd8b3806c51263849ce396e9fee8.Color = ModSpecSearch.DrawingColorFromHex(ModSpecSearch.MagicDrawingColorHexString);
-			DialogResult localShowDialog = c4bb8cd8b3806c51263849ce396e9fee8.ShowDialog();
+			optionalColorDialog.Color = ModSpecSearch.DrawingColorFromHex(ModSpecSearch.MagicDrawingColorHexString);
+			DialogResult localShowDialog = optionalColorDialog.ShowDialog();
 			// The colour is saved whatever button closed the dialog; on Cancel it keeps the colour
 			// loaded at the start, so the stored value does not change.
-			SetMagicColor(ModSpecSearch.HexFromDrawingColor(c4bb8cd8b3806c51263849ce396e9fee8.Color));
+			SetMagicColor(ModSpecSearch.HexFromDrawingColor(optionalColorDialog.Color));
 		}
 		
 		/// <summary>

@@ -108,22 +108,16 @@ namespace Zenrara.NSSpecSearch
         const string SpecKeyPrefix = @"ss-ss-";
         int searchCounter = 0;
 
-        // Fields under hashed names, as the pieces name them.
-        private static FrmSpecSearch c5d2b18d057af4ff5933a5ec0ecc17bab;
-        private static bool cb5fdf2575d4c028cd83f87c3dcd132b8;
-        private bool c3bbe1e27ef1a095aaaa230e4f30d0fff;
-        private bool cc757e91b5a50362186eaecd085548fb1;
-        private bool cbad3606285b85de3c3484b0f3e9d5f81;
-        private int c1065a57fca2c6afea7191dfd91be95c6;
-        private int c34e5f58cb202968373706386275d88c4;
-        private int c80907cf10ae511764c4fa0bf3781ba85;
-        private int c9aac8b66c388194033ad7b54f5f085c4;
-        private int cf37d3a227aaaff58ffbc2395fd377ad9;
-        private Shortcut[] ca6db496d383c5166852c09326671f88c;
-        private string[] c5e590c0405a5204340fb5dd2920e9447;
-        private double[] c89b8db0dc7dec0f65517a4c1945b0057;
-        private ColorDialog c4bb8cd8b3806c51263849ce396e9fee8 = new ColorDialog();
-        private FontDialog cd1aca882f885558628ca970e55aac06f = new FontDialog();
+        private static FrmSpecSearch m_vb6FormDefInstance;
+        private static bool m_InitializingDefInstance;
+        private bool inToolClick;
+        private int lastRow;
+        private int lastCol;
+        private int shortListMode;
+        private string[] optionalArrowValue1;
+        private double[] bestAIC;
+        private ColorDialog optionalColorDialog = new ColorDialog();
+        private FontDialog gridFontDialog = new FontDialog();
 
         /// <summary>How the window is being closed: by the user, or by the automation (M) with or without saving.</summary>
         public enum HowClosedEnum
