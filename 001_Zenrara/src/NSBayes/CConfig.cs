@@ -24,11 +24,11 @@ namespace Zenrara.NSBayes
 
 		public int InitialThinningRatio { get; set; } = 1;
 
-		public int BurnIn { get; set; } = (int)500;
+		public int BurnIn { get; set; } = 500;
 
 		public int Difficulty { get; set; } = 3;
 
-		public int MaxRetain { get; set; } = (int)100000;
+		public int MaxRetain { get; set; } = 100000;
 
 		public int MetropolisSteps { get; set; } = 20;
 		public int HamiltonianSteps { get; set; } = 15;

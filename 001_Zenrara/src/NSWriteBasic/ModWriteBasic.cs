@@ -493,7 +493,7 @@ namespace Zenrara.NSWriteBasic {
                         SwWriteIndent("Sem.AStructure(\"" + EscapeLiteral(ModDummyNames.DNameOrCaption(depvar), language) + " = ", language);
                         if (EstimatingMeans)
                         {
-                            SwWriteNoIndent("(" + EscapeLiteral(Convert.ToString((object)depvar.GetValue2AsVariant()), language) + ")");
+                            SwWriteNoIndent("(" + EscapeLiteral(Convert.ToString(depvar.GetValue2AsVariant()), language) + ")");
                             equations_found++;
                         }
 
@@ -515,9 +515,9 @@ namespace Zenrara.NSWriteBasic {
                                 // An empty weight leaves the term without a parenthesised value,
                                 // so the weight is free; a non-empty one, for example "(1) e1",
                                 // fixes it or names it.
-                                if (!string.IsNullOrEmpty(Convert.ToString((object)indepvar.GetValue1AsVariant())))
+                                if (!string.IsNullOrEmpty(Convert.ToString(indepvar.GetValue1AsVariant())))
                                 {
-                                    SwWriteNoIndent("(" + EscapeLiteral(Convert.ToString((object)indepvar.GetValue1AsVariant()), language) + ") ");
+                                    SwWriteNoIndent("(" + EscapeLiteral(Convert.ToString(indepvar.GetValue1AsVariant()), language) + ") ");
                                 }
                                 SwWriteNoIndent(EscapeLiteral(ModDummyNames.DNameOrCaption(group.Element(indepvar.Index1)), language));
                             }
@@ -541,7 +541,7 @@ namespace Zenrara.NSWriteBasic {
                             var onevar = group.Element(eachelem.Index1);
                             var name2 = ModDummyNames.DNameOrCaption(twovars);
                             var name1 = ModDummyNames.DNameOrCaption(onevar);
-                            var v = Convert.ToString((object)eachelem.GetValue1AsVariant());
+                            var v = Convert.ToString(eachelem.GetValue1AsVariant());
                             WriteCov(name2, name1, v, language, fmt);
                             break;
                         default:
@@ -569,7 +569,7 @@ namespace Zenrara.NSWriteBasic {
                             var onevar = group.Element(elem.Index1);
                             var name2 = ModDummyNames.DNameOrCaption(twovars);
                             var name1 = ModDummyNames.DNameOrCaption(onevar);
-                            var v = Convert.ToString((object)elem.GetValue1AsVariant());
+                            var v = Convert.ToString(elem.GetValue1AsVariant());
 
                             if (elem.O_type == PXMLPersist.CMultigroupModel.EnumElementType.PATH_REG)
                                 WritePath(name2, name1, v, language, fmt);
@@ -595,10 +595,10 @@ namespace Zenrara.NSWriteBasic {
                 {
                     if (!HasOutgoingPath[i])
                     {
-                        if (!string.IsNullOrEmpty(Convert.ToString((object)elem.GetValue1AsVariant())) || !RelevantVar[i])
+                        if (!string.IsNullOrEmpty(Convert.ToString(elem.GetValue1AsVariant())) || !RelevantVar[i])
                         {
                             var name = ModDummyNames.DNameOrCaption(elem);
-                            WriteVar(name, Convert.ToString((object)elem.GetValue1AsVariant()), language, fmt);
+                            WriteVar(name, Convert.ToString(elem.GetValue1AsVariant()), language, fmt);
                         }
                     }
                 }
@@ -615,7 +615,7 @@ namespace Zenrara.NSWriteBasic {
                         elem.O_type == PXMLPersist.CMultigroupModel.EnumElementType.OBS_VAR)
                     {
                         // Means and intercepts equal to zero are left out.
-                        if (!ClassLibrary1.Su.IsZero(Convert.ToString((object)elem.GetValue2AsVariant())))
+                        if (!ClassLibrary1.Su.IsZero(Convert.ToString(elem.GetValue2AsVariant())))
                         {
                             // In equation syntax the intercept is already inside the AStructure
                             // equation, so it is not written a second time here.
@@ -623,12 +623,12 @@ namespace Zenrara.NSWriteBasic {
                             {
                                 if (fmt != ModWriteBasic.syntaxEnum.EQUATION)
                                 {
-                                    WriteIntercept(ModDummyNames.DNameOrCaption(elem), Convert.ToString((object)elem.GetValue2AsVariant()), fmt);
+                                    WriteIntercept(ModDummyNames.DNameOrCaption(elem), Convert.ToString(elem.GetValue2AsVariant()), fmt);
                                 }
                             }
                             else
                             {
-                                WriteMean(ModDummyNames.DNameOrCaption(elem), Convert.ToString((object)elem.GetValue2AsVariant()), fmt);
+                                WriteMean(ModDummyNames.DNameOrCaption(elem), Convert.ToString(elem.GetValue2AsVariant()), fmt);
                             }
                         }
                     }
