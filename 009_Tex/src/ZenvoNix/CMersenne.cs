@@ -21,8 +21,7 @@ namespace ZenvoNix
                 uint temp = mt[mti - 1];
                 // Multiplication wraps modulo 2^32; with s = 0, mt[1] becomes 1.
                 mt[mti] = 1812433253u * (temp ^ (temp >> 30)) + (uint)mti;
-                int generated_mti = mti + 1;
-                mti = generated_mti;
+                mti++;
             } while (mti < 624);
         }
 
