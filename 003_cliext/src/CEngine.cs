@@ -259,7 +259,7 @@ public partial class CEngine : IDisposable {
 			Module1.free((void*)int_baseline);
 			Module1.free((void*)th_baseline);
 			Module1.RemoveUnfittedModels(this);
-			Module1.dbe(null_model, saturated_model, this);
+			Module1.WriteModelFitSection(null_model, saturated_model, this);
 			Module1.WriteNestedModelComparisons(null_model,saturated_model,this);
 			Module1.FreeAddinLibraries();
 
@@ -310,8 +310,8 @@ public partial class CEngine : IDisposable {
 
 
 	/// <summary>
-	/// This runs one more dbs step on the most recent fitted model. Before any model has been
-	/// fitted, it returns -99. Like the Fit methods, it returns the dbs code negated.
+	/// This runs one more step of the minimiser (IterateOnce) on the most recent fitted model. Before any model has been
+	/// fitted, it returns -99. Like the Fit methods, it returns the IterateOnce code negated.
 	/// </summary>
 	public unsafe int OneMoreIteration(F_PassValueDelegate passValue)
 	{
@@ -321,7 +321,7 @@ public partial class CEngine : IDisposable {
 		try {
 			m=MostRecentModel;
 			if (m!=null) {
-				r=Module1.dbs(theta_L_ForEngine,m, passValue,this);
+				r=Module1.IterateOnce(theta_L_ForEngine,m, passValue,this);
 			} else {
 				r=99;
 			}
@@ -341,7 +341,7 @@ public partial class CEngine : IDisposable {
 
 		try {
 		   glo_gotac=1;
-		   Module1.ddf(this);
+		   Module1.ModelMeansInAllGroups(this);
 		   returnValue=DollarYesOrNo(22,1);
 		} catch (QError qe) {
 			returnValue=UsualCatch(qe);
@@ -354,7 +354,7 @@ public partial class CEngine : IDisposable {
 	{
 		try {
 			Module1.SaveArgumentState(1, this);
-			Module1.dcz(this);
+			Module1.CloseGroup(this);
 			Module1.AddGroup(this);
 		} catch (QError qe) {
 			UsualCatch(qe);
@@ -1415,7 +1415,7 @@ public partial class CEngine : IDisposable {
 
 	public unsafe double Ranf()
 	{
-		double theAnswer=Module1.dmh(wichmanRNG);
+		double theAnswer=Module1.WichmannHillUniform(wichmanRNG);
 		GC.KeepAlive(this);
 		return theAnswer;
 	}
@@ -2041,7 +2041,7 @@ public partial class CEngine : IDisposable {
 		int returnValue;
 		try {
 			theGroup=Module1.GroupRecordFromGroupNumber(GroupNumber,this);
-			returnValue=Module1.dbo(theGroup.needmo,theGroup.nv,theGroup.scov,Covariances,Means,this);
+			returnValue=Module1.CovariancesAndMeansFromMoments(theGroup.needmo,theGroup.nv,theGroup.scov,Covariances,Means,this);
 			GC.KeepAlive(this);
 		} catch (QError qe) {
 			returnValue=UsualCatch(qe);
@@ -2053,7 +2053,7 @@ public partial class CEngine : IDisposable {
 	/// <summary>
 	/// This fits models in list order, starting at first_model. The loop stops at the first
 	/// saturated or independence model, so models linked after either one are never reached here.
-	/// Each fitted model becomes MostRecentModel before dbv runs, which is what the result queries
+	/// Each fitted model becomes MostRecentModel before FitAndReportModel runs, which is what the result queries
 	/// read afterwards.
 	/// </summary>
 	public unsafe int FitAllModels(FBootUserCallBack_InitializeDelegate BootUserCallBack_Initialize,
@@ -2073,7 +2073,7 @@ public partial class CEngine : IDisposable {
 			while (CMMod!=null && CMMod!=saturated_model && CMMod!=null_model ) {
 				MostRecentModel=CMMod;
 
-				returnValue=Module1.dbv(CMMod,nth_baseline,ParameterVectorBaseline,theta_L_ForEngine,th_baseline,int_baseline,BootUserCallBack_Initialize,BootUserCallBack_CalculateEstimand,BootUserCallBack_EstimandLabel,passValue,this);
+				returnValue=Module1.FitAndReportModel(CMMod,nth_baseline,ParameterVectorBaseline,theta_L_ForEngine,th_baseline,int_baseline,BootUserCallBack_Initialize,BootUserCallBack_CalculateEstimand,BootUserCallBack_EstimandLabel,passValue,this);
 
 				//If the bootstrap decides to halt (perhaps because the input data file
 				//was not found) return immediately to the user
@@ -2141,7 +2141,7 @@ public partial class CEngine : IDisposable {
 					modelCounter=modelCounter+1;
 					if (modelCounter == ModelNumber) {
 						MostRecentModel=CMMod;
-						returnValue= -Module1.dbv(CMMod,nth_baseline,ParameterVectorBaseline,theta_L_ForEngine,th_baseline,int_baseline,BootUserCallBack_Initialize,BootUserCallBack_CalculateEstimand,BootUserCallBack_EstimandLabel,passValue,this);
+						returnValue= -Module1.FitAndReportModel(CMMod,nth_baseline,ParameterVectorBaseline,theta_L_ForEngine,th_baseline,int_baseline,BootUserCallBack_Initialize,BootUserCallBack_CalculateEstimand,BootUserCallBack_EstimandLabel,passValue,this);
 						break;
 					}
 				}
@@ -2157,7 +2157,7 @@ public partial class CEngine : IDisposable {
 
 	/// <summary>
 	/// The name match ignores case (ordinal comparison) and skips the two baseline models. The
-	/// first match wins. Unlike the other Fit methods, this one has no catch, so QErrors from dbv
+	/// first match wins. Unlike the other Fit methods, this one has no catch, so QErrors from FitAndReportModel
 	/// and the no-match error 712 propagate to the caller.
 	/// </summary>
 	public unsafe int FitModelByNameW(string sModelName,FBootUserCallBack_InitializeDelegate BootUserCallBack_Initialize,FBootUserCallBack_CalculateEstimandDelegate BootUserCallBack_CalculateEstimand,FBootUserCallBack_EstimandLabelDelegate BootUserCallBack_EstimandLabel,F_PassValueDelegate passValue)
@@ -2169,7 +2169,7 @@ public partial class CEngine : IDisposable {
 		while (CMMod!=null) {
 			if (CMMod!=saturated_model && CMMod!=null_model && String.Equals(CMMod.name, sModelName, StringComparison.OrdinalIgnoreCase)) {
 				MostRecentModel=CMMod;
-				returnValue= -Module1.dbv(CMMod,nth_baseline,ParameterVectorBaseline,theta_L_ForEngine,th_baseline,int_baseline,BootUserCallBack_Initialize,BootUserCallBack_CalculateEstimand,BootUserCallBack_EstimandLabel,passValue,this);
+				returnValue= -Module1.FitAndReportModel(CMMod,nth_baseline,ParameterVectorBaseline,theta_L_ForEngine,th_baseline,int_baseline,BootUserCallBack_Initialize,BootUserCallBack_CalculateEstimand,BootUserCallBack_EstimandLabel,passValue,this);
 				return returnValue;
 			}
 			CMMod=CMMod.next;

@@ -37,7 +37,7 @@ public class CArchivedMatrix : System.IDisposable {
 
     /// <summary>
     /// Every pointer starts null, so disposing a matrix that was never filled passes only null
-    /// pointers to Module1.dpd.
+    /// pointers to Module1.FreeArchivedBuffer.
     /// </summary>
     public CArchivedMatrix() {
         unsafe {
@@ -57,14 +57,14 @@ public class CArchivedMatrix : System.IDisposable {
 
     private void ReleaseNativeMemory() {
         unsafe {
-            Module1.dpd((void*)m_estimates);
-            Module1.dpd((void*)m_StandardErrors);
-            Module1.dpd((void*)m_PCLowerBounds);
-            Module1.dpd((void*)m_PCUpperBounds);
-            Module1.dpd((void*)m_BCLowerBounds);
-            Module1.dpd((void*)m_BCUpperBounds);
-            Module1.dpd((void*)m_RowMap);
-            Module1.dpd((void*)m_ColumnMap);
+            Module1.FreeArchivedBuffer((void*)m_estimates);
+            Module1.FreeArchivedBuffer((void*)m_StandardErrors);
+            Module1.FreeArchivedBuffer((void*)m_PCLowerBounds);
+            Module1.FreeArchivedBuffer((void*)m_PCUpperBounds);
+            Module1.FreeArchivedBuffer((void*)m_BCLowerBounds);
+            Module1.FreeArchivedBuffer((void*)m_BCUpperBounds);
+            Module1.FreeArchivedBuffer((void*)m_RowMap);
+            Module1.FreeArchivedBuffer((void*)m_ColumnMap);
             // Keeps this object reachable until every pointer field has been read and passed on.
             System.GC.KeepAlive(this);
         }
@@ -120,20 +120,20 @@ public class CMatrixArchiver : System.IDisposable {
         int* columns = (int*)Module1.malloc((ulong)(n + 1) * 4uL);
         for (int i = 0; i < m; i++) rows[i] = rowmap != null ? rowmap[i] : i + 1;
         for (int j = 0; j < n; j++) columns[j] = colmap != null ? colmap[j] : j + 1;
-        Module1.dpd(a.m_RowMap);
-        Module1.dpd(a.m_ColumnMap);
+        Module1.FreeArchivedBuffer(a.m_RowMap);
+        Module1.FreeArchivedBuffer(a.m_ColumnMap);
         a.m_RowMap = rows;
         a.m_ColumnMap = columns;
         a.m_shape = symmetric ? CArchivedMatrix.ShapeSymmetric : CArchivedMatrix.ShapeRectangular;
         a.m_nrows = m;
         a.m_ncolumns = n;
         switch (contents) {
-            case xxtype.MC_ESTIMATES: Module1.dpd(a.m_estimates); a.m_estimates = copy; break;
-            case xxtype.MC_STANDARDERRORS: Module1.dpd(a.m_StandardErrors); a.m_StandardErrors = copy; break;
-            case xxtype.MC_PCLOWERBOUNDS: Module1.dpd(a.m_PCLowerBounds); a.m_PCLowerBounds = copy; break;
-            case xxtype.MC_PCUPPERBOUNDS: Module1.dpd(a.m_PCUpperBounds); a.m_PCUpperBounds = copy; break;
-            case xxtype.MC_BCLOWERBOUNDS: Module1.dpd(a.m_BCLowerBounds); a.m_BCLowerBounds = copy; break;
-            default: Module1.dpd(a.m_BCUpperBounds); a.m_BCUpperBounds = copy; break;
+            case xxtype.MC_ESTIMATES: Module1.FreeArchivedBuffer(a.m_estimates); a.m_estimates = copy; break;
+            case xxtype.MC_STANDARDERRORS: Module1.FreeArchivedBuffer(a.m_StandardErrors); a.m_StandardErrors = copy; break;
+            case xxtype.MC_PCLOWERBOUNDS: Module1.FreeArchivedBuffer(a.m_PCLowerBounds); a.m_PCLowerBounds = copy; break;
+            case xxtype.MC_PCUPPERBOUNDS: Module1.FreeArchivedBuffer(a.m_PCUpperBounds); a.m_PCUpperBounds = copy; break;
+            case xxtype.MC_BCLOWERBOUNDS: Module1.FreeArchivedBuffer(a.m_BCLowerBounds); a.m_BCLowerBounds = copy; break;
+            default: Module1.FreeArchivedBuffer(a.m_BCUpperBounds); a.m_BCUpperBounds = copy; break;
         }
     }
 

@@ -105,7 +105,7 @@ internal partial class Module1
 			for (group_record g = ce.first_group; g != null; g = g.next)
 			{
 				int[] pick = new int[g.nsize];
-				for (int i = 0; i < g.nsize; i++) pick[i] = Math.Min((int)(dmh(ce.wichmanRNG) * g.nsize), g.nsize - 1);
+				for (int i = 0; i < g.nsize; i++) pick[i] = Math.Min((int)(WichmannHillUniform(ce.wichmanRNG) * g.nsize), g.nsize - 1);
 				SampleMoments(g, pick, ce);
 			}
 			for (int i = 0; i < n; i++) x[i] = thetaHat[i];
@@ -248,7 +248,7 @@ internal partial class Module1
 	}
 
 	/// <summary>One row of a bootstrap interval table: estimate, lower and upper bound, P.</summary>
-	internal unsafe static void cvf(XmlElement TableBodyNode, ZenraraVariable vn1, ZenraraVariable vn2, int itype, int longn, thing_to_bootstrap* tt, int indexp1, int nrep, XmlOutputter xo)
+	internal unsafe static void WriteBootstrapRow(XmlElement TableBodyNode, ZenraraVariable vn1, ZenraraVariable vn2, int itype, int longn, thing_to_bootstrap* tt, int indexp1, int nrep, XmlOutputter xo)
 	{
 		CXMLPackager3 pac = xo.packager;
 		double[] v = new double[nrep];
@@ -264,7 +264,7 @@ internal partial class Module1
 	}
 
 	/// <summary>One row of the bootstrap standard errors: SE, SE of the SE, mean, bias, SE of the bias.</summary>
-	internal unsafe static void cwa(XmlElement TableBodyNode, ZenraraVariable vn1, ZenraraVariable vn2, int itype, int longn, thing_to_bootstrap* tt, int indexp1, int nrep, CEngine ce)
+	internal unsafe static void WriteBootstrapSeRow(XmlElement TableBodyNode, ZenraraVariable vn1, ZenraraVariable vn2, int itype, int longn, thing_to_bootstrap* tt, int indexp1, int nrep, CEngine ce)
 	{
 		CXMLPackager3 pac = ce.XmlOutput.packager;
 		double mean = 0.0, ss = 0.0;

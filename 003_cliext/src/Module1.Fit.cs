@@ -182,7 +182,7 @@ internal partial class Module1
 	}
 
 	/// <summary>gfact times half the discrepancy of one group (packed S, Sigma and weights).</summary>
-	internal unsafe static double dkq(int nobsvm, double* scov, double* sig, double* workn, double gfact, double* vvb_L, CEngine ce)
+	internal unsafe static double WeightedGroupDiscrepancy(int nobsvm, double* scov, double* sig, double* workn, double gfact, double* vvb_L, CEngine ce)
 	{
 		Matrix<double> G, V;
 		return gfact * 0.5 * GroupDiscrepancy(Unpack(scov, nobsvm), Unpack(sig, nobsvm), vvb_L, ce, out G, out V);
@@ -286,7 +286,7 @@ internal partial class Module1
 	}
 
 	/// <summary>The objective with scaled parameters (x_i times scale_i); *ind 0 asks for f only.</summary>
-	internal unsafe static void cyv(double* scale_L, int n, double* x_L, double* f, double* g_L, int* ind, CEngine.F_PassValueDelegate passValue, CEngine ce)
+	internal unsafe static void EvaluateScaledObjective(double* scale_L, int n, double* x_L, double* f, double* g_L, int* ind, CEngine.F_PassValueDelegate passValue, CEngine ce)
 	{
 		double[] x = new double[n];
 		for (int i = 0; i < n; i++) x[i] = x_L[i] * scale_L[i];
@@ -301,7 +301,7 @@ internal partial class Module1
 	}
 
 	/// <summary>Workspace of the minimiser: the scale factors (1) and two work vectors.</summary>
-	internal unsafe static void dby(CEngine ce)
+	internal unsafe static void AllocateNewtonWorkspace(CEngine ce)
 	{
 		int n = Math.Max(ce.glo_ntheta, ce.CurrentFitSpec.NTheta) + 1;
 		ce.FwZa = (double*)malloc((ulong)n * 8uL);
@@ -310,7 +310,7 @@ internal partial class Module1
 		for (int i = 0; i < n; i++) ce.FwScale[i] = 1.0;
 	}
 
-	internal unsafe static void dbz(CEngine ce)
+	internal unsafe static void FreeNewtonWorkspace(CEngine ce)
 	{
 		free(ce.FwZa);
 		free(ce.FwZb);
@@ -325,7 +325,7 @@ internal partial class Module1
 	/// 1 when the iteration limit was reached, 2 when the objective cannot be evaluated at the
 	/// start, 7 or 8 when interrupted.
 	/// </summary>
-	internal unsafe static void dbx(double* za, double* zb, double* scale, int n, double* x_L, double* y_L, double* g_L, double* h_L, double* d_L, double* e_L, double* f, int* ind, int* iter, CEngine.F_PassValueDelegate passValue, CEngine ce)
+	internal unsafe static void NewtonIteration(double* za, double* zb, double* scale, int n, double* x_L, double* y_L, double* g_L, double* h_L, double* d_L, double* e_L, double* f, int* ind, int* iter, CEngine.F_PassValueDelegate passValue, CEngine ce)
 	{
 		CFitSpec spec = ce.CurrentFitSpec;
 		int maxit = ce.GotFlags[48] != 0 ? ce.igot[48] : 1000;
@@ -363,7 +363,7 @@ internal partial class Module1
 				}
 				for (int i = 0; i < n; i++) za[i] = x[i] + step[i];
 				int fonly = 0;
-				cyv(scale, n, za, &fn, null, &fonly, passValue, ce);
+				EvaluateScaledObjective(scale, n, za, &fn, null, &fonly, passValue, ce);
 				// A step must win a tenth of the decrease it promises: where the information matrix is
 				// well below the curvature (a misfitting model), a full scoring step overshoots to a point
 				// hardly better, and the iteration would swing between two such points.
@@ -401,7 +401,7 @@ internal partial class Module1
 
 	/// <summary>
 	/// Minimises the current fit specification from theta: the workspace is made on the first call;
-	/// returns the code of dbx.
+	/// returns the code of NewtonIteration.
 	/// </summary>
 	internal unsafe static int covan(double* theta_L, double* f, int show, int* iterations, CEngine.F_PassValueDelegate passValue, CEngine ce)
 	{
@@ -425,7 +425,7 @@ internal partial class Module1
 	}
 
 	/// <summary>One more step of the minimiser on model m from theta.</summary>
-	internal unsafe static int dbs(double* theta_L, model m, CEngine.F_PassValueDelegate passValue, CEngine ce)
+	internal unsafe static int IterateOnce(double* theta_L, model m, CEngine.F_PassValueDelegate passValue, CEngine ce)
 	{
 		int keep = ce.GotFlags[48], keepi = ce.igot[48], iterations = 0;
 		ce.GotFlags[48] = 1;
@@ -488,7 +488,7 @@ internal partial class Module1
 	}
 
 	/// <summary>Fits a baseline model (built by builder) and gives it its fit measures.</summary>
-	internal unsafe static model dcl(string name, delegate*<CEngine, CFitSpec> builder, double* ptr, double* ptr2, CEngine ce)
+	internal unsafe static model FitBaselineModel(string name, delegate*<CEngine, CFitSpec> builder, double* ptr, double* ptr2, CEngine ce)
 	{
 		CFitSpec keep = ce.CurrentFitSpec;
 		double[] keepTheta = ce.CurrentTheta;
@@ -516,18 +516,18 @@ internal partial class Module1
 		return m;
 	}
 
-	internal unsafe static model dcf(int kind, string name, double* ptr, double* ptr2, CEngine ce)
+	internal unsafe static model FitMlBaselineModel(int kind, string name, double* ptr, double* ptr2, CEngine ce)
 	{
-		return dcl(name, &dcg, ptr, ptr2, ce);
+		return FitBaselineModel(name, &IndependenceSpecMlGls, ptr, ptr2, ce);
 	}
 
 	// The baseline models of each estimator: the independence model (ML, GLS, ADF and WLS, SLS,
 	// ULS) and the zero model.
-	internal static CFitSpec dcg(CEngine ce) { return BaselineSpec(false, ce); }
-	internal static CFitSpec dch(CEngine ce) { return BaselineSpec(false, ce); }
-	internal static CFitSpec dci(CEngine ce) { return BaselineSpec(false, ce); }
-	internal static CFitSpec dcj(CEngine ce) { return BaselineSpec(false, ce); }
-	internal static CFitSpec dck(CEngine ce) { return BaselineSpec(true, ce); }
+	internal static CFitSpec IndependenceSpecMlGls(CEngine ce) { return BaselineSpec(false, ce); }
+	internal static CFitSpec IndependenceSpecAdfWls(CEngine ce) { return BaselineSpec(false, ce); }
+	internal static CFitSpec IndependenceSpecSls(CEngine ce) { return BaselineSpec(false, ce); }
+	internal static CFitSpec IndependenceSpecUls(CEngine ce) { return BaselineSpec(false, ce); }
+	internal static CFitSpec ZeroModelSpec(CEngine ce) { return BaselineSpec(true, ce); }
 
 	// The baseline models are fitted to the same sample moments as the user's models.
 	internal static void make_all_unbiassed(CEngine ce)

@@ -14,7 +14,7 @@ internal sealed class CEstimateRow
 }
 
 /// <summary>
-/// Fitting one model (dbv) and its output: estimates with standard errors, standardized
+/// Fitting one model (FitAndReportModel) and its output: estimates with standard errors, standardized
 /// estimates, matrices, fit measures, modification indices and the bootstrap.
 /// </summary>
 internal partial class Module1
@@ -32,7 +32,7 @@ internal partial class Module1
 	/// results, then runs the bootstrap when one was asked for. Returns 0, 1 when the iteration
 	/// limit was reached, 3 when the model cannot be evaluated, 6 when it is unidentified.
 	/// </summary>
-	internal unsafe static int dbv(model m, int nth_baseline, List<CParameter> ParameterVectorBaseline, double* theta_L, double* th_baseline, int* int_baseline, CEngine.FBootUserCallBack_InitializeDelegate BootUserCallBack_Initialize, CEngine.FBootUserCallBack_CalculateEstimandDelegate BootUserCallBack_CalculateEstimand, CEngine.FBootUserCallBack_EstimandLabelDelegate BootUserCallBack_EstimandLabel, CEngine.F_PassValueDelegate passValue, CEngine ce)
+	internal unsafe static int FitAndReportModel(model m, int nth_baseline, List<CParameter> ParameterVectorBaseline, double* theta_L, double* th_baseline, int* int_baseline, CEngine.FBootUserCallBack_InitializeDelegate BootUserCallBack_Initialize, CEngine.FBootUserCallBack_CalculateEstimandDelegate BootUserCallBack_CalculateEstimand, CEngine.FBootUserCallBack_EstimandLabelDelegate BootUserCallBack_EstimandLabel, CEngine.F_PassValueDelegate passValue, CEngine ce)
 	{
 		XmlOutputter xo = ce.XmlOutput;
 		ValidateBootstrapOptions(ce);
@@ -101,7 +101,7 @@ internal partial class Module1
 			ce.TimeAtBootstrapEnd = second();
 		}
 		// A request to stop this minimisation is used up; one to abandon the run stays.
-		if (bhe == 1) bhe = 0;
+		if (InterruptRequest == 1) InterruptRequest = 0;
 		if (ce.glo_ModelIsIdentified != 0 && ce.GotFlags[30] == 0) return 6;
 		return ind;
 	}
@@ -621,7 +621,7 @@ internal partial class Module1
 	/// CMIN, RMR and GFI, the baseline comparisons, parsimony-adjusted measures, NCP, FMIN, RMSEA,
 	/// AIC, ECVI and HOELTER.
 	/// </summary>
-	internal unsafe static void dbe(model null_model, model saturated_model, CEngine ce)
+	internal unsafe static void WriteModelFitSection(model null_model, model saturated_model, CEngine ce)
 	{
 		XmlOutputter xo = ce.XmlOutput;
 		CXMLPackager3 pac = xo.packager;

@@ -13,9 +13,9 @@ internal partial class Module1
 	/// <summary>True while output that a physical print would repeat may be written.</summary>
 	internal static bool gPhysicalPrint = true;
 	/// <summary>Interrupt request: 0 none, 1 stop (Stop), 21 abort this model, 22 abort all.</summary>
-	internal static int bhe;
+	internal static int InterruptRequest;
 	/// <summary>Bisection steps allowed when a noncentrality bound is searched.</summary>
-	internal static long bmu = 200;
+	internal static long NoncentralitySearchSteps = 200;
 
 	// No add-in library is loaded here: no add-in fit measures and no add-in bootstrap calls.
 	internal static int NAddinFitMeasures = 0;
@@ -27,12 +27,12 @@ internal partial class Module1
 	{
 	}
 
-	internal unsafe static CBootstrapAddins* csq(CBootstrapAddins* a)
+	internal unsafe static CBootstrapAddins* InitBootstrapAddins(CBootstrapAddins* a)
 	{
 		return a;
 	}
 
-	internal unsafe static void cso(CCallsToZenrara* a)
+	internal unsafe static void InitCallsToZenrara(CCallsToZenrara* a)
 	{
 	}
 
@@ -45,7 +45,7 @@ internal partial class Module1
 	}
 
 	/// <summary>Frees a buffer of an archived matrix.</summary>
-	internal unsafe static void dpd(void* p)
+	internal unsafe static void FreeArchivedBuffer(void* p)
 	{
 		free(p);
 	}
@@ -75,7 +75,7 @@ internal partial class Module1
 	/// <summary>0 when no interrupt was asked for, 1 to stop this step, 2 to abandon the run.</summary>
 	internal static int ZenraraKbdCheck()
 	{
-		return bhe == 0 ? 0 : (bhe == 1 ? 1 : 2);
+		return InterruptRequest == 0 ? 0 : (InterruptRequest == 1 ? 1 : 2);
 	}
 
 	// The punch file (machine-readable fit measures) is never opened here.
@@ -93,7 +93,7 @@ internal partial class Module1
 	}
 
 	/// <summary>Checks that a constraint names a parameter of the model.</summary>
-	internal static void das(model m, int i, CEngine ce)
+	internal static void CheckConstraintParameter(model m, int i, CEngine ce)
 	{
 		if (i == 0 || i > ce.NumberOfBaselineParameters())
 		{
@@ -102,7 +102,7 @@ internal partial class Module1
 	}
 
 	/// <summary>Rejects an option argument: the option keeps its earlier state.</summary>
-	internal static void dcq(int DollarCommandIndex, int code, string message, CEngine ce)
+	internal static void RejectArgument(int DollarCommandIndex, int code, string message, CEngine ce)
 	{
 		if (code != 0)
 		{
@@ -130,20 +130,20 @@ internal partial class Module1
 		}
 	}
 
-	internal static void cww(int remark_level, string StringForAmo, string StringForAmp, int HelpID, CEngine ce)
+	internal static void WriteRemark(int remark_level, string StringForAmo, string StringForAmp, int HelpID, CEngine ce)
 	{
 		AddModelNote(StringForAmp, HelpID, ce);
 	}
 
 	/// <summary>Puts a relative file name in folder path and gives it the extension when it has none.</summary>
-	internal static string ddw(string fileName, string path, string extension, XmlOutputter xo)
+	internal static string PrefixPath(string fileName, string path, string extension, XmlOutputter xo)
 	{
 		string name = Path.IsPathRooted(fileName) ? fileName : Path.Combine(path ?? "", fileName);
 		return ChangeExtensionIfNeeded(name, extension, xo);
 	}
 
 	/// <summary>Wichmann-Hill generator (AS 183), uniform on (0, 1).</summary>
-	internal unsafe static double dmh(CWichmanRNG* r)
+	internal unsafe static double WichmannHillUniform(CWichmanRNG* r)
 	{
 		r->ix = 171 * (r->ix % 177) - 2 * (r->ix / 177);
 		r->iy = 172 * (r->iy % 176) - 35 * (r->iy / 176);
@@ -156,7 +156,7 @@ internal partial class Module1
 	}
 
 	/// <summary>Continued fraction of the incomplete beta function (modified Lentz).</summary>
-	internal static double dly(double a, double b, double x, XmlOutputter xo)
+	internal static double BetaContinuedFraction(double a, double b, double x, XmlOutputter xo)
 	{
 		double qab = a + b, qap = a + 1.0, qam = a - 1.0, c = 1.0, d = 1.0 - qab * x / qap;
 		if (Math.Abs(d) < 1e-300) d = 1e-300;
@@ -227,12 +227,12 @@ internal partial class Module1
 		return k;
 	}
 
-	internal static void dmp(double x)
+	internal static void DebugPrintMidpoint(double x)
 	{
 	}
 
 	/// <summary>Eigenvalues (real and imaginary parts) of the n x n matrix a, stored by columns.</summary>
-	internal unsafe static int dmv(double* a, int n, double* wr, double* wi)
+	internal unsafe static int MatrixEigenvalues(double* a, int n, double* wr, double* wi)
 	{
 		var m = MathNet.Numerics.LinearAlgebra.Matrix<double>.Build.Dense(n, n, (i, j) => a[i + j * n]);
 		var ev = m.Evd().EigenValues;
@@ -278,7 +278,7 @@ internal partial class Module1
 	}
 
 	/// <summary>Weight matrix over packed moments, permuted as permute0 permutes the moments.</summary>
-	internal unsafe static void ddq(double* from, double* to, int* map, int n, XmlOutputter xo)
+	internal unsafe static void PermuteMomentWeights(double* from, double* to, int* map, int n, XmlOutputter xo)
 	{
 		int nm = n * (n + 1) / 2;
 		int[] mm = new int[nm];
@@ -316,7 +316,7 @@ internal partial class Module1
 	}
 
 	/// <summary>Copies the sample covariances (packed) and means of a group out of its moments.</summary>
-	internal unsafe static int dbo(int needmo, int nv, double* s, double* cov, double* means, CEngine ce)
+	internal unsafe static int CovariancesAndMeansFromMoments(int needmo, int nv, double* s, double* cov, double* means, CEngine ce)
 	{
 		int p = needmo != 0 ? nv - 1 : nv;
 		for (int i = 1; i <= p; i++)
@@ -356,7 +356,7 @@ internal partial class Module1
 	/// Asymptotic covariance matrix (packed over packed moments) of the sample moments: the
 	/// covariance of the products of deviations, from the raw cases (ADF weights).
 	/// </summary>
-	internal unsafe static void dlm(int* ipick, double** x, int nvariables, int ncases, double* covar, double* means, double* covcov)
+	internal unsafe static void AsymptoticMomentCovariance(int* ipick, double** x, int nvariables, int ncases, double* covar, double* means, double* covcov)
 	{
 		int nm = TriangularSize(nvariables);
 		double* z = (double*)malloc((ulong)nm * 8uL);

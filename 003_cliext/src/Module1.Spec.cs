@@ -22,7 +22,7 @@ internal partial class Module1
 	}
 
 	/// <summary>Closes the group being specified before the next one begins.</summary>
-	internal static void dcz(CEngine ce)
+	internal static void CloseGroup(CEngine ce)
 	{
 		if (ce.parse1_this_group != null && ce.parse1_this_group.Elements.Count == 0 && ce.parse1_this_group.DataNames == null)
 		{
@@ -31,7 +31,7 @@ internal partial class Module1
 	}
 
 	/// <summary>Means and intercepts are modeled in every group.</summary>
-	internal static void ddf(CEngine ce)
+	internal static void ModelMeansInAllGroups(CEngine ce)
 	{
 		for (group_record g = ce.first_group; g != null; g = g.next) g.needmo = 1;
 	}
@@ -245,7 +245,7 @@ internal partial class Module1
 		{
 			int keep = ce.glo_kftype;
 			ce.glo_kftype = 0;
-			g.detsuf = 2.0 * dkq(q, g.scov, g.scov, null, 1.0, null, ce) - q;
+			g.detsuf = 2.0 * WeightedGroupDiscrepancy(q, g.scov, g.scov, null, 1.0, null, ce) - q;
 			ce.glo_kftype = keep;
 			g.detsuf += q;
 			if (double.IsNaN(g.detsuf) && keep == 0)
@@ -300,7 +300,7 @@ internal partial class Module1
 					means[k] = s / n;
 				}
 			}
-			dlm(ipick, x, q, n, g.scov, means, gamma);
+			AsymptoticMomentCovariance(ipick, x, q, n, g.scov, means, gamma);
 			Matrix<double> gm = Unpack(gamma, nm);
 			if (mo != 0) gm[0, 0] = 1.0;
 			free(x); free(data); free(ipick); free(means); free(gamma);
@@ -385,7 +385,7 @@ internal partial class Module1
 		double* cov = (double*)malloc((ulong)(p * (p + 1) / 2 + 1) * 8uL);
 		double* cor = (double*)malloc((ulong)(p * (p + 1) / 2 + 1) * 8uL);
 		double* mean = (double*)malloc((ulong)(p + 1) * 8uL);
-		dbo(mo, g.nobsvm, g.scov, cov, mean, ce);
+		CovariancesAndMeansFromMoments(mo, g.nobsvm, g.scov, cov, mean, ce);
 		for (int i = 0; i < p; i++)
 			for (int j = 0; j <= i; j++) cor[PackedIndex(i, j)] = cov[PackedIndex(i, j)] / Math.Sqrt(cov[PackedIndex(i, i)] * cov[PackedIndex(j, j)]);
 		XmlElement sec = show ? xo.packager.StartSection(xo.Xml_CurrentGroupNode(), "samplemoments", ClassLibrary1.Rr.NoTranslate("Sample Moments"), "same", 0) : null;
@@ -431,7 +431,7 @@ internal partial class Module1
 					c.element_type = 1;
 					c.equal_pair.left = first;
 					c.equal_pair.right = ConstraintRef(parts[k], ce);
-					das(m, c.equal_pair.left, ce);
+					CheckConstraintParameter(m, c.equal_pair.left, ce);
 				}
 			}
 		}
@@ -465,7 +465,7 @@ internal partial class Module1
 	}
 
 	/// <summary>Writes the model's equality pairs from p on; returns the end.</summary>
-	internal unsafe static int* dax(model m, int* p)
+	internal unsafe static int* WriteEqualityPairs(model m, int* p)
 	{
 		List<int> pairs = new List<int>();
 		CollectEqualities(m, pairs, 0);
@@ -474,7 +474,7 @@ internal partial class Module1
 	}
 
 	/// <summary>Nonzero when every pair of a (na pairs) follows from the pairs of b (nb pairs).</summary>
-	internal unsafe static int dbf(int* a, int na, int* b, int nb)
+	internal unsafe static int EqualitiesImpliedBy(int* a, int na, int* b, int nb)
 	{
 		Dictionary<int, int> parent = new Dictionary<int, int>();
 		int Find(int k) { int p; while (parent.TryGetValue(k, out p) && p != k) k = p; return k; }
@@ -491,7 +491,7 @@ internal partial class Module1
 	}
 
 	/// <summary>The rows of the parameter list for parameter k in one group.</summary>
-	internal unsafe static void dcm(XmlElement body, string groupName, int k, int npath, int* ipathl, int* ipathr, int* ithp, int ncov, int* icovl, int* icovr, int* ithc, List<ZenraraVariable> vv, int width, CEngine ce)
+	internal unsafe static void WriteParameterRows(XmlElement body, string groupName, int k, int npath, int* ipathl, int* ipathr, int* ithp, int ncov, int* icovl, int* icovr, int* ithc, List<ZenraraVariable> vv, int width, CEngine ce)
 	{
 		CXMLPackager3 pac = ce.XmlOutput.packager;
 		for (int i = 0; i < npath + ncov; i++)

@@ -156,7 +156,7 @@ internal partial class Module1
 
 	internal unsafe static void InstallBuiltins()
 	{
-		// 24 bytes are allocated natively; if csq throws, the finally block frees them because
+		// 24 bytes are allocated natively; if InitBootstrapAddins throws, the finally block frees them because
 		// flag is still false.
 		CBootstrapAddins* ptr = (CBootstrapAddins*)@new(24uL);
 		bool flag = false;
@@ -165,7 +165,7 @@ internal partial class Module1
 		{
 			if (ptr != null)
 			{
-				a = csq(ptr);
+				a = InitBootstrapAddins(ptr);
 				flag = true;
 			}
 			else
@@ -203,7 +203,7 @@ internal partial class Module1
 
 	internal unsafe static CFitPrePostCallsToZenrara* InitFitPrePostCalls(CFitPrePostCallsToZenrara* a)
 	{
-		cso((CCallsToZenrara*)a);
+		InitCallsToZenrara((CCallsToZenrara*)a);
 		return a;
 	}
 
@@ -388,7 +388,7 @@ internal partial class Module1
 
 	internal unsafe static void WriteBootstrapRowByIndex(XmlElement TableBodyNode, int ivn1, int ivn2, ref List<ZenraraVariable> vnam_L, int itype, int longn, thing_to_bootstrap* ttboots, int indexp1, int nrep, XmlOutputter xo)
 	{
-		cvf(TableBodyNode, vnam_L[ivn1 - 1], vnam_L[ivn2 - 1], itype, longn, ttboots, indexp1, nrep, xo);
+		WriteBootstrapRow(TableBodyNode, vnam_L[ivn1 - 1], vnam_L[ivn2 - 1], itype, longn, ttboots, indexp1, nrep, xo);
 	}
 
 	internal static string UpperBoundsLabel([MarshalAs(UnmanagedType.U1)] bool BiasCorrected)
@@ -432,7 +432,7 @@ internal partial class Module1
 
 	internal unsafe static void WriteBootstrapSeRowByIndex(XmlElement TableBodyNode, int ivn1, int ivn2, ref List<ZenraraVariable> vnam_L, int itype, int longn, thing_to_bootstrap* ttboots, int indexp1, int nrep, CEngine ce)
 	{
-		cwa(TableBodyNode, vnam_L[ivn1 - 1], vnam_L[ivn2 - 1], itype, longn, ttboots, indexp1, nrep, ce);
+		WriteBootstrapSeRow(TableBodyNode, vnam_L[ivn1 - 1], vnam_L[ivn2 - 1], itype, longn, ttboots, indexp1, nrep, ce);
 	}
 
 	internal static void WriteStandardErrorTableHeader(XmlElement TableHeadNode, XmlOutputter xo)
@@ -551,7 +551,7 @@ internal partial class Module1
 	{
 		if (gPhysicalPrint)
 		{
-			cww(remark_level, StringForAmo, StringForAmp, HelpID, ce);
+			WriteRemark(remark_level, StringForAmo, StringForAmp, HelpID, ce);
 		}
 	}
 
@@ -639,7 +639,7 @@ internal partial class Module1
 		DeleteArray(*(void**)a);
 	}
 
-	internal static string wsTypeOfMoments(string sri, string ccm)
+	internal static string wsTypeOfMoments(string moments, string statistic)
 	{
 		string text = null;
 		string text2 = null;
@@ -670,140 +670,140 @@ internal partial class Module1
 		string text27 = null;
 		string text28 = null;
 		text = "Sample";
-		if (string.Equals(sri, text, StringComparison.OrdinalIgnoreCase))
+		if (string.Equals(moments, text, StringComparison.OrdinalIgnoreCase))
 		{
 			text2 = "Covariances";
-			if (string.Equals(ccm, text2, StringComparison.OrdinalIgnoreCase))
+			if (string.Equals(statistic, text2, StringComparison.OrdinalIgnoreCase))
 			{
 				return CEngine.MatrixNames[13];
 			}
 			text3 = "Correlations";
-			if (string.Equals(ccm, text3, StringComparison.OrdinalIgnoreCase))
+			if (string.Equals(statistic, text3, StringComparison.OrdinalIgnoreCase))
 			{
 				return CEngine.MatrixNames[14];
 			}
 			text4 = "Means";
-			if (string.Equals(ccm, text4, StringComparison.OrdinalIgnoreCase))
+			if (string.Equals(statistic, text4, StringComparison.OrdinalIgnoreCase))
 			{
 				return CEngine.MatrixNames[15];
 			}
 			return "";
 		}
 		text5 = "Residual";
-		if (string.Equals(sri, text5, StringComparison.OrdinalIgnoreCase))
+		if (string.Equals(moments, text5, StringComparison.OrdinalIgnoreCase))
 		{
 			text6 = "Covariances";
-			if (string.Equals(ccm, text6, StringComparison.OrdinalIgnoreCase))
+			if (string.Equals(statistic, text6, StringComparison.OrdinalIgnoreCase))
 			{
 				return "614_Residual Covariances";
 			}
 			text7 = "Correlations";
-			if (string.Equals(ccm, text7, StringComparison.OrdinalIgnoreCase))
+			if (string.Equals(statistic, text7, StringComparison.OrdinalIgnoreCase))
 			{
 				return "615_Residual Correlations";
 			}
 			text8 = "Means";
-			if (string.Equals(ccm, text8, StringComparison.OrdinalIgnoreCase))
+			if (string.Equals(statistic, text8, StringComparison.OrdinalIgnoreCase))
 			{
 				return "616_Residual Means";
 			}
 			return "";
 		}
 		text9 = "Implied";
-		if (string.Equals(sri, text9, StringComparison.OrdinalIgnoreCase))
+		if (string.Equals(moments, text9, StringComparison.OrdinalIgnoreCase))
 		{
 			text10 = "Covariances";
-			if (string.Equals(ccm, text10, StringComparison.OrdinalIgnoreCase))
+			if (string.Equals(statistic, text10, StringComparison.OrdinalIgnoreCase))
 			{
 				return CEngine.MatrixNames[10];
 			}
 			text11 = "Correlations";
-			if (string.Equals(ccm, text11, StringComparison.OrdinalIgnoreCase))
+			if (string.Equals(statistic, text11, StringComparison.OrdinalIgnoreCase))
 			{
 				return CEngine.MatrixNames[11];
 			}
 			text12 = "Means";
-			if (string.Equals(ccm, text12, StringComparison.OrdinalIgnoreCase))
+			if (string.Equals(statistic, text12, StringComparison.OrdinalIgnoreCase))
 			{
 				return CEngine.MatrixNames[12];
 			}
 			return "";
 		}
 		text13 = "Implied (for all variables)";
-		if (string.Equals(sri, text13, StringComparison.OrdinalIgnoreCase))
+		if (string.Equals(moments, text13, StringComparison.OrdinalIgnoreCase))
 		{
 			text14 = "Covariances";
-			if (string.Equals(ccm, text14, StringComparison.OrdinalIgnoreCase))
+			if (string.Equals(statistic, text14, StringComparison.OrdinalIgnoreCase))
 			{
 				return CEngine.MatrixNames[7];
 			}
 			text15 = "Correlations";
-			if (string.Equals(ccm, text15, StringComparison.OrdinalIgnoreCase))
+			if (string.Equals(statistic, text15, StringComparison.OrdinalIgnoreCase))
 			{
 				return CEngine.MatrixNames[8];
 			}
 			text16 = "Means";
-			if (string.Equals(ccm, text16, StringComparison.OrdinalIgnoreCase))
+			if (string.Equals(statistic, text16, StringComparison.OrdinalIgnoreCase))
 			{
 				return CEngine.MatrixNames[9];
 			}
 			return "";
 		}
 		text17 = "Bootstrap Implied";
-		if (string.Equals(sri, text17, StringComparison.OrdinalIgnoreCase))
+		if (string.Equals(moments, text17, StringComparison.OrdinalIgnoreCase))
 		{
 			text18 = "Covariances";
-			if (string.Equals(ccm, text18, StringComparison.OrdinalIgnoreCase))
+			if (string.Equals(statistic, text18, StringComparison.OrdinalIgnoreCase))
 			{
 				return "620_Bootstrap Implied Covariances";
 			}
 			text19 = "Correlations";
-			if (string.Equals(ccm, text19, StringComparison.OrdinalIgnoreCase))
+			if (string.Equals(statistic, text19, StringComparison.OrdinalIgnoreCase))
 			{
 				return "621_Bootstrap Implied Correlations";
 			}
 			text20 = "Means";
-			if (string.Equals(ccm, text20, StringComparison.OrdinalIgnoreCase))
+			if (string.Equals(statistic, text20, StringComparison.OrdinalIgnoreCase))
 			{
 				return "622_Bootstrap Implied Means";
 			}
 			return "";
 		}
 		text21 = "Bootstrap Sample";
-		if (string.Equals(sri, text21, StringComparison.OrdinalIgnoreCase))
+		if (string.Equals(moments, text21, StringComparison.OrdinalIgnoreCase))
 		{
 			text22 = "Covariances";
-			if (string.Equals(ccm, text22, StringComparison.OrdinalIgnoreCase))
+			if (string.Equals(statistic, text22, StringComparison.OrdinalIgnoreCase))
 			{
 				return "623_Bootstrap Sample Covariances";
 			}
 			text23 = "Correlations";
-			if (string.Equals(ccm, text23, StringComparison.OrdinalIgnoreCase))
+			if (string.Equals(statistic, text23, StringComparison.OrdinalIgnoreCase))
 			{
 				return "624_Bootstrap Sample Correlations";
 			}
 			text24 = "Means";
-			if (string.Equals(ccm, text24, StringComparison.OrdinalIgnoreCase))
+			if (string.Equals(statistic, text24, StringComparison.OrdinalIgnoreCase))
 			{
 				return "625_Bootstrap Sample Means";
 			}
 			return "";
 		}
 		text25 = "Bootstrap Implied (for all variables)";
-		if (string.Equals(sri, text25, StringComparison.OrdinalIgnoreCase))
+		if (string.Equals(moments, text25, StringComparison.OrdinalIgnoreCase))
 		{
 			text26 = "Covariances";
-			if (string.Equals(ccm, text26, StringComparison.OrdinalIgnoreCase))
+			if (string.Equals(statistic, text26, StringComparison.OrdinalIgnoreCase))
 			{
 				return "626_Bootstrap Implied (for all variables) Covariances";
 			}
 			text27 = "Correlations";
-			if (string.Equals(ccm, text27, StringComparison.OrdinalIgnoreCase))
+			if (string.Equals(statistic, text27, StringComparison.OrdinalIgnoreCase))
 			{
 				return "627_Bootstrap Implied (for all variables) Correlations";
 			}
 			text28 = "Means";
-			if (string.Equals(ccm, text28, StringComparison.OrdinalIgnoreCase))
+			if (string.Equals(statistic, text28, StringComparison.OrdinalIgnoreCase))
 			{
 				return "628_Bootstrap Implied (for all variables) Means";
 			}
@@ -814,7 +814,7 @@ internal partial class Module1
 
 	internal unsafe static void ScaledObjective(double* scale_L, int n, double* x_L, double* f, double* g_L, int* ind, CEngine.F_PassValueDelegate passValue, CEngine ce)
 	{
-		cyv(scale_L, n, x_L, f, g_L, ind, passValue, ce);
+		EvaluateScaledObjective(scale_L, n, x_L, f, g_L, ind, passValue, ce);
 	}
 
 	[return: MarshalAs(UnmanagedType.U1)]
@@ -1158,7 +1158,7 @@ internal partial class Module1
 
 	internal static void set_windows_kbd_stop(int k)
 	{
-		bhe = k;
+		InterruptRequest = k;
 	}
 
 	internal unsafe static char* TokenizeWide(char* _String, char* _Delimiter)
@@ -1305,7 +1305,7 @@ internal partial class Module1
 				// Point estimate is chi-square minus df, clipped at 0 below; the bounds come from
 				// a 90% interval using the 0.05 and 0.95 points.
 				m.noncentrality = f - num2;
-				long value = bmu;
+				long value = NoncentralitySearchSteps;
 				m.noncentrality_lo = general_find_noncentrality(num2, 0.05, f, value);
 				double num3 = (m.noncentrality_hi = general_find_noncentrality(m.ndf, 0.95, m.FitValue, value));
 				if (m.noncentrality < 0.0)
@@ -1555,8 +1555,8 @@ internal partial class Module1
 			{
 				if (constraint.element_type == 1)
 				{
-					das(model, constraint.equal_pair.left, ce);
-					das(model, constraint.equal_pair.right, ce);
+					CheckConstraintParameter(model, constraint.equal_pair.left, ce);
+					CheckConstraintParameter(model, constraint.equal_pair.right, ce);
 				}
 			}
 		}
@@ -1730,9 +1730,9 @@ internal partial class Module1
 			{
 				continue;
 			}
-			// dax returns a pointer past the last written entry; dividing the distance by 2 gives
+			// WriteEqualityPairs returns a pointer past the last written entry; dividing the distance by 2 gives
 			// the number of pairs.
-			int num3 = (int)(dax(model4, ptr) - ptr) / 2;
+			int num3 = (int)(WriteEqualityPairs(model4, ptr) - ptr) / 2;
 			int i = 0;
 			for (model model5 = ce.first_model; model5 != null; model5 = model5.next)
 			{
@@ -1747,8 +1747,8 @@ internal partial class Module1
 				{
 					continue;
 				}
-				int num5 = (int)(dax(model5, ptr2) - ptr2) / 2;
-				if (num5 <= 0 || dbf(ptr, num3, ptr2, num5) == 0)
+				int num5 = (int)(WriteEqualityPairs(model5, ptr2) - ptr2) / 2;
+				if (num5 <= 0 || EqualitiesImpliedBy(ptr, num3, ptr2, num5) == 0)
 				{
 					continue;
 				}
@@ -2023,9 +2023,9 @@ internal partial class Module1
 
 	internal unsafe static void RunNewtonStep(int n, double* x_L, double* y_L, double* g_L, double* h_L, double* d_L, double* e_L, double* f, int* ind, int* iter, CEngine.F_PassValueDelegate passValue, CEngine ce)
 	{
-		dby(ce);
-		dbx(ce.FwZa, ce.FwZb, ce.FwScale, n, x_L, y_L, g_L, h_L, d_L, e_L, f, ind, iter, passValue, ce);
-		dbz(ce);
+		AllocateNewtonWorkspace(ce);
+		NewtonIteration(ce.FwZa, ce.FwZb, ce.FwScale, n, x_L, y_L, g_L, h_L, d_L, e_L, f, ind, iter, passValue, ce);
+		FreeNewtonWorkspace(ce);
 	}
 
 	internal unsafe static void newt_zenrara(int n, double* x_L, double* y_L, double* g_L, double* h_L, double* d_L, double* e_L, double* f, int* ind, int* iter, CEngine.F_PassValueDelegate passValue, CEngine ce)
@@ -2095,26 +2095,26 @@ internal partial class Module1
 		switch (ce.glo_kftype)
 		{
 		case 0:
-			result = dcf(0, ClassLibrary1.Rr.Xr("727_Independence model"), ptr, ptr2, ce);
+			result = FitMlBaselineModel(0, ClassLibrary1.Rr.Xr("727_Independence model"), ptr, ptr2, ce);
 			break;
 		case 1:
 			// Type 1 builds no baseline models and returns null.
 			break;
 		case 2:
-			result = dcl(ClassLibrary1.Rr.Xr("727_Independence model"), &dcj, ptr, ptr2, ce);
-			dcl(ClassLibrary1.Rr.Xr("728_Zero model"), &dck, ptr, ptr2, ce);
+			result = FitBaselineModel(ClassLibrary1.Rr.Xr("727_Independence model"), &IndependenceSpecUls, ptr, ptr2, ce);
+			FitBaselineModel(ClassLibrary1.Rr.Xr("728_Zero model"), &ZeroModelSpec, ptr, ptr2, ce);
 			break;
 		case 3:
-			result = dcl(ClassLibrary1.Rr.Xr("727_Independence model"), &dci, ptr, ptr2, ce);
-			dcl(ClassLibrary1.Rr.Xr("728_Zero model"), &dck, ptr, ptr2, ce);
+			result = FitBaselineModel(ClassLibrary1.Rr.Xr("727_Independence model"), &IndependenceSpecSls, ptr, ptr2, ce);
+			FitBaselineModel(ClassLibrary1.Rr.Xr("728_Zero model"), &ZeroModelSpec, ptr, ptr2, ce);
 			break;
 		case 4:
-			result = dcl(ClassLibrary1.Rr.Xr("727_Independence model"), &dcg, ptr, ptr2, ce);
-			dcl(ClassLibrary1.Rr.Xr("728_Zero model"), &dck, ptr, ptr2, ce);
+			result = FitBaselineModel(ClassLibrary1.Rr.Xr("727_Independence model"), &IndependenceSpecMlGls, ptr, ptr2, ce);
+			FitBaselineModel(ClassLibrary1.Rr.Xr("728_Zero model"), &ZeroModelSpec, ptr, ptr2, ce);
 			break;
 		case 5:
 		case 6:
-			result = dcl(ClassLibrary1.Rr.Xr("727_Independence model"), &dch, ptr, ptr2, ce);
+			result = FitBaselineModel(ClassLibrary1.Rr.Xr("727_Independence model"), &IndependenceSpecAdfWls, ptr, ptr2, ce);
 			break;
 		}
 		free(ptr2);
@@ -2186,7 +2186,7 @@ internal partial class Module1
 			{
 				for (group_record group_record2 = ce.first_group; group_record2 != null; group_record2 = group_record2.next)
 				{
-					dcm(tableBodyNode, group_record2.name, num3, group_record2.npath, group_record2.ipathl, group_record2.ipathr, group_record2.ithp, group_record2.ncov, group_record2.icovl, group_record2.icovr, group_record2.ithc, group_record2.VariableVector, num, ce);
+					WriteParameterRows(tableBodyNode, group_record2.name, num3, group_record2.npath, group_record2.ipathl, group_record2.ipathr, group_record2.ithp, group_record2.ncov, group_record2.icovl, group_record2.icovr, group_record2.ithc, group_record2.VariableVector, num, ce);
 				}
 				num3++;
 			}
@@ -2270,7 +2270,7 @@ internal partial class Module1
 			// returned by ArgumentInteger.
 			num = ((x <= 0) ? 1 : num);
 		}
-		dcq(DollarCommandIndex, num, ClassLibrary1.Rr.Xr("746_Argument must be positive."), ce);
+		RejectArgument(DollarCommandIndex, num, ClassLibrary1.Rr.Xr("746_Argument must be positive."), ce);
 		return num;
 	}
 
@@ -2281,7 +2281,7 @@ internal partial class Module1
 		{
 			num = ((x < 0) ? 1 : num);
 		}
-		dcq(DollarCommandIndex, num, ClassLibrary1.Rr.Xr("747_Argument must be non-negative."), ce);
+		RejectArgument(DollarCommandIndex, num, ClassLibrary1.Rr.Xr("747_Argument must be non-negative."), ce);
 		return num;
 	}
 
@@ -2443,16 +2443,16 @@ internal partial class Module1
 		return num6;
 	}
 
-	internal unsafe static void PermuteGroupMatrices(int wmi, group_record g, int* maptemp, int nobsvm, CEngine ce)
+	internal unsafe static void PermuteGroupMatrices(int weightSizeCode, group_record g, int* maptemp, int nobsvm, CEngine ce)
 	{
 		permute0(g.scov, g.scov_p, maptemp, nobsvm);
-		if (wmi == 1)
+		if (weightSizeCode == 1)
 		{
 			permute0(g.weight, g.weight_p, maptemp, nobsvm);
 		}
-		else if (wmi == 2)
+		else if (weightSizeCode == 2)
 		{
-			ddq(g.weight, g.weight_p, maptemp, nobsvm, ce.XmlOutput);
+			PermuteMomentWeights(g.weight, g.weight_p, maptemp, nobsvm, ce.XmlOutput);
 		}
 	}
 
@@ -2515,17 +2515,17 @@ internal partial class Module1
 
 	internal static string aprefix(string fileName, string extension, XmlOutputter xo)
 	{
-		return ddw(fileName, xo.zenraraPath, extension, xo);
+		return PrefixPath(fileName, xo.zenraraPath, extension, xo);
 	}
 
 	internal static string dprefix(string fileName, string extension, XmlOutputter xo)
 	{
-		return ddw(fileName, xo.dataPath, extension, xo);
+		return PrefixPath(fileName, xo.dataPath, extension, xo);
 	}
 
 	internal static string tprefix(string fileName, string extension, XmlOutputter xo)
 	{
-		return ddw(fileName, xo.tempPath, extension, xo);
+		return PrefixPath(fileName, xo.tempPath, extension, xo);
 	}
 
 	internal unsafe static string tprefix(char* fileName, char* extension, XmlOutputter xo)
@@ -2535,7 +2535,7 @@ internal partial class Module1
 
 	internal static string environprefix(string fileName, string extension, XmlOutputter xo)
 	{
-		return ddw(fileName, xo.environPath, extension, xo);
+		return PrefixPath(fileName, xo.environPath, extension, xo);
 	}
 
 	internal static string EnsureTrailingBackslash(string path)
@@ -2892,7 +2892,7 @@ internal partial class Module1
 
 	internal unsafe static double ComputeMomentDifference(int nobsvm, double* scov, double* sig, double* workn, double gfact, double* vvb_L, CEngine ce)
 	{
-		return dkq(nobsvm, scov, sig, workn, gfact, vvb_L, ce) - dkq(nobsvm, scov, scov, workn, gfact, vvb_L, ce);
+		return WeightedGroupDiscrepancy(nobsvm, scov, sig, workn, gfact, vvb_L, ce) - WeightedGroupDiscrepancy(nobsvm, scov, scov, workn, gfact, vvb_L, ce);
 	}
 
 	internal unsafe static void MergeClassFlag(int* iclass, int k)
@@ -3047,13 +3047,13 @@ internal partial class Module1
 			{
 				return 0.0;
 			}
-			return dly(a, b, x, xo) * num / a;
+			return BetaContinuedFraction(a, b, x, xo) * num / a;
 		}
 		if (num == 0.0)
 		{
 			return 1.0;
 		}
-		return 1.0 - dly(b, a, 1.0 - x, xo) * num / b;
+		return 1.0 - BetaContinuedFraction(b, a, 1.0 - x, xo) * num / b;
 	}
 
 	internal static double binom(int n, int k, double p, XmlOutputter xo)
@@ -3374,7 +3374,7 @@ internal partial class Module1
 				num = num3;
 			}
 			num3 = (num + num2) * 0.5;
-			dmp(num3);
+			DebugPrintMidpoint(num3);
 		}
 		*eig = num3;
 	}
@@ -3385,7 +3385,7 @@ internal partial class Module1
 
 	internal unsafe static void ComputeEigenvalues(int* n, double* a, double* wr, double* wi, int* iv1, double* fv1, int* ierr)
 	{
-		*ierr = dmv(a, *n, wr, wi);
+		*ierr = MatrixEigenvalues(a, *n, wr, wi);
 	}
 
 	internal static void vsurch_viold_set(double v, CEngine ce)

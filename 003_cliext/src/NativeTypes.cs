@@ -22,7 +22,7 @@ public struct CBootstrapAddins { }
 public unsafe struct CAutoInt { public int* p; }
 public unsafe struct CAutoDouble { public double* p; }
 public struct COriginalRNG { public int state; }
-/// <summary>Wichmann-Hill generator (AS 183): three seeds, see Module1.dmh.</summary>
+/// <summary>Wichmann-Hill generator (AS 183): three seeds, see Module1.WichmannHillUniform.</summary>
 public struct CWichmanRNG { public int ix, iy, iz; }
 
 /// <summary>
