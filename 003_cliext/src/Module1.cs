@@ -1128,7 +1128,7 @@ internal partial class Module1
 			{
 				num++;
 				// Counts 1-based position of agroup; a group not found in the list sends nothing.
-				if ((object)group_record == agroup)
+				if (group_record == agroup)
 				{
 					break;
 				}
@@ -1726,7 +1726,7 @@ internal partial class Module1
 		int num2 = 0;
 		for (model model4 = ce.first_model; model4 != null; model4 = model4.next)
 		{
-			if ((object)model4 == null_model || (object)model4 == saturated_model)
+			if (model4 == null_model || model4 == saturated_model)
 			{
 				continue;
 			}
@@ -1736,7 +1736,7 @@ internal partial class Module1
 			int i = 0;
 			for (model model5 = ce.first_model; model5 != null; model5 = model5.next)
 			{
-				if ((object)model5 == null_model || (object)model5 == saturated_model || (object)model5 == model4)
+				if (model5 == null_model || model5 == saturated_model || model5 == model4)
 				{
 					continue;
 				}
@@ -1816,7 +1816,7 @@ internal partial class Module1
 				{
 					ce.first_model = model.next;
 				}
-				if ((object)model == ce.last_model)
+				if (model == ce.last_model)
 				{
 					ce.last_model = previous;
 				}
@@ -2085,8 +2085,7 @@ internal partial class Module1
 		for (group_record group_record = ce.first_group; group_record != null; group_record = group_record.next)
 		{
 			int num2 = group_record.nobsvm;
-			int num3 = ((num <= num2) ? num2 : num);
-			num = num3;
+			num = ((num <= num2) ? num2 : num);
 		}
 		// Scratch space is sized for the largest group: a vector of nobsvm and a packed triangle.
 		ptr = (double*)malloc((ulong)num * 8uL);
@@ -2176,8 +2175,7 @@ internal partial class Module1
 		for (group_record group_record = ce.first_group; group_record != null; group_record = group_record.next)
 		{
 			int longest_vname_length = group_record.longest_vname_length;
-			int num2 = ((num <= longest_vname_length) ? longest_vname_length : num);
-			num = num2;
+			num = ((num <= longest_vname_length) ? longest_vname_length : num);
 		}
 		int num3 = 1;
 		if (1 <= ce.glo_ntheta)
@@ -2336,7 +2334,7 @@ internal partial class Module1
 		for (group_record group_record = ce.first_group; group_record != null; group_record = group_record.next)
 		{
 			// The group being parsed is skipped, so a group cannot match its own name.
-			if ((object)group_record != ce.parse1_this_group && string.Equals(group_record.name, sGroupName, StringComparison.OrdinalIgnoreCase))
+			if (group_record != ce.parse1_this_group && string.Equals(group_record.name, sGroupName, StringComparison.OrdinalIgnoreCase))
 			{
 				return group_record;
 			}
