@@ -12,11 +12,11 @@ Partial Public Class FrmScript
     Private DocInfo As CConfigGeneral
 
     Private Sub AppendNameValueWithoutText(ByVal ValueString As String, ByVal sb As StringBuilder)
-        Dim s As StringBuilder = sb.Append(vbTab & vbTab & ValueString & vbCrLf)
+        sb.Append(vbTab & vbTab & ValueString & vbCrLf)
     End Sub
 
     Private Sub AppendNameValueWithText(ByVal ValueString As String, ByVal sb As StringBuilder)
-        Dim s As StringBuilder = sb.Append(vbTab & vbTab & ValueString & vbCrLf)
+        sb.Append(vbTab & vbTab & ValueString & vbCrLf)
     End Sub
 
     Public Shared Function TemplateForPluginVB() As Tuple(Of String, String, String)
@@ -71,49 +71,49 @@ Partial Public Class FrmScript
         Dim b = New StringBuilder() 'body string builder
         Dim c = New StringBuilder() 'additional class code (probably not needed)
 
-        Dim s1 As StringBuilder = a.Append(vbTab & "Public Function RunScript(Byval Vars as IUserVariables, Byval e as Object, ByVal SourceString AS String, ByVal iScriptClass As IScript) As String")
-        Dim s2 As StringBuilder = a.Append(vbTab & vbTab & "#Text 'Zenrara script defaults to VB if you have not set a language with language tags (#...#)")
-        Dim s3 As StringBuilder = a.Append(vbTab & vbTab & "Dim SourcePath as string = System.IO.Path.GetDirectoryName(SourceString)")
-        Dim s4 As StringBuilder = a.Append(vbTab & vbTab & "Dim Language as string = Therapist.Language 'e.g. ENU, FRA, etc.")
+        a.Append(vbTab & "Public Function RunScript(Byval Vars as IUserVariables, Byval e as Object, ByVal SourceString AS String, ByVal iScriptClass As IScript) As String")
+        a.Append(vbTab & vbTab & "#Text 'Zenrara script defaults to VB if you have not set a language with language tags (#...#)")
+        a.Append(vbTab & vbTab & "Dim SourcePath as string = System.IO.Path.GetDirectoryName(SourceString)")
+        a.Append(vbTab & vbTab & "Dim Language as string = Therapist.Language 'e.g. ENU, FRA, etc.")
         a.Append(vbTab & vbTab & "Dim ClientFirstName as string = Client.FirstName 'client in scope")
-        Dim s5 As StringBuilder = a.Append(vbTab & vbTab & "Dim TherapistFirstName as string = Therapist.FirstName")
-        Dim s6 As StringBuilder = a.Append(vbTab & vbTab & "Dim TherapistUnionID as string = Therapist.UnionID")
-        Dim s7 As StringBuilder = a.Append(vbTab & vbTab & "Dim TherapistFirmAddress = Therapist.FirmAddress")
+        a.Append(vbTab & vbTab & "Dim TherapistFirstName as string = Therapist.FirstName")
+        a.Append(vbTab & vbTab & "Dim TherapistUnionID as string = Therapist.UnionID")
+        a.Append(vbTab & vbTab & "Dim TherapistFirmAddress = Therapist.FirmAddress")
         a.Append(vbTab & vbTab & "Dim TherapistFirmName = Therapist.FirmName")
         a.Append(vbTab & vbTab & "Dim TherapistFirmPhone = Therapist.FirmPhone.ToDisplay")
-        Dim s8 As StringBuilder = a.Append(vbTab & vbTab & "Dim TherapistFirmFax = Therapist.FirmFax")
-        Dim s9 As StringBuilder = a.Append(vbTab & vbTab & "#EndText")
+        a.Append(vbTab & vbTab & "Dim TherapistFirmFax = Therapist.FirmFax")
+        a.Append(vbTab & vbTab & "#EndText")
 
         ' The class code starts with a line break so its marker comments begin on a fresh line
         ' after the preceding code.
         c.Append(vbCrLf)
-        Dim s10 As StringBuilder = c.Append("'#######Add class code yourself below#####")
-        Dim s11 As StringBuilder = c.Append("'#######Add class code yourself above#####")
+        c.Append("'#######Add class code yourself below#####")
+        c.Append("'#######Add class code yourself above#####")
 
         Return Tuple.Create(Of String, String, String)(a.ToString, b.ToString, c.ToString)
 
     End Function
 
     Private Shared Sub AppendSectionSubCode(ByVal CodeLine As String, ByVal sb As StringBuilder)
-        Dim s As StringBuilder = sb.Append(vbTab & CodeLine & vbCrLf)
+        sb.Append(vbTab & CodeLine & vbCrLf)
         ' Every call writes its own '#EndSection marker. For example, "Dim Date1 = DateTime.TODAY"
         ' becomes a tab, that line and a CRLF, then "'#EndSection" and a CRLF. So each section
         ' line is closed separately.
-        Dim s1 As StringBuilder = sb.Append("'#EndSection" & vbCrLf)
+        sb.Append("'#EndSection" & vbCrLf)
     End Sub
 
     Private Shared Sub AppendSub(ByVal CodeLine As String, ByVal sb As StringBuilder)
-        Dim s As StringBuilder = sb.Append(vbTab & CodeLine & vbCrLf)
-        Dim s1 As StringBuilder = sb.Append(vbCrLf & vbTab & "Try" & vbCrLf)
+        sb.Append(vbTab & CodeLine & vbCrLf)
+        sb.Append(vbCrLf & vbTab & "Try" & vbCrLf)
     End Sub
 
     Private Shared Sub AppendFunction(ByVal CodeLine As String, ByVal sb As StringBuilder)
-        Dim s As StringBuilder = sb.Append(vbTab & CodeLine & vbCrLf)
+        sb.Append(vbTab & CodeLine & vbCrLf)
         ' This line has no line break of its own. The vbCrLf that opens the next append ends it,
         ' so these two appends must stay in this order. The output is the header, then a tab and
         ' "Dim sReturn as String", then a tab and "Try", each on its own line.
-        Dim s4 As StringBuilder = sb.Append(vbTab & "Dim sReturn as String")
-        Dim s1 As StringBuilder = sb.Append(vbCrLf & vbTab & "Try" & vbCrLf)
+        sb.Append(vbTab & "Dim sReturn as String")
+        sb.Append(vbCrLf & vbTab & "Try" & vbCrLf)
     End Sub
 
     Private Sub MenuItemNewBayesEstimandVB_Click(sender As Object, e As EventArgs) Handles MenuItemNewBayesEstimandVB.Click
