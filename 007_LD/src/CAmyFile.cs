@@ -162,7 +162,7 @@ namespace LD
                     // A string grouping value sets the type to its length; a numeric one uses type
                     // 0 and the numeric field.
                     ag.GroupingVariableType = groupingValue.ToString().Length;
-                    ag.GroupingValueChar = (string)Convert.ToString(groupingValue);
+                    ag.GroupingValueChar = Convert.ToString(groupingValue);
                 }
                 else
                 {

@@ -152,7 +152,7 @@ namespace WellaVik
                                 // Empty fields never clear the flag, so a column of blanks and
                                 // numbers stays numeric; once false, a column never returns to
                                 // true.
-                                if (typeNumeric[iCol] && !string.IsNullOrEmpty(values[iCol]) && !NumericHelper.IsNumeric((object)values[iCol]))
+                                if (typeNumeric[iCol] && !string.IsNullOrEmpty(values[iCol]) && !NumericHelper.IsNumeric(values[iCol]))
                                 {
                                     typeNumeric[iCol] = false;
                                 }

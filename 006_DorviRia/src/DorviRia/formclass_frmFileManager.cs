@@ -607,7 +607,7 @@ namespace DorviRia
                 // exactly 1.
                 if (Convert.ToDouble(Module1.reg.GetSetting_Renamed("Technical", "ShowResourceIDs", 0.ToString())) == 1)
                 {
-                    ((Form)Module1.frmHelpMonitor).Show(this);
+                    Module1.frmHelpMonitor.Show(this);
                 }
 
             }
@@ -625,14 +625,14 @@ namespace DorviRia
                 // running RunOnce creates a new one.
                 if (!(Module1.frmLogging == null))
                 {
-                    ((Form)Module1.frmLogging).Close();
+                    Module1.frmLogging.Close();
                     Module1.frmLogging = null;
                 }
 
                 // The size is saved on close and read back in Load under the same FileManager
                 // keys.
-                Module1.reg.SaveSettingD("FileManager", "Height", (double)Height);
-                Module1.reg.SaveSettingD("FileManager", "Width", (double)Width);
+                Module1.reg.SaveSettingD("FileManager", "Height", Height);
+                Module1.reg.SaveSettingD("FileManager", "Width", Width);
             }
             catch (Exception e)
             {
@@ -786,7 +786,7 @@ namespace DorviRia
                 C.BackColor = ColorDialog1.Color;
                 // The colour is saved even when the dialog is cancelled; in that case it is the
                 // colour the dialog started with.
-                Module1.reg.SaveSettingD("FileManager\\" + CName, "BackColor", (double)ColorDialog1.Color.ToArgb());
+                Module1.reg.SaveSettingD("FileManager\\" + CName, "BackColor", ColorDialog1.Color.ToArgb());
             }
             catch (Exception e)
             {
@@ -861,7 +861,7 @@ namespace DorviRia
                     Module1.frmAbout = new Formclass_frmAbout();
                 }
 
-                ((Form)Module1.frmAbout).ShowDialog(this);
+                Module1.frmAbout.ShowDialog(this);
             }
             catch (Exception e)
             {
@@ -888,7 +888,7 @@ namespace DorviRia
             Init("DorviRia");
 
 
-            if ((object)Module1.frmLogging == null)
+            if (Module1.frmLogging == null)
             {
                 Module1.frmLogging = new ClassLibrary1.Formclass_frmLogging();
             }
@@ -1053,7 +1053,7 @@ namespace DorviRia
                             // front and only the last ten characters are kept, so "3KB" becomes "
                             // 3KB". The right-aligned text lets a plain string sort on this column
                             // follow the number of digits.
-                            itmX.SubItems.Add(("          " + (Convert.ToInt32(((double)new System.IO.FileInfo(FileName).Length) / 1024d + 0.5) + "KB")).Substring(("          " + (Convert.ToInt32(((double)new System.IO.FileInfo(FileName).Length) / 1024d + 0.5) + "KB")).Length - 10));
+                            itmX.SubItems.Add(("          " + (Convert.ToInt32(new System.IO.FileInfo(FileName).Length / 1024d + 0.5) + "KB")).Substring(("          " + (Convert.ToInt32(new System.IO.FileInfo(FileName).Length / 1024d + 0.5) + "KB")).Length - 10));
                             ListView1.Items.Add(itmX);
                         }
                     }
