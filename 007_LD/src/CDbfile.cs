@@ -287,7 +287,7 @@ namespace LD
             {
                 CVariableInfo v = new CVariableInfo();
                 v.Name = m_Table.Names[j];
-                v.VType = m_Table.Numeric[j] ? 0 : Math.Max(1, m_Table.Width[j]);
+                v.VType = m_Table.Numeric[j] ? CAg.VtypeEnum.Numeric : Math.Max(1, m_Table.Width[j]);
                 g.ObservedVariablesB1.Add(v);
                 g.DataSetVariableNamesLower.Add(v.Name.ToLower());
             }
