@@ -29,7 +29,7 @@ namespace PAAppViewer3
                     {
                         // Only cells with visible text get the link look, so empty cells with a
                         // help ID stay unstyled.
-                        if (!(string.IsNullOrWhiteSpace(((string)m_ee.innerText?.Trim(new char[] { ' ' })))))
+                        if (!(string.IsNullOrWhiteSpace(m_ee.innerText?.Trim(new char[] { ' ' }))))
                         {
                             m_ee.style.color = "blue";
                             m_ee.style.textDecorationUnderline = true;

@@ -81,7 +81,7 @@ namespace PAAppViewer3
             // The rows are matched from the bottom. With 10 rows in the first body and 4 in the
             // second, rows 6 to 9 receive rows 0 to 3, so the extra header rows at the top of the
             // first body are left out.
-            for (int i = 0, limit = (int)((IHTMLDOMNode)eTbody2).childNodes.length; i < limit; i++)
+            for (int i = 0, limit = ((IHTMLDOMNode)eTbody2).childNodes.length; i < limit; i++)
             {
                 object nodeFromT = ((IHTMLDOMNode)eTbody1).childNodes.item(rows - limit + i);
                 IHTMLElement eParent1 = (IHTMLElement)nodeFromT;

@@ -51,7 +51,7 @@ namespace PAAppViewer3
                 Module1.Nonpersist.DecimalPlaces = int.Parse(GetAttributeWithDefault((IHTMLElement)TopElement, "Decimals", "3"));
                 Config.DecimalPlaces = Module1.Nonpersist.DecimalPlaces;
                 MakeFormatString();
-                ComboBoxDecimals.SelectedIndex = (int)(Module1.Nonpersist.DecimalPlaces - 1);
+                ComboBoxDecimals.SelectedIndex = Module1.Nonpersist.DecimalPlaces - 1;
 
                 IHTMLRuleStyle rule = StyleFromSelector("TD");
                 if (rule != null)

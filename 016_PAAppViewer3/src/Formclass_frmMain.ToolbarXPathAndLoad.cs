@@ -16,7 +16,7 @@ namespace PAAppViewer3
             int i;
             i = N;
             if (i > ((IHTMLDOMNode)eParent2).childNodes.length - 1)
-                i = (int)(((IHTMLDOMNode)eParent2).childNodes.length - 1);
+                i = ((IHTMLDOMNode)eParent2).childNodes.length - 1;
             ((IHTMLDOMNode)eParent1).appendChild(((IHTMLDOMNode)eParent2).firstChild.cloneNode(true));
             // appendChild takes the node out of eParent2, so index 1 always holds the next node.
             // Index 0 stays in place because only a clone of the first child was appended.
@@ -146,13 +146,13 @@ namespace PAAppViewer3
             {
                 // base.ProcessCmdKey is still called after each shortcut, so the keystroke goes on
                 // being processed. Ctrl+V opens the print preview here, not a paste.
-                case (System.Windows.Forms.Keys)(System.Windows.Forms.Keys.Control | System.Windows.Forms.Keys.O):
+                case System.Windows.Forms.Keys.Control | System.Windows.Forms.Keys.O:
                     DoOpenHtml();
                     break;
-                case (System.Windows.Forms.Keys)(System.Windows.Forms.Keys.Control | System.Windows.Forms.Keys.P):
+                case System.Windows.Forms.Keys.Control | System.Windows.Forms.Keys.P:
                     DoPrint();
                     break;
-                case (System.Windows.Forms.Keys)(System.Windows.Forms.Keys.Control | System.Windows.Forms.Keys.V):
+                case System.Windows.Forms.Keys.Control | System.Windows.Forms.Keys.V:
                     PreviewPage();
                     break;
             }

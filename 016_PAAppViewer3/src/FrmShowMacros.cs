@@ -132,7 +132,7 @@ namespace PAAppViewer3
 			
 			// Header and clicked row are paired by index, so a header column with no matching cell
 			// lists "col(id) =" with no value.
-			for (int i = 0, loopTo = (int)(N - 1); i <= loopTo; i++)
+			for (int i = 0, loopTo = N - 1; i <= loopTo; i++)
 			{
 				string sColumnID = ModUtilities.GetTheAttribute(((dynamic)eTheRow.children)(i), "colid");
 				if (!string.IsNullOrEmpty(sColumnID))

@@ -637,7 +637,7 @@ namespace PImputerMC
                 int biggestindex = -1;
                 for (int i = 0; i < ngroups; i++)
                 {
-                    double x = CumulativePosteriorProbs1[i,j] / (double)CumulativeSamples;
+                    double x = CumulativePosteriorProbs1[i,j] / CumulativeSamples;
                     if (x > biggestproportion)
                     {
                         biggestproportion = x;

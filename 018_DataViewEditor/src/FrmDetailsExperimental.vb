@@ -39,7 +39,7 @@ Partial Public Class FrmDetailsExperimental
         Grid1.Sort(C1.Win.C1FlexGrid.SortFlags.Ascending, ColumnOriginal)
         ' Leaves out the header row and the last row, which is the add-new row. For example, 5
         ' rows give 3 boundaries.
-        variableGroup.experimentalNumberOfBoundaries = Grid1.Rows.Count - CInt(2)
+        variableGroup.experimentalNumberOfBoundaries = Grid1.Rows.Count - 2
         Dim nBoundaries As Integer = variableGroup.experimentalNumberOfBoundaries
         variableGroup.experimentalOriginalBoundaries = New Double(nBoundaries - 1) {}
         variableGroup.experimentalNewBoundaries = New Double(nBoundaries - 1) {}
@@ -74,7 +74,7 @@ Partial Public Class FrmDetailsExperimental
         Dim ixRow As Integer
         ' Skips the header and the add-new row. The row number in the message matches the grid row
         ' the user sees.
-        For ixRow = nRows - CInt(2) To 1 Step -1
+        For ixRow = nRows - 2 To 1 Step -1
             If Grid1.GetDataDisplay(ixRow, ColumnOriginal) = "" OrElse Grid1.GetDataDisplay(ixRow, ColumnNew) = "" Then
                 WinformsStandardMessageBox(XrMacro("12051_Please delete row %1 or fill it in completely.", ixRow.ToString()))
                 Exit Sub
@@ -86,7 +86,7 @@ Partial Public Class FrmDetailsExperimental
         ' ordered in opposite directions. Ties are accepted: (1, 10) with (2, 5) is rejected, but
         ' (1, 10) with (1, 5) passes.
         For ixRowI As Integer = 1 To nRows - 3
-            For ixRowJ = ixRowI + 1 To nRows - CInt(2)
+            For ixRowJ = ixRowI + 1 To nRows - 2
                 If (Convert.ToDouble(Grid1(ixRowI, ColumnOriginal)) < Convert.ToDouble(Grid1(ixRowJ, ColumnOriginal)) AndAlso Convert.ToDouble(Grid1(ixRowI, ColumnNew)) > Convert.ToDouble(Grid1(ixRowJ, ColumnNew))) OrElse _
                     (Convert.ToDouble(Grid1(ixRowI, ColumnOriginal)) > Convert.ToDouble(Grid1(ixRowJ, ColumnOriginal)) AndAlso Convert.ToDouble(Grid1(ixRowI, ColumnNew)) < Convert.ToDouble(Grid1(ixRowJ, ColumnNew))) Then
                     WinformsStandardMessageBox(Xr("12052_Please make sure that the new category boundaries are in the same order as the original category boundaries."))
