@@ -64,19 +64,16 @@ namespace PAAppViewer3
         {
             // double.Parse uses the current culture, and non-numeric input throws. Zero counts as
             // non-negative here and in xcreases, abovebelow and larger_smaller.
-            string absString = System.Math.Abs(double.Parse(S)).ToString();
-            return absString;
+            return System.Math.Abs(double.Parse(S)).ToString();
         }
         public string xcreases(string S)
         {
-            string creases = (double.Parse(S) >= 0) ? "goes up" : "goes down";
-            return creases;
+            return (double.Parse(S) >= 0) ? "goes up" : "goes down";
         }
 
         public string abovebelow(string S)
         {
-            string result = (double.Parse(S) >= 0) ? "above" : "below";
-            return result;
+            return (double.Parse(S) >= 0) ? "above" : "below";
         }
 
         public string modi(string pdesc)
@@ -87,8 +84,7 @@ namespace PAAppViewer3
 
         public string larger_smaller(string x)
         {
-            string result = (double.Parse(x) >= 0) ? "larger" : "smaller";
-            return result;
+            return (double.Parse(x) >= 0) ? "larger" : "smaller";
         }
 
         public string parchange(string pdesc)
@@ -159,8 +155,7 @@ namespace PAAppViewer3
         public string pvalue(string x)
         {
             // Any string other than "***" is passed through unchanged.
-            string Result = (x == "***") ? Su.Macro("less than %1", .001.ToString()) : x;
-            return Result;
+            return (x == "***") ? Su.Macro("less than %1", .001.ToString()) : x;
         }
 
         public string assumptions()
@@ -171,8 +166,7 @@ namespace PAAppViewer3
         public string is_fixed_estimated()
         {
             // An empty column 5 is taken to mean the parameter was fixed.
-            string result = (string.IsNullOrEmpty(col(5.ToString()))) ? "was fixed at a constant " + m() : "is estimated to be " + m();
-            return result;
+            return (string.IsNullOrEmpty(col(5.ToString()))) ? "was fixed at a constant " + m() : "is estimated to be " + m();
         }
 
         public string RegDesc(string vname1, string vname2)
@@ -182,20 +176,17 @@ namespace PAAppViewer3
 
         public string CovDesc(string vname1, string vname2)
         {
-            string result = (vname1 == vname2) ? "variance of " + vname1 : "covariance between " + vname1 + " and " + vname2;
-            return result;
+            return (vname1 == vname2) ? "variance of " + vname1 : "covariance between " + vname1 + " and " + vname2;
         }
 
         public string CovOrVar(string vname1, string vname2)
         {
-            string result = (vname1 == vname2) ? "variance" : "covariance";
-            return result;
+            return (vname1 == vname2) ? "variance" : "covariance";
         }
 
         public string CorrDesc(string vname1, string vname2)
         {
-            string result = (vname1 == vname2) ? "correlation between " + vname1 + " and itself" : "correlation between " + vname1 + " and " + vname2;
-            return result;
+            return (vname1 == vname2) ? "correlation between " + vname1 + " and itself" : "correlation between " + vname1 + " and " + vname2;
         }
 
         public string VarianceDesc(string VName)
@@ -228,8 +219,7 @@ namespace PAAppViewer3
         public string WasFixedNotEstimated(string x)
         {
             // Returns a single space, not an empty string, when the value was estimated.
-            string result = (string.IsNullOrEmpty(col(5.ToString()))) ? "This " + x + " was fixed at " + m() + ", not estimated." : " ";
-            return result;
+            return (string.IsNullOrEmpty(col(5.ToString()))) ? "This " + x + " was fixed at " + m() + ", not estimated." : " ";
         }
 
         public string percent(string x)

@@ -110,8 +110,7 @@ namespace PAAppViewer3
         /// </summary>
         private string VB_Right(string s, int k)
         {
-            var vb_Right = s.Substring(s.Length - k);
-            return vb_Right;
+            return s.Substring(s.Length - k);
         }
 
         /// <summary>
@@ -119,8 +118,7 @@ namespace PAAppViewer3
         /// </summary>
         private string VB_Left(string s, int k)
         {
-            var vb_Left = s.Substring(0, k);
-            return vb_Left;
+            return s.Substring(0, k);
         }
 
         /// <summary>

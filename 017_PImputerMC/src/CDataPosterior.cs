@@ -295,8 +295,7 @@ internal class CDataPosterior : IDisposable
     private string CombineVariableNameAndCaseNumber(string variableName, int caseNumber)
     {
         // For example, "Age" with case 12 gives "Age #12".
-        string output = variableName + " #" + caseNumber.ToString();
-        return output;
+        return variableName + " #" + caseNumber.ToString();
     }
 
     public void InitUnivariate()

@@ -1335,7 +1335,6 @@ Public Class Form1
         If LD.CDbfile.IsMissingValue(strX) Then Return GetZenraraMissingValueString()
         Try
             Dim X As Double = Double.Parse(strX)
-            Dim D As Double = X / CDbl(y)
             Dim N As Decimal = CLng(X / CDbl(y))
             Dim NearestX As Double = CDbl(y * N)
             If AreRoughlyEqual(NearestX, X) = False Then Return StrUndefined
@@ -1357,7 +1356,6 @@ Public Class Form1
         If LD.CDbfile.IsMissingValue(strX) Then Return GetZenraraMissingValueString()
         Try
             Dim X As Double = Double.Parse(strX)
-            Dim D As Double = X / CDbl(y)
             Dim N As Decimal = CDec(Math.Floor(X / CDbl(y)))
             Dim NearestX As Double = CDbl(y * N)
             If AreRoughlyEqual(NearestX, X) = False Then Return StrUndefined
