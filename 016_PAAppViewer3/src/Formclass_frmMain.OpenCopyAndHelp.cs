@@ -37,7 +37,7 @@ namespace PAAppViewer3
 
 		private void DoPageSetup()
 		{
-			((dynamic)wb1.ActiveXInstance).ExecWB(8, 0);
+			((dynamic)wb1.ActiveXInstance).ExecWB(OLECMDID_PAGESETUP, OLECMDEXECOPT_DODEFAULT);
 		}
 
 		private string GetFilter()
@@ -137,7 +137,7 @@ namespace PAAppViewer3
 			// The return value is ignored; when Hbody is null nothing gets selected and the copy
 			// below works on whatever selection already exists.
 			SelectSelectedTreeNode();
-			((dynamic)wb1.ActiveXInstance).ExecWB(OLECMDID_COPY, 2);
+			((dynamic)wb1.ActiveXInstance).ExecWB(OLECMDID_COPY, OLECMDEXECOPT_DONTPROMPTUSER);
 			hdoc.selection.empty();
 		}
 
@@ -156,7 +156,7 @@ namespace PAAppViewer3
 				// still select nothing, and copying an empty selection is skipped.
 				if (!string.Equals(hdoc.selection.type, "none", StringComparison.OrdinalIgnoreCase))
 				{
-					((dynamic)wb1.ActiveXInstance).ExecWB(OLECMDID_COPY, 2);
+					((dynamic)wb1.ActiveXInstance).ExecWB(OLECMDID_COPY, OLECMDEXECOPT_DONTPROMPTUSER);
 				}
 				if (flag)
 				{

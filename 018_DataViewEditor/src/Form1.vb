@@ -45,8 +45,7 @@ Public Class Form1
     Private StrUndefined As String
 
     ''' <summary>
-    ''' Indices into ImageListRawData for ListView1. Several methods test the literals 0 and 3 for
-    ''' the numeric and frequency images.
+    ''' Indices into ImageListRawData for ListView1.
     ''' </summary>
     Private Const ImageIndexNumeric As Integer = 0
     Private Const ImageIndexString As Integer = 1
@@ -130,7 +129,7 @@ Public Class Form1
     Private Function SelectedVariableIsNumeric() As Boolean
         If ListView1.SelectedItems.Count = 1 Then
             With ListView1.SelectedItems(0)
-                Return (.ImageIndex = 0) OrElse (.ImageIndex = 3)
+                Return (.ImageIndex = ImageIndexNumeric) OrElse (.ImageIndex = ImageIndexFrequency)
             End With
         End If
         Return False
@@ -456,10 +455,10 @@ Public Class Form1
     Private Sub SetFrequencyIcon(ByVal frequencyVariableName As String)
         Dim test As String = frequencyVariableName.ToLower
         For Each li As ListViewItem In Me.ListView1.Items
-            If li.ImageIndex = 0 AndAlso li.Text.ToLower = test Then
-                li.ImageIndex = 3
-            ElseIf li.ImageIndex = 3 AndAlso li.Text.ToLower <> test Then
-                li.ImageIndex = 0
+            If li.ImageIndex = ImageIndexNumeric AndAlso li.Text.ToLower = test Then
+                li.ImageIndex = ImageIndexFrequency
+            ElseIf li.ImageIndex = ImageIndexFrequency AndAlso li.Text.ToLower <> test Then
+                li.ImageIndex = ImageIndexNumeric
             End If
         Next
     End Sub
