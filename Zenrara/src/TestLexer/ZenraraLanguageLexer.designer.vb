@@ -43,7 +43,7 @@ Public Class ZenraraLanguageLexer
 		state.LexicalPatternGroups.Add(lpg)
 		
 		' Pattern Group: Case
-		lpg = New DynamicLexicalPatternGroup(DynamicLexicalPatternType.RegularExpression, "Case", classificationTypeProvider.Delimiter)
+		lpg = New DynamicLexicalPatternGroup(DynamicLexicalPatternType.Explicit, "Case", classificationTypeProvider.Delimiter)
 		lpg.TokenId = 3
 		lpg.Patterns.Add(New DynamicLexicalPattern("case"))
 		state.LexicalPatternGroups.Add(lpg)
@@ -198,7 +198,7 @@ Public Class ZenraraLanguageLexer
 		' Pattern Group: MultiLineComment
 		lpg = New DynamicLexicalPatternGroup(DynamicLexicalPatternType.RegularExpression, "MultiLineComment", Nothing)
 		lpg.TokenId = 20
-		lpg.Patterns.Add(New DynamicLexicalPattern("\*/"))
+		lpg.Patterns.Add(New DynamicLexicalPattern("[^\*]+"))
 		state.LexicalPatternGroups.Add(lpg)
 		
 		' --- End delimited token pattern group ---
