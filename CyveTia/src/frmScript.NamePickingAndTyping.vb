@@ -103,13 +103,19 @@ Partial Public Class FrmScript
 
         ' Reads one character before and one after the selection. A space is added on each side
         ' that lacks one, so "abc" typed between "x" and ")" becomes " abc ".
-        Dim tText As String = Syntax1.Document.GetSubstring(tOffsetFirst - 1, 1)
+        Dim tText As String = ScriptEditorSpace
+        If tOffsetFirst > 0 Then
+            tText = Syntax1.Document.GetSubstring(tOffsetFirst - 1, 1)
+        End If
 
         If tText <> ScriptEditorSpace Then
             newitem = ScriptEditorSpace & newitem
         End If
 
-        tText = Syntax1.Document.GetSubstring(tOffsetLast, 1)
+        tText = ScriptEditorSpace
+        If tOffsetLast < Syntax1.Document.Length Then
+            tText = Syntax1.Document.GetSubstring(tOffsetLast, 1)
+        End If
         If tText <> ScriptEditorSpace Then
             newitem = newitem & ScriptEditorSpace
         End If
