@@ -439,7 +439,7 @@ Partial Public Class FrmScript
       For Each err As CodeDom.Compiler.CompilerError In compilerResults.Errors
          Dim errorLine = err.Line - noOfLinesToSubtractFromError
          AddErrorItem(err.ErrorText, errorLine)
-         If errorLine >= 0 Then
+         If errorLine > 0 Then
             If errorLine >=
                                        Syntax1.Document.Lines.Count Then Continue For
             Dim start As Integer = Syntax1.Document.Lines(errorLine - 1).StartOffset
