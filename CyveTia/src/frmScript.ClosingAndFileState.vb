@@ -253,10 +253,10 @@ Partial Public Class FrmScript
     Private Function programIsSecondary() As Boolean
         If _cProgramInFullPath <> "" Then
             If _cProgramInFullPath <> "" Then
-                Return _cProgramInFullPath = ""
+                Return _cProgramInFullPath <> ""
             End If
         End If
-        Return True
+        Return False
     End Function
 
     Public Sub FileOpen(fileName As String)
