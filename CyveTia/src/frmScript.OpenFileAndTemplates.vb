@@ -64,6 +64,7 @@ Partial Public Class FrmScript
             ' The text is split on LF only. Trim then strips the trailing CR, so files with CRLF
             ' line ends still match the markers.
             Dim slines As String() = s.Split(vbLf)
+            If slines.Length < 3 Then Return InvalidPSFile(file)
             Dim slp As Integer = 0
             If slines(slp).Trim <> "RemBINARY" Then Return InvalidPSFile(file)
             slp += 1
@@ -71,6 +72,7 @@ Partial Public Class FrmScript
             slp += 1
             If slines(slp).Trim = "COMPILEDDEPENDENCIES" Then
                 slp += 1
+                If slines.Length < slp + 3 Then Return InvalidPSFile(file)
                 Dim dependencies As String() = slines(slp).Split(Nothing)
 
                 slp += 1
@@ -208,6 +210,9 @@ Partial Public Class FrmScript
                         ' Stop here if the user cancelled the save prompt.
                         If OKToOverWrite() Then Return
                         Dim s As String = InternalOpenFile(filePath)
+                        If s <> "" Then MsgBox(s, vbSystemModal Or vbExclamation, "SourceCodeEditor")
+                        ' Only a file whose text was loaded becomes the editor's file, also when it fails to compile.
+                        If PluginFilename <> filePath Then Return
                         mScriptFile.SourceFile = filePath
                         PluginFilename = filePath
                         set_filename_estimand_Or_errorMessage_ToGui()
