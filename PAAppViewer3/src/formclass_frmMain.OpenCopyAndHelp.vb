@@ -53,7 +53,7 @@ Err_:
     End Function
     Private Sub DoOpenHtml()
 
-        ' Any error jumps to Err_, which ends the routine without a message.
+        ' Any error jumps to Err_, which reports it and ends the routine.
         On Error GoTo Err_
         ' Both dialogs start in the last folder opened, or in the default folder when no setting
         ' is stored.
@@ -81,6 +81,7 @@ Err_:
 Exit_:
         Exit Sub
 Err_:
+        YHandler.PushReport(Name, "DoOpenHtml")
     End Sub
     Public Sub ClearTreesAndNavigate(ByVal sURL As String)
         ' Trees are cleared before navigating so nodes from the previous document don't remain
@@ -178,6 +179,7 @@ Err_:
 Exit_:
         Return
 Err_:
+        YHandler.PushReport(Name, "DoEditCopy")
     End Sub
     Private Sub DoHelpContents()
         On Error GoTo Err_
@@ -189,6 +191,9 @@ Err_:
     End Sub
     Private Sub DoHelpAbout()
         ' A new About form is created on each call and shown modally with this form as owner.
+        If Not frmAbout Is Nothing Then
+            frmAbout.Dispose()
+        End If
         frmAbout = New formclass_frmAbout()
         Call frmAbout.ShowDialog(Me)
 
