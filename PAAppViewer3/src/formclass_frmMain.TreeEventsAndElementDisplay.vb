@@ -526,14 +526,14 @@ ErrorHandler:
     Private Sub GrayOutSomeMatrixNodes(ScalarsOrMatricesNode As TreeNode)
         Dim Node As TreeNode
         Node = ScalarsOrMatricesNode.FirstNode
-        Do
+        Do Until Node Is Nothing
             If GetElementForModelGroupFromNode(Node) Is Nothing Then
                 Node.ForeColor = System.Drawing.ColorTranslator.FromOle(&H80000011)
             Else
                 Node.ForeColor = System.Drawing.ColorTranslator.FromOle(&H80000008)
             End If
             Node = Node.NextNode
-        Loop Until Node Is Nothing
+        Loop
     End Sub
 
     Private Sub TreeGroups_AfterSelect(sender As Object, e As TreeViewEventArgs) Handles TreeGroups.AfterSelect
