@@ -46,7 +46,7 @@ Partial Friend Class formclass_frmMain
             '    i.e.  outfluence.  Why don't we have a good caption for parameters?
             On Error Resume Next
             CaptionString = GetTheAttribute(e, "nodecaption")
-            On Error GoTo 0
+            On Error GoTo L1
             CaptionColl.Add(CaptionString)
             NType = GetTheAttribute(e, "ntype")
             Select Case NType
@@ -283,7 +283,7 @@ L0:
         cancel = eventArgs.Cancel
         On Error GoTo L0
         If strUrl = "http:///" Then
-            cancel = True
+            eventArgs.Cancel = True
             Exit Sub
         End If
         Exit Sub
