@@ -62,10 +62,11 @@ Partial Class Form1
         Me.menuView = New System.Windows.Forms.MenuItem
         Me.menuViewData = New System.Windows.Forms.MenuItem
         Me.OpenFileDialog1 = New System.Windows.Forms.OpenFileDialog
-        Me.ImageList1 = New System.Windows.Forms.ImageList
+        Me.components = New System.ComponentModel.Container
+        Me.ImageList1 = New System.Windows.Forms.ImageList(Me.components)
         Me.SaveFileDialog1 = New System.Windows.Forms.SaveFileDialog
         Me.gridTranslation = New C1.Win.C1FlexGrid.C1FlexGrid
-        Me.ImageListRawData = New System.Windows.Forms.ImageList
+        Me.ImageListRawData = New System.Windows.Forms.ImageList(Me.components)
         Me.Panel1 = New System.Windows.Forms.Panel
         Me.PanelLabel2 = New System.Windows.Forms.Panel
         Me.Label2 = New System.Windows.Forms.Label
