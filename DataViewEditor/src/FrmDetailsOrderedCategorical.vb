@@ -112,9 +112,9 @@ Public Class FrmDetailsOrderedCategorical
         'at least have the same number of rows as Grid1 because it contains
         'no less than "<--------->", which it is going to keep updating to reflect
         'what's in Grid1(n,0). 
-        'Set the GridUnordered to have the same number of rows as Grid1 initially
-        'and truncate it after it is filled.
-        GridUnordered.Rows.Count = Grid1.Rows.Count
+        'Set the GridUnordered to have at least that many rows, and one for every
+        'value, initially and truncate it after it is filled.
+        GridUnordered.Rows.Count = Math.Max(Grid1.Rows.Count, frequencies.TheKeys.Count + 1)
 
         'Initialize GridUnordered
         row = 0
@@ -623,6 +623,9 @@ Public Class FrmDetailsOrderedCategorical
                     Grid1.Item(1, col) = GridUnordered.Item(GridUnordered.Row, col)
                 Next
 
+                'Don't let them edit this row
+                Grid1.Rows(1).AllowEditing = False
+
                 'Show this row as a regular ordered categorical row
                 'Give the new row a regular categorical style
                 For col = 1 To Grid1.Cols.Count - 1
@@ -845,12 +848,18 @@ Public Class FrmDetailsOrderedCategorical
                 s = Convert.ToString(grid(row, 0))
                 ' The suffix is four spaces then "(n=count)", for example "3    (n=235)".
                 ' RemoveFrequencies and GetResults strip it again at the last "(".
-                s = s & "    " & FormatFrequency(frequencies(SubstituteMissingValue(s)))
+                s = s & "    " & FormatFrequency(frequencies(FrequencyKey(s)))
                 grid(row, 0) = s
             End If
         Next
 
     End Sub
+
+    Private Function FrequencyKey(ByVal aResponse As String) As String
+        'Map a displayed label back to its key in frequencies, whose lookups ignore case
+        If aResponse = EmptyStringDisplayString() Then Return ""
+        Return SubstituteMissingValue(aResponse)
+    End Function
 
     Private Function SubstituteMissingValue(ByVal aResponse As String) As String
         'Convert the [missing] display string to the appropriate 
