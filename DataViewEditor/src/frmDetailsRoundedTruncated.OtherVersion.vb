@@ -82,7 +82,7 @@ Public Class frmDetailsRoundedTruncated
     Private Sub frmDetailsRoundedTruncated_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
         Select Case e.KeyChar
             Case ChrW(13)
-                DoButtonOkClick()
+                If ButtonOK.Enabled Then DoButtonOkClick()
                 ' Marking the key as handled stops Enter or Escape from also reaching the focused
                 ' control.
                 e.Handled = True
