@@ -70,7 +70,7 @@ Public Class FrmDetailsRoundedTruncated
         Dim KeyAscii As Integer = AscW(eventArgs.KeyChar)
         Select Case KeyAscii
             Case System.Windows.Forms.Keys.Return
-                DoButtonOkClick()
+                If ButtonOK.Enabled Then DoButtonOkClick()
                 eventArgs.Handled = True
             Case System.Windows.Forms.Keys.Escape
                 DoButtonCancelClick()
