@@ -64,6 +64,10 @@ Public Class FrmScriptTests
         form = OpenEditor(TempFile(".pss", "SCRIPTSOURCE" & vbCrLf & "SCRIPT" & vbCrLf & "PROGRAM" & vbCrLf & program & "ENDPROGRAM" & vbCrLf))
         Assert.Equal(form.TemplateForProgramVB().Item2.Replace(vbCrLf, vbLf), form.ScriptSource.Item2)
         form.Close()
+        ' So is a file cut short after its markers.
+        form = OpenEditor(TempFile(".pss", "RemBINARY" & vbCrLf & "SCRIPTSOURCE" & vbCrLf & "COMPILEDDEPENDENCIES" & vbCrLf))
+        Assert.Equal(form.TemplateForProgramVB().Item2.Replace(vbCrLf, vbLf), form.ScriptSource.Item2)
+        form.Close()
     End Sub
 
     <Fact>
