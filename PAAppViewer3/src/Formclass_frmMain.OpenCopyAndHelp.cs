@@ -82,6 +82,7 @@ namespace PAAppViewer3
 			}
 			catch
 			{
+				YHandler.PushReport(Name, "DoOpenHtml");
 			}
 		}
 
@@ -165,6 +166,7 @@ namespace PAAppViewer3
 			}
 			catch
 			{
+				YHandler.PushReport(Name, "DoEditCopy");
 			}
 		}
 
@@ -182,6 +184,7 @@ namespace PAAppViewer3
 
 		private void DoHelpAbout()
 		{
+			Module1.frmAbout?.Dispose();
 			Module1.frmAbout = new Formclass_frmAbout();
 			Module1.frmAbout.ShowDialog(this);
 		}
