@@ -31,11 +31,11 @@ Public Class RecodeEditorTests
         Return editor
     End Function
 
-    Private Shared Function NewCsv() As String
+    Private Shared Function NewCsv(Optional ByVal text As String = Csv) As String
         Dim folder As String = Path.Combine(Path.GetTempPath(), "recode-tests-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
         Dim file As String = Path.Combine(folder, "people.csv")
-        System.IO.File.WriteAllText(file, Csv)
+        System.IO.File.WriteAllText(file, text)
         Return file
     End Function
 
@@ -113,6 +113,38 @@ Public Class RecodeEditorTests
             Dim sat As CDataView.CVariableGroup = editor.GetDataView().VariableGroupFromVariableName("sat")
             Assert.Equal(CDataView.EnumTranslationFamily.kOrderedCategorical, sat.translationFamily)
             Assert.Equal({"0", "", "1"}, sat.orderedCategoricalBoundaries)
+        End Using
+    End Sub
+
+    ''' <summary>The counts shown for all values, ordered or not, add up to the number of cases.</summary>
+    Private Shared Function CountSum(ByVal grid As C1.Win.C1FlexGrid.C1FlexGrid) As Integer
+        Dim sum As Integer = 0
+        For row As Integer = 1 To grid.Rows.Count - 1
+            Dim s As String = Convert.ToString(grid(row, 0))
+            If s.EndsWith(")") Then sum += Integer.Parse(s.Substring(s.LastIndexOf("(n=") + 3).TrimEnd(")"c))
+        Next
+        Return sum
+    End Function
+
+    <Fact>
+    Public Sub OrderedCategoricalDetailsListsManyUnorderedValuesWithTheirCounts()
+        ' Two ordered responses and sixteen other values, one of them the empty string (twice).
+        Dim text As String = "id,v" & vbLf
+        For i As Integer = 0 To 16
+            text &= i & "," & Chr(AscW("a"c) + i) & vbLf
+        Next
+        text &= "17," & vbLf
+        Using editor As Form1 = OpenEditor(NewCsv(text & "18," & vbLf)), dialog As New FrmDetailsOrderedCategorical()
+            Dim v As CDataView.CVariableGroup = editor.GetDataView().AddGenericVariable("v")
+            v.numberOfOrderedCategoricalResponses = 2
+            v.numberOfOrderedCategories = 2
+            v.orderedCategoricalResponses = {"a", "b"}
+            v.orderedCategoricalCategories = {0, 1}
+            v.orderedCategoricalBoundaries = {""}
+            dialog.Initialize(v)
+            Assert.Equal(17, dialog.GridUnordered.Rows.Count)
+            dialog.CheckFrequencies.Checked = True
+            Assert.Equal(19, CountSum(dialog.Grid1) + CountSum(dialog.GridUnordered))
         End Using
     End Sub
 End Class
