@@ -147,4 +147,23 @@ Public Class RecodeEditorTests
             Assert.Equal(19, CountSum(dialog.Grid1) + CountSum(dialog.GridUnordered))
         End Using
     End Sub
+
+    Private Class RoundingDialog
+        Inherits FrmDetailsRoundedTruncated
+        Public Sub PressEnter()
+            OnKeyPress(New System.Windows.Forms.KeyPressEventArgs(ChrW(13)))
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub EnterDoesNotAcceptARoundingMultipleThatDisablesOk()
+        Using dialog As New RoundingDialog()
+            dialog.SetRounded(5D)
+            dialog.Show()
+            dialog.TextBox1.Text = "abc"
+            Assert.False(dialog.ButtonOK.Enabled)
+            dialog.PressEnter()
+            Assert.NotEqual(System.Windows.Forms.DialogResult.OK, dialog.DialogResult)
+        End Using
+    End Sub
 End Class
