@@ -604,7 +604,7 @@ namespace Zenrara
                         inPD.Value1 = mv.M.Value1;
                        // The second value is only copied when means and intercepts are on, so a
                        // means value already in the diagram is kept otherwise.
-                       if (Mmmm.MeansAndIntercepts()) inPD.Value2 = mv.M.Value2;
+                       if (SyntaxCompletion.MeansAndIntercepts()) inPD.Value2 = mv.M.Value2;
                     }
                 }
                 foreach (string s in parsedSyntax.AdditionalVariablesDict.Values)

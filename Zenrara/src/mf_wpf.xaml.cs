@@ -63,7 +63,7 @@ namespace Zenrara
                                 // With means and intercepts on, an exogenous variable carries two
                                 // parameters in the text: the mean comes first, then the variance.
                                 // Value2 holds the mean and Value1 holds the variance.
-                                if (TestLexer.Mmmm.MeansAndIntercepts())
+                                if (TestLexer.SyntaxCompletion.MeansAndIntercepts())
                                 {
                                     string s2 = ADRAW.Objects[iObject].Value2;
                                     string s1 = ADRAW.Objects[iObject].Value1;
@@ -183,7 +183,7 @@ namespace Zenrara
                         }
                     }
                 }
-                else if (ADRAW.Objects[iObject].IsEndogenousVariable() && TestLexer.Mmmm.MeansAndIntercepts())
+                else if (ADRAW.Objects[iObject].IsEndogenousVariable() && TestLexer.SyntaxCompletion.MeansAndIntercepts())
                 {
                     //Endogenous Variables
                     foreach (MiniVariable i in aParsedSyntax.Variables)
@@ -396,7 +396,7 @@ namespace Zenrara
                             Comment("The exogenous variable [" + j.M.Variable1 + "] is not explicit in syntax, but its variance has the constraint [" + j.M.MatchingElementInPD.Value1 + "]");
                             return false;
                         }
-                        if (TestLexer.Mmmm.MeansAndIntercepts() && j.M.MatchingElementInPD != null && j.M.MatchingElementInPD.Value2 != "")
+                        if (TestLexer.SyntaxCompletion.MeansAndIntercepts() && j.M.MatchingElementInPD != null && j.M.MatchingElementInPD.Value2 != "")
                         {
                             Comment("The exogenous variable [" + j.M.Variable1 + "] is not explicit in syntax, but its mean has the constraint [" + j.M.MatchingElementInPD.Value2 + "]");
                             return false;
@@ -441,7 +441,7 @@ namespace Zenrara
                         sb.AppendLine();
                     }
                     sb.Append(regressionWeightsInPD[i].Variable2.NameOrCaption + " = ");
-                    if (TestLexer.Mmmm.MeansAndIntercepts())
+                    if (TestLexer.SyntaxCompletion.MeansAndIntercepts())
                     {
                         // With means on, each equation starts with its intercept in brackets, for
                         // example "y = (b0) + (a) x", even when the intercept is empty.
@@ -534,7 +534,7 @@ namespace Zenrara
                 string s2 = exogenousVariablesInPD[i].Value2;
 
 
-                if (GRAPHOUT.ShowingOutputPD() && TestLexer.Mmmm.MeansAndIntercepts())
+                if (GRAPHOUT.ShowingOutputPD() && TestLexer.SyntaxCompletion.MeansAndIntercepts())
                 {
                     // In output view with means on, Value1 holds "mean<separator>variance". Only
                     // the first character of the separator is used to split. If the separator is
@@ -548,7 +548,7 @@ namespace Zenrara
                 }
 
 
-                if (TestLexer.Mmmm.MeansAndIntercepts())
+                if (TestLexer.SyntaxCompletion.MeansAndIntercepts())
                 {
                     // A variable gets its own line when it has a constraint or when it is not
                     // mentioned anywhere else. Without this line, a variable that stands alone

@@ -1,4 +1,4 @@
-using static Zenrara.TestLexer.Mmmm;
+using static Zenrara.TestLexer.SyntaxCompletion;
 using System;
 using System.Collections.Generic;
 

@@ -1,7 +1,7 @@
 namespace Zenrara.TestLexer
 {
 	/// <summary>
-	/// The token kinds the completion code (Mmmm) reads, as ids of this language's lexer
+	/// The token kinds the completion code (SyntaxCompletion) reads, as ids of this language's lexer
 	/// (ZenraraLanguageTokenId). MEANS is the dependency arrow, which the completion reads as "=".
 	/// START and QUOTEDVARIABLE name tokens this lexer does not make, so their ids are none of its ids.
 	/// </summary>

@@ -22,7 +22,7 @@ namespace Zenrara.TestLexer
             CompletionSession session = new CompletionSession { CanCommitWithoutPopup = canCommitWithoutPopup };
 
             // Fills session.Items according to the statement around the caret.
-            Mmmm.GetCompletionList(session, view);
+            SyntaxCompletion.GetCompletionList(session, view);
 
             if (session.Items.Count() > 0)
             {

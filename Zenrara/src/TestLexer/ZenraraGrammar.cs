@@ -148,7 +148,7 @@ namespace Zenrara.TestLexer
 			covarianceStatement.CanMatchCallback = new ParserCanMatchCallback(this.CanMatchCovarianceStatement);
 			// This setting is read only while the grammar is built. Changing it afterwards has no
 			// effect on an instance that already exists.
-			if (Mmmm.MeansAndIntercepts())
+			if (SyntaxCompletion.MeansAndIntercepts())
 			{
 				// In this mode a variable may carry two parameter specifications joined by a
 				// comma, e.g. "x (a), (b)". Both are optional, but they only appear together.
@@ -167,7 +167,7 @@ namespace Zenrara.TestLexer
 					Grammar.AstFrom("xparenexp")
 				}));
 			}
-			if (Mmmm.MeansAndIntercepts())
+			if (SyntaxCompletion.MeansAndIntercepts())
 			{
 				// In this mode the right-hand side must begin with a parameter specification and
 				// '+', e.g. "y = (i) + x". The same text without that lead does not parse as an

@@ -9,7 +9,7 @@ using System.Linq;
 
 namespace Zenrara.TestLexer
 {
-    static class Mmmm
+    static class SyntaxCompletion
     {
 
         public class MyToken
