@@ -11,9 +11,9 @@ internal partial class CProvisionalMeans : IDisposable
     private int m_NCases;
     private unsafe void FreeBuffers()
     {
-        Module1.ht(m_Means);
-        Module1.ht(m_Covariances);
-        Module1.ht(m_DWork);
+        Module1.FreeBuffer(m_Means);
+        Module1.FreeBuffer(m_Covariances);
+        Module1.FreeBuffer(m_DWork);
         // Keeps this object reachable until all three buffers are released.
         GC.KeepAlive(this);
     }

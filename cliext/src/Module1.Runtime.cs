@@ -377,7 +377,7 @@ internal partial class Module1
 
 internal partial class Module1
 {
-	internal unsafe static void ht(double* p)
+	internal unsafe static void FreeBuffer(double* p)
 	{
 		free(p);
 	}
