@@ -87,11 +87,11 @@ Partial Public Class FrmScript
             ScriptSource = Tuple.Create(Of String, String, String)(t2.Item1, t, t2.Item3)
         Else
             ' Other files become the whole body with an empty header and footer.
-            ' XXOpenedDocumentAssignScriptSource fills those in next.
+            ' OpenedDocumentAssignScriptSource fills those in next.
             ScriptSource = Tuple.Create(Of String, String, String)("", s, "")
         End If
         PluginFilename = file
-        XXOpenedDocumentAssignScriptSource()
+        OpenedDocumentAssignScriptSource()
         Dim errorstring As String = ""
         If CompiledLanguage() Then
             errorstring = UnableToLoadCodeDLL()
@@ -111,7 +111,7 @@ Partial Public Class FrmScript
         Return ""
     End Function
 
-    Private Sub XXOpenedDocumentAssignScriptSource()
+    Private Sub OpenedDocumentAssignScriptSource()
         ' The Modified flag is restored so that reapplying the template is not counted as an edit.
         ' Otherwise a freshly opened file would trigger the save prompt.
         Dim oldmod As Boolean = Syntax1.Document.Modified
