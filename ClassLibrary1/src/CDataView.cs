@@ -558,6 +558,23 @@ namespace ClassLibrary1
 			}
 		}
 
+		// A recode file holds a data view and plain values only; any other type it names is refused.
+		private sealed class DataViewTypesBinder : System.Runtime.Serialization.SerializationBinder {
+			public override Type BindToType(string assemblyName, string typeName) {
+				Type t = null;
+				if (new System.Reflection.AssemblyName(assemblyName).Name==typeof(CDataView).Assembly.GetName().Name) {
+					t = typeof(CDataView).Assembly.GetType(typeName);
+				} else if (new System.Reflection.AssemblyName(assemblyName).Name==typeof(String).Assembly.GetName().Name) {
+					t = typeof(String).Assembly.GetType(typeName);
+				}
+				Type e = (t!=null && t.IsArray) ? t.GetElementType() : t;
+				if (e==null || !(e==typeof(CDataView) || e.DeclaringType==typeof(CDataView) || e.IsPrimitive || e==typeof(String) || e==typeof(decimal))) {
+					throw new System.Runtime.Serialization.SerializationException(typeName);
+				}
+				return t;
+			}
+		}
+
 		public static CDataView DoDeserializeSub(String fileName) {
 			CDataView DoDeserializeSub = default(CDataView);
 			FileStream m_fileStream = null;
@@ -573,6 +590,7 @@ namespace ClassLibrary1
 			DoDeserializeSub = null;
 			try {
 				var withBlock = new SoapFormatter();
+				withBlock.Binder = new DataViewTypesBinder();
 				DoDeserializeSub = ((CDataView)(withBlock.Deserialize(m_fileStream)));
 				DoDeserializeSub.rawDataDirectory = "";
 			} catch (System.Exception e) {

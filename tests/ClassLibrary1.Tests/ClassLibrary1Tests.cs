@@ -57,6 +57,19 @@ public class ClassLibrary1Tests
         File.WriteAllText(file, File.ReadAllText(file).Replace("ClassLibrary1/Zenrara.ClassLibrary1", "ClassLibrary1/ClassLibrary1"));
         CDataView old = CDataView.DoDeserialize(file);
         Assert.Equal(new[] { "age", "income" }, old.GetMeasuredVariableNames());
+
+        // A file naming any other type is refused before that object is made.
+        using (var stream = File.Create(file)) new System.Runtime.Serialization.Formatters.Soap.SoapFormatter().Serialize(stream, new NotADataView());
+        Assert.Throws<Exception>(() => CDataView.DoDeserializeSub(file));
+        Assert.False(NotADataView.Made);
+    }
+
+    [Serializable]
+    private class NotADataView
+    {
+        public static bool Made;
+        [System.Runtime.Serialization.OnDeserialized]
+        private void Done(System.Runtime.Serialization.StreamingContext context) { Made = true; }
     }
 
     [Fact]
