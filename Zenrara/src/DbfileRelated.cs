@@ -84,6 +84,9 @@ namespace Zenrara
                 CPublicVariables.dbGraphics.dbWorkingFileName = "";
             }
 
+            CPathDivide pathDivide = new CPathDivide(FullPath);
+            dbWorkingConnect = CDbfile.GetConnectionStringFromExtension(pathDivide.Extension);
+
             if (!string.Equals(CPublicVariables.dbGraphics.dbWorkingFileName, FullPath, StringComparison.OrdinalIgnoreCase))
             {
                 // The user is told only when a working file is replaced, not when the first one is
@@ -99,8 +102,6 @@ namespace Zenrara
                 MformCode.UpdateOpenWindows();
             }
 
-            CPathDivide pathDivide = new CPathDivide(FullPath);
-            dbWorkingConnect = CDbfile.GetConnectionStringFromExtension(pathDivide.Extension);
             ReportAnyNondefaultFileNameInAMW();
 
             if (DeleteAfter)
