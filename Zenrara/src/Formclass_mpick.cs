@@ -20,6 +20,9 @@ internal partial class Formclass_mpick : Window
 
     public Formclass_mpick()
     {
+        // Reset before the first Activated, which WPF raises before Loaded, so that the lists get
+        // filled from the current main-window state.
+        this.MeHasBeenActivatedOnce = false;
         this.InitializeComponent();
     }
 
@@ -84,9 +87,6 @@ internal partial class Formclass_mpick : Window
         try
         {
             ClassLibrary1.Rr.LocalizeControlsOnWindow(this);
-            // Reset before the first Activated so that the lists get filled from the current
-            // main-window state.
-            this.MeHasBeenActivatedOnce = false;
             try
             {
                 // A failure to focus is ignored so that it does not abort loading.
