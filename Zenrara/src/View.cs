@@ -368,7 +368,7 @@ namespace Zenrara
               of these opening and closing commands.  */}
             else
             { pd.ExecuteCommand(
-                pd.View.ViewWindow.PropertiesObject.ObjectParameters);}
+                pd.View.ViewWindow.PropertiesObject.ObjectColors);}
           }//Show
           /// <summary>
           /// The line width is passed through as a string. Units and range are whatever the package
