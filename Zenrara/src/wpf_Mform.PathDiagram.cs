@@ -261,13 +261,13 @@ namespace Zenrara
                                 // top-level node; unknown kinds are only logged to the console.
                                 switch (nodeValue)
                                 {
-                                    case "html_Variable":
+                                    case "html_1ArrowVar":
                                         populateRegressionOrCovarianceWeightJunit(this.regressionWeights, this.variables, node);
                                         break;
                                     case "html_2ArrowVar":
                                         populateCovarianceWeightsJunit(this.covariances, node);
                                         break;
-                                    case "html_1ArrowVar":
+                                    case "html_Variable":
                                         populateVariablesJunit(this.variables, node);
                                         break;
                                     default:
