@@ -115,7 +115,7 @@ Partial Public Class FrmScript
         ' The Modified flag is restored so that reapplying the template is not counted as an edit.
         ' Otherwise a freshly opened file would trigger the save prompt.
         Dim oldmod As Boolean = Syntax1.Document.Modified
-        Dim t2 As Tuple(Of String, String, String) = ApplyTemplate(TemplateForIUserValueVB(True), ScriptSource.Item2)
+        Dim t2 As Tuple(Of String, String, String) = ApplyTemplate(If(CustomCode.defaultLanguage = CustomCode.Languages.CSharp, TemplateForIUserValueCS(), TemplateForIUserValueVB(True)), ScriptSource.Item2)
         ScriptSource = Tuple.Create(Of String, String, String)(t2.Item1, ScriptSource.Item2, t2.Item3)
         Syntax1.Document.Modified = oldmod
     End Sub

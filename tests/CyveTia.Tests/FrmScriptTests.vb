@@ -9,9 +9,9 @@ Imports Xunit
 ''' <summary>The editor window as the program editor (ProgramEditorCLI) opens it, under a virtual display.</summary>
 Public Class FrmScriptTests
 
-    Private Shared Function OpenEditor(fileName As String) As FrmScript
+    Private Shared Function OpenEditor(fileName As String, Optional interfaceTypeName As String = FrmScript.InterfaceTypeName_GenericProgram) As FrmScript
         CustomCode.SetDefaultLanguage(fileName)
-        Dim form = New FrmScript(CustomCode.defaultLanguage, FrmScript.InterfaceTypeName_GenericProgram, fileName, True, True, Nothing, "")
+        Dim form = New FrmScript(CustomCode.defaultLanguage, interfaceTypeName, fileName, True, True, Nothing, "")
         ScriptTest.TheScriptEditor = New ScriptTest With {.TheForm = form}
         form.PrepareToClose()
         form.Show()
@@ -67,6 +67,14 @@ Public Class FrmScriptTests
         ' So is a file cut short after its markers.
         form = OpenEditor(TempFile(".pss", "RemBINARY" & vbCrLf & "SCRIPTSOURCE" & vbCrLf & "COMPILEDDEPENDENCIES" & vbCrLf))
         Assert.Equal(form.TemplateForProgramVB().Item2.Replace(vbCrLf, vbLf), form.ScriptSource.Item2)
+        form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub CSharpSimpleEstimandIsWrappedInTheCSharpTemplate()
+        Dim form = OpenEditor(TempFile(".cs", "int x = 1;" & vbCrLf), FrmScript.Extension_SimpleEstimand)
+        Assert.Equal(form.TemplateForIUserValueCS().Item1.Replace(vbCrLf, vbLf), form.ScriptSource.Item1.Replace(vbCrLf, vbLf))
+        Assert.Equal(form.TemplateForIUserValueCS().Item3.Replace(vbCrLf, vbLf), form.ScriptSource.Item3.Replace(vbCrLf, vbLf))
         form.Close()
     End Sub
 
