@@ -236,9 +236,9 @@ Partial Public Class FrmScript
             If s.EndsWith("( StringOfAssignedVariable )") Then
                 ' Only VB logging is affected. Because the display string ends with the assigned
                 ' name, this ending can match only when that name is empty.
-                Return s.Substring(0, s.Length - 4) & "(sr.StringOfAssignedVariable)"
+                Return s.Substring(0, s.Length - "( StringOfAssignedVariable )".Length) & "(sr.StringOfAssignedVariable)"
             ElseIf s.EndsWith("[ StringOfAssignedVariable ]") Then
-                Return s.Substring(0, s.Length - 5) & "[sr.StringOfAssignedVariable]"
+                Return s.Substring(0, s.Length - "[ StringOfAssignedVariable ]".Length) & "[sr.StringOfAssignedVariable]"
             End If
         End If
         Return s

@@ -83,6 +83,9 @@ Public Class FrmScriptTests
         Dim form = OpenEditor(TempFile(".vb", ""))
         form.LogAnAction({"Zenrara", "Formclass_frmAbout"}, "Open()", "", "")
         Assert.Equal("Formclass_frmAbout.Open()" & vbCrLf, Child(Of TextBox)(form, "TextBoxLogging").Text)
+        ' An assignment with no name yet shows the placeholder of VB once.
+        form.LogAnAction({"Zenrara", "Formclass_frmAbout"}, "Caption", " = ", "")
+        Assert.EndsWith("Formclass_frmAbout.Caption(sr.StringOfAssignedVariable)" & vbCrLf, Child(Of TextBox)(form, "TextBoxLogging").Text)
         form.Close()
     End Sub
 
