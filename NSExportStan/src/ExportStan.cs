@@ -583,9 +583,9 @@ namespace NS_ExportStan
             else
             {
                 CPublicVariables.dbGraphics.AdbGetValueNumericByIndexM(iVariable, ref writeValueFromCurrentCase_temp);    // fortran_adbGetValueNumericByIndex
-                // The value is converted with the current culture, so a decimal comma can appear
-                // in the R file under some locales.
-                writeValueFromCurrentCase_st = Convert.ToString(writeValueFromCurrentCase_temp.ToString()).Trim(' ');
+                // The value is converted with the invariant culture, so the R file always has a
+                // decimal point.
+                writeValueFromCurrentCase_st = Convert.ToString(writeValueFromCurrentCase_temp.ToString(CultureInfo.InvariantCulture)).Trim(' ');
             }
 
             // The comparison is against the missing-value text, and the value is lower-cased
