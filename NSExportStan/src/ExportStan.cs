@@ -186,12 +186,12 @@ namespace NS_ExportStan
                     sw.WriteLine("@echo.");
                     sw.WriteLine("@path");
                     sw.WriteLine("");
-                    sw.WriteLine("cd \"" + GetCmdStanDirectoryFromConfigurationFile() + "\"");
+                    sw.WriteLine("cd /d \"" + GetCmdStanDirectoryFromConfigurationFile() + "\"");
                     // make is run from the CmdStan directory with a forward-slash target path, and
                     // it builds the executable beside the .stan file.
                     sw.WriteLine("mingw32-make \"" + directoryNameForwardSlashes + "/" + baseName + ".exe\"");
                     sw.WriteLine("");
-                    sw.WriteLine("cd \"" + directoryName + "\"");
+                    sw.WriteLine("cd /d \"" + directoryName + "\"");
                     // The sampler writes output.csv into the current directory, which is the
                     // export directory, and stansummary then reads it from there.
                     sw.WriteLine("\"" + baseName + ".exe\" " + "method=sample num_samples=1000 data file=\"" + baseName + ".Data.R\"");
