@@ -420,7 +420,7 @@ namespace NS_ExportStan
                 }//for each variable
 
                 theStreamWriter.WriteLine();   // complete the last line of values
-                theStreamWriter.WriteLine("), .Dim = c(" + gg.DataFileNCases.ToString() + "," + ModelInfo.NObservedVariablesInModel.ToString() + "))");
+                theStreamWriter.WriteLine("), .Dim = c(" + gg.DataFileGroupNCases.ToString() + "," + ModelInfo.NObservedVariablesInModel.ToString() + "))");
             }//try
             catch (Exception E) 
             {
