@@ -144,8 +144,14 @@ namespace Zenrara.NSSpecSearch
 								// The toolbar is disabled for the search so no other tool can
 								// start while it runs, then re-enabled afterwards.
 								UBar1.Enabled = false;
-								BranchBound.DoBranchBound();
-								UBar1.Enabled = true;
+								try
+								{
+									BranchBound.DoBranchBound();
+								}
+								finally
+								{
+									UBar1.Enabled = true;
+								}
 								// With a best-N limit, or any algorithm other than all subsets,
 								// the AIC sum option is disabled and a checked sum choice falls
 								// back to raw.
