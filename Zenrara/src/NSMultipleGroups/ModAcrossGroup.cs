@@ -266,7 +266,6 @@ public static class ModAcrossGroup
         }
         // With default constraints a model is added only when its text differs from the previous
         // call's, case ignored, so identical consecutive columns don't create duplicate models.
-        // This memory persists across runs.
         if (UsingDefaultConstraints())
         {
             if (!string.Equals(ModelConstraints, DoCustom_PreviousModelConstraints, StringComparison.OrdinalIgnoreCase))
@@ -416,6 +415,7 @@ public static class ModAcrossGroup
     /// </summary>
     public static void SendConstraintsAllColumns()
     {
+        DoCustom_PreviousModelConstraints = null;
         for (int column = 0; column < 8; column = checked(column + 1))
         {
             SendConstraintsOneColumn(column);

@@ -448,6 +448,7 @@ namespace Zenrara.NSMultipleGroups
         public static void SendConstraintsAllColumns()
         {
             int Column;
+            lastDefaultConstraints = null;
             for (Column = 0; Column <= 7; Column++)
             {
                 SendConstraintsOneColumn(Column);
