@@ -394,15 +394,15 @@ namespace Zenrara.NSBayes
 				A.c9a3d036d229932f4bf721c5347770970.c6dbe98c6702b452f61de0b1d0382e439.EvaluateEx0 (ref errorCode, ref aggregatePLog);
 				// The constant is -2 times the log of a value built from the averaged parameters;
 				// with a value of 1 it is 0, and both log figures then reduce to the average and
-				// twice the average.
+				// twice the average, less the fit at the averaged parameters.
 				double logConstant = -2.0 * System.Math.Log (A.c9a3d036d229932f4bf721c5347770970.ca211a24624813c800599a059ed9ef2af ( A.c9a3d036d229932f4bf721c5347770970.c9659bce48750079aad71e60ecf624377( aggregateParam), A.c9a3d036d229932f4bf721c5347770970.c49e3ae6f9a6ba73962c8643caec019f4));
 				bool succeeded = errorCode == 0;
 				if (succeeded)
 				{
 					// Both log figures stay NaN when the evaluation at the averaged parameters
 					// reports an error.
-					pLogValue = aggregateLogP - logConstant;
-					errorLogValue = 2.0 * aggregateLogP - logConstant;
+					pLogValue = aggregateLogP - aggregatePLog - logConstant;
+					errorLogValue = 2.0 * aggregateLogP - aggregatePLog - logConstant;
 				}
 			}
 		}
