@@ -182,4 +182,15 @@ public class SpecificationSearchTests
         // A just-identified candidate fits to about zero: no RMSEA (was Infinity).
         Assert.True(ModSpecSearch.Rmsea(1e-9, 0) < 0);
     }
+
+    [Fact]
+    public void ProgressEventsAreHeededAgainWhenTheIgnorerIsLeft()
+    {
+        int before = ModSpecSearch.IgnorePDEventsCounter;
+        using (new CPDEventsIgnorer())
+        {
+            Assert.Equal(before + 1, ModSpecSearch.IgnorePDEventsCounter);
+        }
+        Assert.Equal(before, ModSpecSearch.IgnorePDEventsCounter);
+    }
 }
