@@ -453,9 +453,9 @@ namespace PAAppViewer3
                 {
                     currentNode = TreeMatrix.SelectedNode;
 
-                    // The selection is moved to the top node while the HTML is saved, and the
+                    // The selection is moved to the root node while the HTML is saved, and the
                     // user's node is restored in finally even if writing or launching fails.
-                    SelectElementForModelGroupFromNode(TreeMatrix.TopNode);
+                    SelectElementForModelGroupFromNode(TreeMatrix.Nodes.Count > 0 ? TreeMatrix.Nodes[0] : null);
                     
                     using (var sw = new StreamWriter(filepath))
                         sw.Write("<!DOCTYPE html>\r\n" + wb1.Document.Body.Parent.OuterHtml);

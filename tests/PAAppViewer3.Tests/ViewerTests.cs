@@ -121,6 +121,26 @@ public class ViewerTests
     }
 
     [Fact]
+    public void OpenInAnotherProgramSavesTheWholeOutputWhenTheTreeIsScrolled()
+    {
+        Formclass_frmMain f = Open();
+        try
+        {
+            f.TreeMatrix.ExpandAll();
+            f.TreeMatrix.TopNode = Find(f.TreeMatrix.Nodes, "Implied Covariances");
+            typeof(Formclass_frmMain).GetMethod("ButtonOpenGeneric", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(f, new object[] { "true" });
+            FileInfo saved = new DirectoryInfo(ClassLibrary1.GetPaths.ZenraraTemp()).GetFiles("*.html").OrderBy(x => x.LastWriteTimeUtc).Last();
+            string html = File.ReadAllText(saved.FullName);
+            Assert.Contains("Analysis Summary", html);
+            Assert.DoesNotContain("display: none", html);
+        }
+        finally
+        {
+            f.Close();
+        }
+    }
+
+    [Fact]
     public void DecimalsRewriteTheShownNumbersFromX()
     {
         Formclass_frmMain f = Open();
