@@ -453,9 +453,10 @@ namespace PAAppViewer3
                 {
                     currentNode = TreeMatrix.SelectedNode;
 
-                    // The selection is moved to the root node while the HTML is saved, and the
-                    // user's node is restored in finally even if writing or launching fails.
-                    SelectElementForModelGroupFromNode(TreeMatrix.Nodes.Count > 0 ? TreeMatrix.Nodes[0] : null);
+                    // The selection is moved to the root node while the HTML is saved (a page with
+                    // no tree is saved as shown), and the user's node is restored in finally even
+                    // if writing or launching fails.
+                    if (TreeMatrix.Nodes.Count > 0) SelectElementForModelGroupFromNode(TreeMatrix.Nodes[0]);
                     
                     using (var sw = new StreamWriter(filepath))
                         sw.Write("<!DOCTYPE html>\r\n" + wb1.Document.Body.Parent.OuterHtml);

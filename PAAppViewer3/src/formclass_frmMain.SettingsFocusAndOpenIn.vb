@@ -503,7 +503,7 @@ L0:     Return sDefault
                 ' The whole matrix is selected so the full output is saved, and the Finally block
                 ' restores the user's selection even when saving or starting the program fails.
                 ' With no selected node, nothing is restored.
-                SelectElementForModelGroupFromNode(If(TreeMatrix.Nodes.Count > 0, TreeMatrix.Nodes(0), Nothing))
+                If TreeMatrix.Nodes.Count > 0 Then SelectElementForModelGroupFromNode(TreeMatrix.Nodes(0))
 
                 Using outfile As New StreamWriter(fileName)
                     ' The html element's OuterHtml omits the doctype, so it is written first.
