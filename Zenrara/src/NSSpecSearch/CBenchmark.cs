@@ -94,6 +94,9 @@ namespace Zenrara.NSSpecSearch
             // group fails, later groups skip it and the failing status stays.
             if ((F.y_Status == -999) || (F.y_Status == 0))
             {
+                // Marked as failed first, so a fit that throws leaves no partial sums counted as
+                // a success.
+                F.y_Status = -1;
                 F.y_Status = Sem.FitModel(ModelName);
                 // Discrepancy and parameter count add up over groups, while admissible and stable
                 // stay true only if every group is.
@@ -237,6 +240,13 @@ namespace Zenrara.NSSpecSearch
                     }
                     catch (Exception)
                     {
+                        // Null2 is then skipped for this group, so its sums from earlier groups are no
+                        // success either.
+                        if (ModelName == "Null1" && ModSpecSearch.FNull2.y_Status == 0)
+                        {
+                            ModSpecSearch.FNull2.y_Status = -1;
+                        }
+
                         ShowMessageCantFitNullModel(ModelName);
                     }
 
@@ -342,6 +352,13 @@ namespace Zenrara.NSSpecSearch
                         }
                         catch (Exception)
                         {
+                            // Null2 is then skipped for this group, so its sums from earlier groups are no
+                            // success either.
+                            if (ModelName == "Null1" && ModSpecSearch.FNull2.y_Status == 0)
+                            {
+                                ModSpecSearch.FNull2.y_Status = -1;
+                            }
+
                             ShowMessageCantFitNullModel(ModelName);
                         }
 
