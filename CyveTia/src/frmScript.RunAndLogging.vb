@@ -165,8 +165,6 @@ Partial Public Class FrmScript
     End Sub
 
     Private Sub ToolStripComboBoxLanguage_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ToolStripComboBoxLanguage.SelectedIndexChanged
-        ' With an empty log the selection is ignored and _LoggingLanguage keeps its old value.
-        If TextBoxLogging.Text = "" Then Exit Sub
         Dim t2 As String = ToolStripComboBoxLanguage.Text
         ' Matches the combo text exactly against GetLoggingLanguageString, so "Power Shell" needs
         ' its space. Unmatched text leaves the language as it was.

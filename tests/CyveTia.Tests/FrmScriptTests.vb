@@ -87,6 +87,12 @@ Public Class FrmScriptTests
         form.LogAnAction({"Zenrara", "Formclass_frmAbout"}, "Caption", " = ", "")
         Assert.EndsWith("Formclass_frmAbout.Caption(sr.StringOfAssignedVariable)" & vbCrLf, Child(Of TextBox)(form, "TextBoxLogging").Text)
         form.Close()
+        ' A language picked before anything is logged holds for the next action.
+        form = OpenEditor(TempFile(".vb", ""))
+        CType(Child(Of ToolStrip)(form, "ToolStrip1").Items("ToolStripComboBoxLanguage"), ToolStripComboBox).SelectedIndex = 0
+        form.LogAnAction({"Zenrara", "Formclass_frmAbout"}, "Open()", "", "")
+        Assert.Equal("Formclass_frmAbout.Open();" & vbCrLf, Child(Of TextBox)(form, "TextBoxLogging").Text)
+        form.Close()
     End Sub
 
 End Class
