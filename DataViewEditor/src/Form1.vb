@@ -1406,10 +1406,13 @@ Public Class Form1
             Dim Untranslated As String = frequencies.TheKeys(i)
             Try
                 Double.Parse(Untranslated)
-                If Double.Parse(Untranslated) > variableGroup.censoredUpperBoundary Then
-                    translation += 1
-                ElseIf Double.Parse(Untranslated) < variableGroup.censoredLowerBoundary Then
-                    translation += 1
+                ' Missing values get no entry, as in the second pass.
+                If Not LD.CDbfile.IsMissingValue(Untranslated) Then
+                    If Double.Parse(Untranslated) > variableGroup.censoredUpperBoundary Then
+                        translation += 1
+                    ElseIf Double.Parse(Untranslated) < variableGroup.censoredLowerBoundary Then
+                        translation += 1
+                    End If
                 End If
             Catch
             End Try

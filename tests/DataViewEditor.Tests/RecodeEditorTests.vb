@@ -113,6 +113,13 @@ Public Class RecodeEditorTests
             Dim sat As CDataView.CVariableGroup = editor.GetDataView().VariableGroupFromVariableName("sat")
             Assert.Equal(CDataView.EnumTranslationFamily.kOrderedCategorical, sat.translationFamily)
             Assert.Equal({"0", "", "1"}, sat.orderedCategoricalBoundaries)
+
+            ' Censored below 2: only the response 1 gets an entry, not the blank (missing) cell.
+            sat.translationFamily = CDataView.EnumTranslationFamily.kCensored
+            sat.censoredLowerBoundary = 2
+            editor.UpdateTranslationTables()
+            Assert.Equal(1, sat.NumberOfTranslations)
+            Assert.Equal("<2", Translation(sat, "1"))
         End Using
     End Sub
 
