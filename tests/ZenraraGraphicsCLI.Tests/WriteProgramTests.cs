@@ -78,6 +78,18 @@ public class WriteProgramTests
     }
 
     [Fact]
+    public void AnEquationTakesNoTermFromACovarianceEndingAtItsVariable()
+    {
+        var m = Model(Path.Combine(Folder(), "data.csv"));
+        m.Group(1).Element(m.Group(1).NElements).Index2 = 3;
+        ModWriteBasic.MultigroupModel = m;
+        ModWriteBasic.AnalysisProperties = new PXMLPersist.CAnalysisProperties { Crit1Text = "1E-05", Crit2Text = "0.001", FisherText = "0" };
+        string program = Path.Combine(Folder(), "equation.vb");
+        ModWriteBasic.WriteProgramToFileName(program, ModWriteBasic.languageEnum.VB, ModWriteBasic.syntaxEnum.EQUATION);
+        Assert.Contains("Sem.AStructure(\"y = x1 + (b2) x2 + (1) u1\")", File.ReadAllText(program));
+    }
+
+    [Fact]
     public void ThePythonProgramReferencesTheEngineThroughTheProgramFolderVariable()
     {
         ModWriteBasic.MultigroupModel = Model(Path.Combine(Folder(), "data.csv"));

@@ -502,10 +502,8 @@ namespace Zenrara.NSWriteBasic {
                         for (i = 1; i <= ne; i++)
                         {
                             var indepvar = group.Element(i);
-                            // Matches any element whose Index2 is k, not only regression paths. A
-                            // covariance element ending at k would also be written here as a term
-                            // of the equation.
-                            if (indepvar.Index2 == k)
+                            // Only regression paths ending at k; covariances are written below.
+                            if (indepvar.Index2 == k && indepvar.O_type == PXMLPersist.CMultigroupModel.EnumElementType.PATH_REG)
                             {
                                 if (equations_found > 0)
                                 {
