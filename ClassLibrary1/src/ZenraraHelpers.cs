@@ -759,14 +759,13 @@ public static class Su
             NewString = "";
         }
         // If OldString equals NewString ignoring case the label is returned unchanged, so a
-        // case-only replacement such as "abc" to "ABC" has no effect.
-        if (string.Equals(OldString, NewString, StringComparison.OrdinalIgnoreCase)) 
+        // case-only replacement such as "abc" to "ABC" has no effect. An empty OldString has
+        // nothing to replace.
+        if (string.Equals(OldString, NewString, StringComparison.OrdinalIgnoreCase) || OldString.Length == 0) 
         {
             return Label;
         }
         var xResult = Label;
-        // An empty OldString is matched at every resume position and NewString is inserted between
-        // characters; a null OldString throws here.
         var lenString = OldString.Length;
         NSpot = 1;
         var stop = false;

@@ -12,6 +12,10 @@ public class ClassLibrary1Tests
         Assert.Equal("Open the file", Rr.Xr("12345_Open the file"));
         Assert.Equal("a.dat and b.dat", Rr.XrMacro2("11111_%1 and %2", "a.dat", "b.dat"));
         Assert.Equal("3 of 7", Rr.XrMacro2("11112_%1 of %2", 3, 7));
+        // The macros are filled by Replace_every_string; an empty old string has nothing to replace.
+        var replaced = System.Threading.Tasks.Task.Run(() => Su.Replace_every_string("ab", "", "-"));
+        Assert.True(replaced.Wait(5000));
+        Assert.Equal("ab", replaced.Result);
     }
 
     [Fact]
